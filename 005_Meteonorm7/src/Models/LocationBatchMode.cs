@@ -1,0 +1,15 @@
+using meteonorm7DllAccess;
+using System;
+
+namespace Meteonorm7.Models
+{
+    public class LocationBatchMode : Location
+    {
+        public LocationBatchMode() : base()
+        {
+            this.type = LocationTypes.Batchmode;
+            this.id = Guid.NewGuid().ToString();
+            this.dbtype = LocationDBTypes.userdefined;
+        }
+    }
+}

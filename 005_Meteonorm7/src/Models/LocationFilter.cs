@@ -1,0 +1,150 @@
+using System.ComponentModel;
+using System.Linq.Expressions;
+using System.Runtime.CompilerServices;
+
+namespace Meteonorm7.Models
+{
+    public class LocationFilter : INotifyPropertyChanged
+    {
+        private bool _showWeatherstations;
+        private bool _showWeatherstationsWithoutGlobalRadiation;
+        private bool _showInterpolatedCities;
+        private bool _showDRY;
+
+        private bool _showEurope;
+        private bool _showSwitzerland;
+        private bool _showUSA;
+        private bool _showAmericas;
+        private bool _showAfrica;
+        private bool _showAsia;
+        private bool _showOceania;
+
+        public event PropertyChangedEventHandler PropertyChanged;
+
+        protected virtual void OnPropertyChanged(string propertyName)
+        {
+            var handler = PropertyChanged;
+            if (handler != null) handler(this, new PropertyChangedEventArgs(propertyName));
+        }
+
+        /// <summary>
+        /// Raises this object's PropertyChanged event for all properties that the provided expression references.
+        /// </summary>
+        protected virtual void OnPropertyChanged<T>(Expression<System.Func<T>> selectorExpression)
+        {
+            if (selectorExpression == null)
+                throw new System.ArgumentNullException("selectorExpression");
+            MemberExpression body = selectorExpression.Body as MemberExpression;
+            if (body == null)
+                throw new System.ArgumentException("The body must be a member expression");
+            OnPropertyChanged(body.Member.Name);
+        }
+
+        protected bool SetField<T>(ref T field, T value, Expression<System.Func<T>> selectorExpression)
+        {
+            if (Equals(field, value))
+            {
+                return false;
+            }
+            field = value;
+            OnPropertyChanged(selectorExpression);
+            return true;
+        }
+
+        public bool ShowWeatherstations
+        {
+            get { return _showWeatherstations; }
+            set { SetField(ref _showWeatherstations, value, () => ShowWeatherstations); }
+        }
+
+        public bool ShowWeatherstationsWithoutGlobalRadiation
+        {
+            get { return _showWeatherstationsWithoutGlobalRadiation; }
+            set { SetField(ref _showWeatherstationsWithoutGlobalRadiation, value, () => ShowWeatherstationsWithoutGlobalRadiation); }
+        }
+
+        public bool ShowInterpolatedCities
+        {
+            get { return _showInterpolatedCities; }
+            set { SetField(ref _showInterpolatedCities, value, () => ShowInterpolatedCities); }
+        }
+
+        public bool ShowDRY
+        {
+            get { return _showDRY; }
+            set { SetField(ref _showDRY, value, () => ShowDRY); }
+        }
+
+        public bool ShowEurope
+        {
+            get { return _showEurope; }
+            set { SetField(ref _showEurope, value, () => ShowEurope); }
+        }
+
+        public bool ShowSwitzerland
+        {
+            get { return _showSwitzerland; }
+            set { SetField(ref _showSwitzerland, value, () => ShowSwitzerland); }
+        }
+
+        public bool ShowUSA
+        {
+            get { return _showUSA; }
+            set { SetField(ref _showUSA, value, () => ShowUSA); }
+        }
+        public bool ShowAmericas
+        {
+            get { return _showAmericas; }
+            set { SetField(ref _showAmericas, value, () => ShowAmericas); }
+        }
+        public bool ShowAfrica
+        {
+            get { return _showAfrica; }
+            set { SetField(ref _showAfrica, value, () => ShowAfrica); }
+        }
+        public bool ShowAsia
+        {
+            get { return _showAsia; }
+            set { SetField(ref _showAsia, value, () => ShowAsia); }
+        }
+        public bool ShowOceania
+        {
+            get { return _showOceania; }
+            set { SetField(ref _showOceania, value, () => ShowOceania); }
+        }
+
+        public bool FilterActive
+        {
+            get
+            {
+                return
+                    !ShowAfrica ||
+                    !ShowAmericas ||
+                    !ShowAsia ||
+                    !ShowDRY ||
+                    !ShowEurope ||
+                    !ShowInterpolatedCities ||
+                    !ShowOceania ||
+                    !ShowSwitzerland ||
+                    !ShowUSA ||
+                    !ShowWeatherstations ||
+                    !ShowWeatherstationsWithoutGlobalRadiation;
+            }
+        }
+
+        public LocationFilter()
+        {
+            ShowAfrica = true;
+            ShowAmericas = true;
+            ShowAsia = true;
+            ShowDRY = true;
+            ShowEurope = true;
+            ShowInterpolatedCities = true;
+            ShowOceania = true;
+            ShowSwitzerland = true;
+            ShowUSA = true;
+            ShowWeatherstations = true;
+            ShowWeatherstationsWithoutGlobalRadiation = true;
+        }
+    }
+}
