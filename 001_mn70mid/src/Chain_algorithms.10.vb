@@ -1,4 +1,4 @@
-Imports mnd_70.globaldefinitions
+Imports ModelData.globaldefinitions
 
 Partial Public Module Chain_algorithms
 
@@ -38,7 +38,7 @@ Partial Public Module Chain_algorithms
                     calc_gkhel()
                 End If
 
-                Dim param As New mnd_70.mnd_class1.f42s
+                Dim param As New ModelData.mnd_class1.ParameterSet
                 param.Initialize()
 
                 ' This copies entries 0 to 44, so ParamX must hold at least 45 values.
@@ -91,7 +91,7 @@ Partial Public Module Chain_algorithms
             Try
 
 
-                Dim param As New mnd_70.mnd_class1.f42s
+                Dim param As New ModelData.mnd_class1.ParameterSet
                 param.Initialize()
 
                 For i = 0 To 44
@@ -110,9 +110,9 @@ Partial Public Module Chain_algorithms
                 End If
 
                 If Formattyp = 98 Then 'GMP3 Calc
-                    Dim gmp3_format_m15 As New mnd_70.mnd_class1.f8784_3s
+                    Dim gmp3_format_m15 As New ModelData.mnd_class1.HourlyData
                     gmp3_format_m15.Initialize()
-                    Dim gmp3_format_m1 As New mnd_70.mnd_class1.f527042_7s
+                    Dim gmp3_format_m1 As New ModelData.mnd_class1.MinuteData
                     gmp3_format_m1.Initialize()
                     Dim mo As Short
                     Dim minu As Short

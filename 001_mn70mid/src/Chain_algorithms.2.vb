@@ -1,10 +1,10 @@
 Option Strict Off
 Option Explicit On
 
-Imports mnd_70
-Imports mnd_70.globaldefinitions
-Imports mnd_70.mnd_class1
-Imports mnd_70.mnd_module2
+Imports ModelData
+Imports ModelData.globaldefinitions
+Imports ModelData.mnd_class1
+Imports ModelData.mnd_module2
 Imports System.Data.SQLite
 Imports System.IO.MemoryMappedFiles
 Imports System.Math

@@ -1,11 +1,11 @@
-Imports mnd_70
+Imports ModelData
 Imports mn70_mid.mn_main_calc
-Imports mnd_70.mnd_module2
+Imports ModelData.mnd_module2
 
 Partial Public Module Chain_algorithms
 
     Public Sub calculate_h_tiltmove()
-        Dim ssw_2s As New mnd_70.mnd_class1.f8784_2s
+        Dim ssw_2s As New ModelData.mnd_class1.f8784_2s
         Dim horiname As String
 
         If globaldefinitions.horiname.Length > 0 Then

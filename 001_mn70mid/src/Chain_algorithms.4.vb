@@ -3,8 +3,8 @@ Imports System.Math
 Imports System.Windows.Forms
 Imports System.Drawing.Drawing2D
 Imports SelratorGUI
-Imports mnd_70
-Imports mnd_70.mnd_class1
+Imports ModelData
+Imports ModelData.mnd_class1
 Imports System.IO.File
 
 Partial Public Module Chain_algorithms

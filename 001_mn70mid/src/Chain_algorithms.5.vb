@@ -1,7 +1,7 @@
-Imports mnd_70.mnd_class1
-Imports mnd_70.mnd_module2
-Imports mnd_70.mnd_module1
-Imports mnd_70.globaldefinitions
+Imports ModelData.mnd_class1
+Imports ModelData.mnd_module2
+Imports ModelData.mnd_module1
+Imports ModelData.globaldefinitions
 
 Partial Public Module Chain_algorithms
 

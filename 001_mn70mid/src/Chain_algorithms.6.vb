@@ -1,7 +1,8 @@
 Imports System.Math
-Imports mnd_70
-Imports mnd_70.mnd_class1
-Imports mnd_70.math
+Imports ModelData
+Imports ModelData.globaldefinitions
+Imports ModelData.mnd_class1
+Imports ModelData.MathHelpers
 Imports system.string
 Imports mn7_output.Constants
 Imports mn7_output.WriteToFile

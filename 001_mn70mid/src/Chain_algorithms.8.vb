@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
-Imports mnd_70.mnd_module2
-Imports mnd_70.mnd_class1
+Imports ModelData.mnd_module2
+Imports ModelData.mnd_class1
 
-Imports mnd_70.globaldefinitions
+Imports ModelData.globaldefinitions
 Partial Public Module Chain_algorithms
 
     ''' <summary>

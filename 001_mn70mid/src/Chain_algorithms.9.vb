@@ -1,4 +1,4 @@
-Imports mnd_70.globaldefinitions
+Imports ModelData.globaldefinitions
 
 Partial Public Module Chain_algorithms
 

@@ -1,4 +1,4 @@
-Imports mnd_70
+Imports ModelData
 
 Partial Public Module Chain_algorithms
 
@@ -31,7 +31,7 @@ Partial Public Module Chain_algorithms
             ' restored.
             RandomSeed = 1
 
-            Dim pa31 As mnd_70.mnd_class1.pa3 = mnd_70.mnd_module1.get_ttx_pvd(latitude, longitude, altitude, IZZone, lokal, datadir, im_GKS, globaldefinitions.RandomSeed, "ef86aa4b-6bad-48ce-a9c3-bef2484e1481")
+            Dim pa31 As ModelData.mnd_class1.pa3 = ModelData.mnd_module1.get_ttx_pvd(latitude, longitude, altitude, IZZone, lokal, datadir, im_GKS, globaldefinitions.RandomSeed, "ef86aa4b-6bad-48ce-a9c3-bef2484e1481")
 
             formattyp = formattyp_alt
             tempvariante = tempvariante_alt
@@ -73,7 +73,7 @@ Partial Public Module Chain_algorithms
         End If
 
         Try
-            errorcode = mnd_70.mnd_module2.get_meteo_gk4_h(CStr(SIndex), SName, latitude, longitude, altitude, IZZone, lokal, imp2,
+            errorcode = ModelData.mnd_module2.get_meteo_gk4_h(CStr(SIndex), SName, latitude, longitude, altitude, IZZone, lokal, imp2,
                         datadir, outputdir, timesys, SHHIF, FlNeigDeg, FlAziDeg, Fix_Albedo, STyp, formattyp, TL_varied, tli, h_locname,
                         SceneIndex, Period_Adaption, Period_AdaptionR, Tilt_model, diffuse_model, gen_variante, tempvariante,
                   Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, importfilename, yearx,

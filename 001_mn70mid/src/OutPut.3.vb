@@ -1,4 +1,4 @@
-Imports mnd_70.globaldefinitions
+Imports ModelData.globaldefinitions
 Imports mn7_output
 Imports mn7_dataconnection
 
@@ -22,7 +22,7 @@ Partial Module OutPut
         Dim Tmittel_r, spaceheatday, snowdayssum, TTDayPer_c_sum, TTDayPer_k_sum As Single
         Dim dofymiddle As Short
         Dim MittelT(12) As Single
-        Dim fx As mnd_70.mnd_class1.f42s
+        Dim fx As ModelData.mnd_class1.ParameterSet
         Dim MFT6westAbw, SDMaxM, SDMaxMH As Single
         Dim jj, Anzflag, Anz, Anz2 As Short
         Dim selectSQL, kuerzel, sort As String
@@ -518,7 +518,7 @@ Partial Module OutPut
 
         ' ----------------------------------------
         ' New Style (f42)
-        fx = New mnd_70.mnd_class1.f42s
+        fx = New ModelData.mnd_class1.ParameterSet
         fx.Initialize()
         ' The 45 ParamX values are copied into fx, which is handed to output_prev.
         For ix = 0 To 44

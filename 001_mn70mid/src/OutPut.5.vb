@@ -1,8 +1,8 @@
 Imports System.Data.SQLite
 Imports System.Drawing.Text
 Imports mn7_dataconnection
-Imports mnd_70.globaldefinitions
-Imports mnd_70.Sonne
+Imports ModelData.globaldefinitions
+Imports ModelData.Sonne
 Imports mn70_mid.TST
 Imports mn70_mid.Monat
 Imports mn70_mid.OutPutGrid

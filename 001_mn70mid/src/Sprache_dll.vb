@@ -1,6 +1,6 @@
 Imports System.Data.SQLite
 Imports mn7_dataconnection
-Imports mnd_70.globaldefinitions
+Imports ModelData.globaldefinitions
 Imports SelratorGUI.Translation
 
 Module Sprache_dll

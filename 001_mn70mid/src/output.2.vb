@@ -1,5 +1,5 @@
-Imports mnd_70
-Imports mnd_70.globaldefinitions
+Imports ModelData
+Imports ModelData.globaldefinitions
 Imports mn7_dataconnection
 Imports mn7_output
 
@@ -1037,7 +1037,7 @@ FinishOutput:
 
 Endxp:
         messstelle = 0
-        Dim aparam As mnd_class1.f42s
+        Dim aparam As mnd_class1.ParameterSet
         aparam.Initialize()
 
         ' The first 45 entries of ParamX are handed to the report writer.

@@ -1,5 +1,5 @@
 Imports System.Math
-Imports mnd_70.globaldefinitions
+Imports ModelData.globaldefinitions
 
 Partial Module OutPut
 

@@ -403,12 +403,12 @@ Partial Module OutPut3
         End If
         ' -999 means no fixed albedo, and then the line is omitted.
         If fix_albedo > -999 Then PrintLine(fnum, "Albedo = " & CStr(fix_albedo))
-        If DataSource = DataSourceType.ImportedHourly Then
+        If DataSource = DataSourceType.ImportedHourlyData Then
             forml = "cmd_actual"
             Menue_Bezeichnung(forml)
             PrintLine(fnum, forml & " = " & translate("Imported hourly data"))
         End If
-        If DataSource = DataSourceType.ImportedMonthly Then
+        If DataSource = DataSourceType.ImportedMonthlyData Then
             forml = "cmd_actual"
             Menue_Bezeichnung(forml)
             PrintLine(fnum, forml & " = " & translate("Imported monthly data"))

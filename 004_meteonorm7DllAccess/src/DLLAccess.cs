@@ -1,5 +1,5 @@
 using System;
-using mnd_70;
+using ModelData;
 
 namespace meteonorm7DllAccess
 {

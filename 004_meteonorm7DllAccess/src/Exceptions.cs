@@ -1,5 +1,4 @@
 using System;
-using mndDataV70;
 
 namespace meteonorm7DllAccess {
     /// <summary>

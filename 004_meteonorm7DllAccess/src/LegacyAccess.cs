@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Text;
-using mnd_70;
+using ModelData;
 
 namespace meteonorm7DllAccess
 {
@@ -521,7 +521,7 @@ namespace meteonorm7DllAccess
             var sunpostions = Utilities.GetHourlySunPosition(result.CalculationSettings.Latitude, 
                 result.CalculationSettings.Longitude, 
                 result.CalculatedAltitude, 
-                result.Year, 
+                (int) result.Year, 
                 result.CalculatedTimezone,
                 result.CalculationSettings.Timereference,
                 true);
@@ -896,9 +896,9 @@ namespace meteonorm7DllAccess
             }
         }
 
-        private static mnd_70.mnd_class1.impdata ConvertToImpdata(MonthlyImportedData monthlyImportedData)
+        private static ModelData.mnd_class1.impdata ConvertToImpdata(MonthlyImportedData monthlyImportedData)
         {
-            mnd_70.mnd_class1.impdata impdata = new mnd_70.mnd_class1.impdata
+            ModelData.mnd_class1.impdata impdata = new ModelData.mnd_class1.impdata
             {
                 fd = new float[11,12]
             };

@@ -21,7 +21,7 @@ namespace meteonorm7DllAccess
         {
             if (latitude > 90 || latitude < -90 || Math.Abs(longitude) > 180)
                 return null;
-            return ((float)mnd_70.math.AltitudeX(dataDirectory + "\\", (float)latitude, (float)longitude, checkOnline)).AsNullable();
+            return ((float)ModelData.MathHelpers.AltitudeX(dataDirectory + "\\", (float)latitude, (float)longitude, checkOnline)).AsNullable();
         }
  
         /// <summary>
@@ -35,7 +35,7 @@ namespace meteonorm7DllAccess
         {
             if (latitude > 90 || latitude < -90 || Math.Abs(longitude) > 180)
                 return null;
-            return mnd_70.math.Altitude_europe_2km((float)latitude, (float)longitude, dataDirectory + "\\").AsNullable();
+            return ModelData.MathHelpers.Altitude_europe_2km((float)latitude, (float)longitude, dataDirectory + "\\").AsNullable();
         }
  
         /// <summary>
@@ -46,7 +46,7 @@ namespace meteonorm7DllAccess
         /// <param name="dataDirectory">The perl-directory to check for the location of the hs_pol.dat file.</param>
         public static float GetTimezone(double latitude, double longitude, string dataDirectory)
         {
-            return mnd_70.InterPolation.calc_timezone(dataDirectory + "\\", (float)latitude, (float)longitude);
+            return ModelData.InterPolation.calc_timezone(dataDirectory + "\\", (float)latitude, (float)longitude);
         }
  
         /// <summary>
@@ -77,7 +77,7 @@ namespace meteonorm7DllAccess
         {
             int hoursInYear = ((DateTime.IsLeapYear(year)) ? 366 : 365) * 24;
             DoublePoint[] results = new DoublePoint[hoursInYear];
-            mnd_70.mnd_class1.get_sp_data values = mnd_70.mnd_module2.get_solar_position(latitude, longitude, altitude.AsNonNullable(), timezone, timereference, year, acknowledgeTimeReference);
+            ModelData.mnd_class1.get_sp_data values = ModelData.mnd_module2.get_solar_position(latitude, longitude, altitude.AsNonNullable(), timezone, timereference, year, acknowledgeTimeReference);
  
             for (int i = 0; i < hoursInYear; i++)
             {
@@ -100,7 +100,7 @@ namespace meteonorm7DllAccess
         {
             int minutesInYear = ((DateTime.IsLeapYear(year)) ? 366 : 365) * 24 * 4;
             DoublePoint[] results = new DoublePoint[minutesInYear];
-            mnd_70.mnd_class1.get_sp_data15 values = mnd_70.mnd_module2.get_solar_position_15min(latitude, longitude, altitude.AsNonNullable(), timezone, timereference, year, acknowledgeTimeReference);
+            ModelData.mnd_class1.get_sp_data15 values = ModelData.mnd_module2.get_solar_position_15min(latitude, longitude, altitude.AsNonNullable(), timezone, timereference, year, acknowledgeTimeReference);
  
             for (int i = 0; i < minutesInYear; i++)
             {
