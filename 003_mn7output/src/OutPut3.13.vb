@@ -8,7 +8,7 @@ Partial Module OutPut3
     ''' and an annual row, snow and wind loads, a translated legend and unit lines. On any error it
     ''' closes the file and raises a new exception that carries only the original message.
     ''' </summary>
-    Sub SolaredgeMonSave(ByVal monsavename As String, ByVal drynr As Int64, ByVal stramonindex As Int16, ByVal tempindex As Int16, ByVal sname As String, _
+    Sub ZalberaMonSave(ByVal monsavename As String, ByVal drynr As Int64, ByVal stramonindex As Int16, ByVal tempindex As Int16, ByVal sname As String, _
                         ByVal NStatghFlag As Int16, ByVal NStatTaFlag As Int16, ByVal NStatTdFlag As Int16, ByVal NStatRRFlag As Int16, ByVal NStatFFFlag As Int16, ByVal NStatSdFlag As Int16, _
                         ByVal NStatRdFlag As Int16, ByVal flneigdeg As Int16, ByVal flazideg As Int16, ByVal nr_cold_days As Int16, ByVal nr_hot_days As Int16, _
                         ByVal phpp_means_hot As Int16, ByVal phpp_means_cold As Int16, ByVal Prn_Strahlungsregion As String, ByVal ta_extra As Int16, ByVal gh_extra As Int16, _

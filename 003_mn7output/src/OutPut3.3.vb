@@ -71,7 +71,7 @@ Partial Module OutPut3
     End Sub
 
 
-    Public Sub Solinvestoutput(ByVal savename As String, ByVal flneigdeg As Single, ByVal shf As Boolean)
+    Public Sub Alrariooutput(ByVal savename As String, ByVal flneigdeg As Single, ByVal shf As Boolean)
         Try
             Dim SW2 As New System.IO.FileStream(savename, System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.Write)
 

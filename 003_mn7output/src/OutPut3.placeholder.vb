@@ -2,20 +2,8 @@
 Partial Module OutPut3
     Public Sub UserMonSave(ParamArray args() As Object)
     End Sub
-    Public Sub GalneLio_MonSave(ParamArray args() As Object)
-    End Sub
-    Public Sub AlrarioMonSave(ParamArray args() As Object)
-    End Sub
     Public Sub output_bravarex_monsave(ParamArray args() As Object)
     End Sub
-    Public Sub ZalberaMonSave(ParamArray args() As Object)
-    End Sub
     Public Sub PvsystOutMon(ParamArray args() As Object)
-    End Sub
-    Public Sub AlrarioOutMon(ParamArray args() As Object)
-    End Sub
-    Public Sub Alrariooutput(ParamArray args() As Object)
-    End Sub
-    Public Sub GalneLio_Output(ParamArray args() As Object)
     End Sub
 End Module

@@ -155,7 +155,7 @@ Partial Module OutPut3
     ''' flneigdeg holds. Only shf changes the column set: six values after the name with shf, four
     ''' without. Header, unit line and data rows must stay in step.
     ''' </summary>
-    Sub SolinvestOutMon(ByVal flneigdeg As Single, ByVal sname As String, ByVal stramonindex As Short, ByVal tempindex As Short, ByVal shf As Boolean, ByVal shhf As Boolean, ByVal shhif As Boolean, ByVal ghmaxf As Boolean, ByVal monsavename As String)
+    Sub AlrarioOutMon(ByVal flneigdeg As Single, ByVal sname As String, ByVal stramonindex As Short, ByVal tempindex As Short, ByVal shf As Boolean, ByVal shhf As Boolean, ByVal shhif As Boolean, ByVal ghmaxf As Boolean, ByVal monsavename As String)
         Dim outid As Short
         Dim ty As Short
 
