@@ -1,6 +1,9 @@
-// Stand-in for the maker's translation library: looks labels up in a table and
-// returns the label itself where the table has no entry.
+// Stand-in for the maker's translation libraries (namespaces SelratorGUI.Translation and
+// MeteotestGUI.Translation): looks labels up in a table and returns the label itself where
+// the table has no entry. The table is empty, so English is the one language it offers.
 using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.Globalization;
 
 namespace SelratorGUI.Translation
 {
@@ -10,9 +13,47 @@ namespace SelratorGUI.Translation
 
         readonly Dictionary<string, string> table = new Dictionary<string, string>();
 
+        /// <summary>The languages that have a table.</summary>
+        public ObservableCollection<CultureInfo> Languages { get; } = new ObservableCollection<CultureInfo> { new CultureInfo("en") };
+
+        public CultureInfo CurrentLanguage { get; set; } = new CultureInfo("en");
+
         public string TranslateFromVbLabel(string label)
         {
+            return Translate(label);
+        }
+
+        public string Translate(string label)
+        {
             return label != null && table.TryGetValue(label, out var text) ? text : label;
+        }
+    }
+
+    /// <summary>Translation of a text, called as a plain static method.</summary>
+    public static class StringTranslateExtension
+    {
+        public static string Translate(string text)
+        {
+            return TranslationManager.Instance.Translate(text);
+        }
+    }
+
+    public static class TranslateStringExtensions
+    {
+        public static string Translate(this string text)
+        {
+            return TranslationManager.Instance.Translate(text);
+        }
+    }
+}
+
+namespace MeteotestGUI.Translation
+{
+    public static class TranslateExtensions
+    {
+        public static string Translate(this string text)
+        {
+            return SelratorGUI.Translation.TranslationManager.Instance.Translate(text);
         }
     }
 }
