@@ -11,7 +11,7 @@ using System.Windows.Media;
 using System.Windows.Media.Effects;
 using System.Windows.Media.Imaging;
 using System.IO;
-using ClipperLib;
+using VexTile.ClipperLib;
 using meteonorm7DllAccess.Calculations.Helpers;
 using Point = System.Windows.Point;
 using Bitmap = System.Drawing.Bitmap;
