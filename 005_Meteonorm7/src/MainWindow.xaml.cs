@@ -20,7 +20,6 @@ using Meteonorm7.Properties;
 using WPFCustomMessageBox;
 using C1.WPF;
 using C1.WPF.C1Chart;
-using Meteonorm7.Models.GeocodingOSM;
 using MeteotestGUI.Translation;
 using Microsoft.Win32;
 using System.Windows.Data;
@@ -28,7 +27,6 @@ using System.Windows.Shell;
 using System.Windows.Threading;
 using System.Xml.Serialization;
 using Location = Meteonorm7.Models.Location;
-using MeteotestGUI.Wpf.Map.Model;
 using meteonorm7DllAccess;
 using Meteonorm7.Views;
 using Meteonorm7.Windows;
@@ -124,7 +122,7 @@ namespace Meteonorm7
                 }
                 if (OutputFormatsHelper.GetOutputFormatByID(Settings.Default.outputFormatID).HasMinutesOutput)
                 {
-                    _myApp.State.DataSettings.radiationModel = RadiationModels.Perez;
+                    _myApp.State.DataSettings.radiationModel = RadiationModels.Minute;
                 }
             }
 
@@ -187,11 +185,11 @@ namespace Meteonorm7
                 UrbanHeatRadio85.IsEnabled = false;
                 if (UrbanHeatRadio45.IsChecked == true)
                 {
-                    _myApp.State.DataSettings.futureScenario = FutureScenarios.UrbanHeat45;
+                    _myApp.State.DataSettings.futureScenario = FutureScenarios.ClimateFitCityRCP45;
                 }
                 if (UrbanHeatRadio85.IsChecked == true)
                 {
-                    _myApp.State.DataSettings.futureScenario = FutureScenarios.UrbanHeat85;
+                    _myApp.State.DataSettings.futureScenario = FutureScenarios.ClimateFitCityRCP85;
                 }
             }
         }
@@ -212,7 +210,7 @@ namespace Meteonorm7
             }
             switch (_myApp.State.DataSettings.DataSource)
             {
-                case DataSource.ClimateData:
+                case DataSource.Meteonorm:
                     if (_myApp.State.DataSettings.radiationTimeperiod != GlobalRadiationTimeperiods.Future)
                     {
                         QuickinfoData.Text = _myApp.State.DataSettings.radiationTimeperiod.Description();
@@ -398,7 +396,7 @@ namespace Meteonorm7
                 OutputDataGrid.Columns[1].Visibility = result.HighHorizon ? (location.Data.Inclination > 0 ? Visibility.Collapsed : Visibility.Visible) : Visibility.Collapsed;
                 if (location.Data.Inclination > 0)
                 {
-                    if (location.Data.HorizonType != HorizonType.Straight)
+                    if (location.Data.HorizonType != HorizonType.None)
                     {
                         OutputDataGrid.Columns[2].Visibility = Visibility.Collapsed;
                         OutputDataGrid.Columns[3].Visibility = Visibility.Visible;
@@ -525,7 +523,7 @@ namespace Meteonorm7
                 return;
             }
             _myApp.State.RemoveLocationFromSelected(l);
-            _myApp.State.DataSettings.DataSource = DataSource.ClimateData;
+            _myApp.State.DataSettings.DataSource = DataSource.Meteonorm;
             CheckUrbanHeatSelection();
         }
 
@@ -766,12 +764,12 @@ namespace Meteonorm7
 
         private void RadiationModelClearSkyUnchecked(object sender, RoutedEventArgs e)
         {
-            _myApp.State.DataSettings.temperatureModel = TemperatureModels.Default;
+            _myApp.State.DataSettings.temperatureModel = TemperatureModels.Standard;
         }
 
         private void RadiationModelClearSkyChecked(object sender, RoutedEventArgs e)
         {
-            _myApp.State.DataSettings.temperatureModel = TemperatureModels.TimeSeries;
+            _myApp.State.DataSettings.temperatureModel = TemperatureModels.Clearsky;
         }
 
         private void OutputFormatSelectionChanged(object sender, RoutedEventArgs e)
@@ -802,7 +800,7 @@ namespace Meteonorm7
 
             if (!format.HasMinutesOutput && _myApp.State.DataSettings.CurrentlySelectedRadiationModelSupportsMinuteOutput())
             {
-                _myApp.State.DataSettings.radiationModel = RadiationModels.HofierliZones;
+                _myApp.State.DataSettings.radiationModel = RadiationModels.Standard;
             }
         }
 
@@ -854,7 +852,7 @@ namespace Meteonorm7
             {
                 Owner = this
             }.ShowDialog();
-            _myApp.State.DataSettings.DataSource = string.IsNullOrWhiteSpace(loc.Data.ImportDataFile) ? DataSource.ClimateData : DataSource.ImportedData;
+            _myApp.State.DataSettings.DataSource = string.IsNullOrWhiteSpace(loc.Data.ImportDataFile) ? DataSource.Meteonorm : DataSource.ImportedData;
         }
 
         private void MonthlyValuesImportClick(object sender, RoutedEventArgs e)
@@ -876,7 +874,7 @@ namespace Meteonorm7
             {
                 Owner = this
             };
-            if (sdd.ShowDialog() != true || sdd.Choice == SaveDialogChoice.Abort)
+            if (sdd.ShowDialog() != true || sdd.Choice == OutputDataTimeFormatCodes.None)
             {
                 return;
             }
@@ -907,11 +905,11 @@ namespace Meteonorm7
                 {
                     switch (_myApp.State.DataSettings.radiationModel)
                     {
-                        case RadiationModels.Meteonorm:
+                        case RadiationModels.Standard:
                         default:
                             worker.DoWork += (o, args) => Dlllayer.SaveOutput(myLocation, sdd.Choice, myFilename);
                             break;
-                        case RadiationModels.TenAverageYears:
+                        case RadiationModels.TenYears:
                             worker.DoWork += (o, args) =>
                                                 Dlllayer.CalculateAndSaveTenTimes(sdd.Choice, myFilename,
                                                     myLocation, _myApp.State.DataSettings,
@@ -940,7 +938,7 @@ namespace Meteonorm7
             pv.Show();
             DLLResult result = l.CalculationResult;
             Horicatcher h = null;
-            if (l.Data.HorizonType == HorizonType.FileOrMap)
+            if (l.Data.HorizonType == HorizonType.Custom)
             {
                 if (_hori != null && _loc == l)
                 {
@@ -994,7 +992,7 @@ namespace Meteonorm7
             {
                 Owner = this
             };
-            if (saveDataDialog.ShowDialog() != true || saveDataDialog.Choice == SaveDialogChoice.Abort)
+            if (saveDataDialog.ShowDialog() != true || saveDataDialog.Choice == OutputDataTimeFormatCodes.None)
             {
                 return;
             }
@@ -1012,11 +1010,11 @@ namespace Meteonorm7
             var worker = new BackgroundWorker { WorkerSupportsCancellation = false };
             switch (_myApp.State.DataSettings.radiationModel)
             {
-                case RadiationModels.Meteonorm:
+                case RadiationModels.Standard:
                 default:
                     worker.DoWork += (o, args) => Dlllayer.SaveOutput(location, saveDataDialog.Choice, saveDataDialog.Filename);
                     break;
-                case RadiationModels.TenAverageYears:
+                case RadiationModels.TenYears:
                     worker.DoWork += (o, args) =>
                                      Dlllayer.CalculateAndSaveTenTimes(saveDataDialog.Choice, saveDataDialog.Filename,
                                                                        location, _myApp.State.DataSettings,
@@ -1255,7 +1253,7 @@ namespace Meteonorm7
                     e.Handled = true;
                     return;
                 }
-                _myApp.State.DataSettings.DataSource = DataSource.ClimateData;
+                _myApp.State.DataSettings.DataSource = DataSource.Meteonorm;
             }
         }
 
@@ -1273,11 +1271,11 @@ namespace Meteonorm7
         {
             if (_myApp.State.DataSettings.radiationTimeperiod == GlobalRadiationTimeperiods.Future)
             {
-                _myApp.State.DataSettings.radiationTimeperiod = GlobalRadiationTimeperiods.Default;
+                _myApp.State.DataSettings.radiationTimeperiod = GlobalRadiationTimeperiods.Period2000;
             }
             if (_myApp.State.DataSettings.temperatureTimeperiod == TemperatureTimeperiods.Future)
             {
-                _myApp.State.DataSettings.temperatureTimeperiod = TemperatureTimeperiods.Default;
+                _myApp.State.DataSettings.temperatureTimeperiod = TemperatureTimeperiods.Period2005;
             }
         }
 
@@ -1285,15 +1283,14 @@ namespace Meteonorm7
         {
             switch (_myApp.State.DataSettings.futureScenario)
             {
-                case FutureScenarios.ContinueWarming:
-                case FutureScenarios.IPCCActionsAgreement:
-                case FutureScenarios.UrbanHeat45:
-                case FutureScenarios.UrbanHeat85:
+                case FutureScenarios.A2:
+                case FutureScenarios.B1:
+                case FutureScenarios.ClimateFitCityRCP45:
+                case FutureScenarios.ClimateFitCityRCP85:
                     this.futureTimePeriod.IsEnabled = true;
                     break;
-                case FutureScenarios.TireBack:
-                case FutureScenarios.Tolerable:
-                    _myApp.State.DataSettings.futurePeriod = FuturePeriods._2020_2039;
+                case FutureScenarios.A1B:
+                    _myApp.State.DataSettings.futurePeriod = FuturePeriods.Period2020;
                     this.futureTimePeriod.IsEnabled = false;
                     break;
                 case FutureScenarios.None:
@@ -1449,7 +1446,7 @@ namespace Meteonorm7
 
         private void RevocationCompleted(object sender, AsyncCompletedEventArgs e)
         {
-            if (_licensingService.LicenseStatus == MeteotestLicensing.LicenseStatus.Revoked)
+            if (_licensingService.LicenseStatus == LicenseErrorCodes.Revoked)
             {
                 _myApp.LicenseManager.SaveLicense(null);
                 Logger.Information("License revoked");

@@ -9,13 +9,8 @@ using Meteonorm7.Helpers.Coordinates;
 using Meteonorm7.Helpers.Misc;
 using Meteonorm7.Models.Importers;
 using Meteonorm7.Properties;
-using Meteonorm7.Types;
 using meteonorm7DllAccess;
 using meteonorm7DllAccess.Calculations.Helpers;
-using meteonorm7DllAccess.Helpers;
-using meteonorm7DllAccess.Horizons;
-using meteonorm7DllAccess.Types;
-using meteonorm7DllAccess.Lidar;
 using SelratorGUI.Translation;
 using Newtonsoft.Json;
 
@@ -48,9 +43,9 @@ namespace Meteonorm7.Models
             {
                 switch (HorizonType)
                 {
-                    case HorizonType.NoHorizon:
+                    case HorizonType.None:
                         return "-999";
-                    case HorizonType.Topographical:
+                    case HorizonType.Automatic:
                         return "auto";
                     case HorizonType.Custom:
                         return FinalHorizonClean == null || FinalHorizonClean.Count == 0 ? 
@@ -289,9 +284,9 @@ namespace Meteonorm7.Models
         {
             switch (TurbidityType)
             {
-                case (TurbidityType.Default):
+                case (TurbidityType.Interpolated):
                     return CalculatedTurbidity;
-                case (TurbidityType.NearestStation):
+                case (TurbidityType.NearestSite):
                     return NearestStation.Turbidity;
                 case (TurbidityType.Custom):
                     return CustomTurbidity;
@@ -306,9 +301,9 @@ namespace Meteonorm7.Models
         {
             switch (AlbedoType)
             {
-                case (AlbedoType.GroundBased):
+                case (AlbedoType.Automatic):
                     return -999f;
-                case (AlbedoType.UserDefined):
+                case (AlbedoType.Custom):
                     return Albedo;
             }
 

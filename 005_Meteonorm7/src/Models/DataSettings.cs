@@ -20,13 +20,13 @@ namespace Meteonorm7.Models
         private string _outputFormat = "outputFormat_1";
         private CustomOutputformat _customOutputformat = new CustomOutputformat();
         private TemperatureTimeperiods _temperatureTimeperiod;
-        private FutureScenarios _futureScenario = FutureScenarios.wccsra1b;
-        private FuturePeriods _futurePeriod = FuturePeriods.fp2020;
+        private FutureScenarios _futureScenario = FutureScenarios.A1B;
+        private FuturePeriods _futurePeriod = FuturePeriods.Period2020;
         private GlobalRadiationTimeperiods _globalRadiationTimeperiod;
-        private Horizoncorrections _horizonCorrection = Horizoncorrections.ignore;
+        private Horizoncorrections _horizonCorrection = Horizoncorrections.Standard;
         private TiltModels _tiltModel;
         private DiffuseRadiationModels _diffuseRadiationModel;
-        private RadiationModels _radiationModel = RadiationModels.linke_angstroem;
+        private RadiationModels _radiationModel = RadiationModels.Standard;
         private TemperatureModels _temperatureModel;
         private ClearSkyModels _clearSkyModel;
         private RandomSeeds _randomSeed;
@@ -203,7 +203,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _tiltModel = value;
-                if (value != TiltModels.mnlg)
+                if (value != TiltModels.Perez)
                 {
                     defaults = false;
                 }
@@ -221,7 +221,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _diffuseRadiationModel = value;
-                if (value != DiffuseRadiationModels.mnlg)
+                if (value != DiffuseRadiationModels.Perez)
                 {
                     defaults = false;
                 }
@@ -239,7 +239,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _radiationModel = value;
-                if (value != RadiationModels.linke_angstroem)
+                if (value != RadiationModels.Standard)
                 {
                     defaults = false;
                 }
@@ -257,7 +257,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _temperatureModel = value;
-                if (value != TemperatureModels.mnlg)
+                if (value != TemperatureModels.Standard)
                 {
                     defaults = false;
                 }
@@ -275,7 +275,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _clearSkyModel = value;
-                if (value != ClearSkyModels.allsky)
+                if (value != ClearSkyModels.ESRA)
                 {
                     defaults = false;
                 }
@@ -293,7 +293,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _randomSeed = value;
-                if (value != RandomSeeds.rgs1)
+                if (value != RandomSeeds.Automatic)
                 {
                     defaults = false;
                 }
@@ -311,7 +311,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _temperatureExtreme = value;
-                if (value != TemperatureExtremes.mean)
+                if (value != TemperatureExtremes.Averages)
                 {
                     defaults = false;
                 }
@@ -329,7 +329,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _temperatureExtremeSummer = value;
-                if (value != TemperatureExtremesSummer.mean)
+                if (value != TemperatureExtremesSummer.Averages)
                 {
                     defaults = false;
                 }
@@ -347,7 +347,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _temperatureExtremeWinter = value;
-                if (value != TemperatureExtremesWinter.mean)
+                if (value != TemperatureExtremesWinter.Averages)
                 {
                     defaults = false;
                 }
@@ -365,7 +365,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _radiationExtreme = value;
-                if (value != RadiationExtremes.mean)
+                if (value != RadiationExtremes.Averages)
                 {
                     defaults = false;
                 }
@@ -383,7 +383,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _radiationExtremeSummer = value;
-                if (value != RadiationExtremesSummer.mean)
+                if (value != RadiationExtremesSummer.Averages)
                 {
                     defaults = false;
                 }
@@ -401,7 +401,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _radiationExtremeWinter = value;
-                if (value != RadiationExtremesWinter.mean)
+                if (value != RadiationExtremesWinter.Averages)
                 {
                     defaults = false;
                 }
@@ -419,7 +419,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _timesystem = value;
-                if (value != Timesystems.lt)
+                if (value != Timesystems.Legal)
                 {
                     defaults = false;
                 }
@@ -583,9 +583,9 @@ namespace Meteonorm7.Models
 
         public DataSettings()
         {
-            _temperatureTimeperiod = TemperatureTimeperiods.tto19962005;
-            _globalRadiationTimeperiod = GlobalRadiationTimeperiods.gtto19962005;
-            _horizonCorrection = Horizoncorrections.ignore;
+            _temperatureTimeperiod = TemperatureTimeperiods.Period2005;
+            _globalRadiationTimeperiod = GlobalRadiationTimeperiods.Period2000;
+            _horizonCorrection = Horizoncorrections.Standard;
         }
 
         /// <summary>
@@ -621,12 +621,12 @@ namespace Meteonorm7.Models
         {
             int targetYear = 2005;
 
-            if (radiationTimeperiod == GlobalRadiationTimeperiods.gfutureperiod)
+            if (radiationTimeperiod == GlobalRadiationTimeperiods.Future)
             {
                 targetYear = 2010 + 10 * (int)futurePeriod;
             }
 
-            if (DataSource == DataSource.Imported)
+            if (DataSource == DataSource.ImportedData)
             {
                 if (location.Data.ImportedData != null && location.Data.ImportedData.Year.HasValue)
                 {
@@ -664,15 +664,15 @@ namespace Meteonorm7.Models
         /// <returns></returns>
         public bool CurrentlySelectedRadiationModelSupportsMinuteOutput()
         {
-            if (radiationModel == RadiationModels.erbs)
+            if (radiationModel == RadiationModels.MinuteSkartveit)
             {
                 return true;
             }
-            if (radiationModel == RadiationModels.perez)
+            if (radiationModel == RadiationModels.Minute)
             {
                 return true;
             }
-            if (radiationModel == RadiationModels.hofierka)
+            if (radiationModel == RadiationModels.MinuteHofmann)
             {
                 return true;
             }

@@ -6,7 +6,6 @@ using Meteonorm7.Helpers.Climatology;
 using SelratorGUI.Translation;
 using Meteonorm7.Helpers.Misc;
 using Meteonorm7.Properties;
-using Meteonorm7.Resources.i18n;
 
 namespace Meteonorm7.Models
 {
@@ -120,14 +119,14 @@ namespace Meteonorm7.Models
 				radiationInterpolationLocations = isNotInterpolationRadiation 
 					? "Satellite data".Translate() 
 					: new InterpolationInformation(
-							numberOfStationsCatalog: result.GlobalRadiationInterpolationNearestStations,
-							periodBeginning: result.GlobalRadiationNearestStationPeriodBeginning,
-							periodEnding: result.GlobalRadiationNearestStationPeriodEnding
+							globalRadiationInterpolationNearestStations: result.GlobalRadiationInterpolationNearestStations,
+							globalRadiationNearestStationPeriodBeginning: result.GlobalRadiationNearestStationPeriodBeginning,
+							globalRadiationNearestStationPeriodEnding: result.GlobalRadiationNearestStationPeriodEnding
 						).ToString(location);
 
 				temperatureInterpolationLocations = isNotInterpolationGT
 					? "Satellite data".Translate()
-					: new InterpolationInformation(numberOfStationsCatalog: result.TemperatureInterpolationNearestStations).ToString(location);
+					: new InterpolationInformation(wmos: result.TemperatureInterpolationNearestStations).ToString(location);
 			}
 
             string radiationP10AndP90 = null;

@@ -45,10 +45,10 @@ namespace Meteonorm7.Models
                 default:
                     switch (settings.radiationTimeperiod)
                     {
-                        case GlobalRadiationTimeperiods.Period1:
+                        case GlobalRadiationTimeperiods.Period1990:
                             c.MeasurementPeriodGlobalRadiation = myLocation.GlobalRadiationPeriodOneDateRange ?? settings.radiationTimeperiod.Description();
                             break;
-                        case GlobalRadiationTimeperiods.Period2:
+                        case GlobalRadiationTimeperiods.Period2000:
                             c.MeasurementPeriodGlobalRadiation = myLocation.GlobalRadiationPeriodTwoDateRange ?? settings.radiationTimeperiod.Description();
                             break;
                         case GlobalRadiationTimeperiods.Future:
@@ -58,10 +58,10 @@ namespace Meteonorm7.Models
 
                     switch (settings.temperatureTimeperiod)
                     {
-                        case TemperatureTimeperiods.Period1:
+                        case TemperatureTimeperiods.Period1990:
                             c.MeasurementPeriodTemperature = myLocation.TemperaturePeriodOneDateRange ?? settings.temperatureTimeperiod.Description();
                             break;
-                        case TemperatureTimeperiods.Period2:
+                        case TemperatureTimeperiods.Period2005:
                             c.MeasurementPeriodTemperature = myLocation.TemperaturePeriodTwoDateRange ?? settings.temperatureTimeperiod.Description();
                             break;
                         case TemperatureTimeperiods.Future:
@@ -73,7 +73,7 @@ namespace Meteonorm7.Models
 
             if (multipleLocationsInQueue)
             {
-                c.AlbedoType = AlbedoType.Constant;
+                c.AlbedoType = AlbedoType.Custom;
                 c.Albedo = 0.2f;
                 if (myLocation.type == LocationTypes.BatchMode)
                 {
@@ -96,7 +96,7 @@ namespace Meteonorm7.Models
 
             // Data Source
             c.DataSource = settings.DataSource;
-            c.DataSourceSpecific = DataSourceSpecific.ModelGenerated;
+            c.DataSourceSpecific = DataSourceSpecific.Meteonorm;
 
             c.ImportPeriodStringLocalized = myLocation.Data.ImportDataPeriodStringLocalized;
             if (myLocation.Data.ImportedData != null)
@@ -125,7 +125,7 @@ namespace Meteonorm7.Models
 
             if (myLocation.type == LocationTypes.BatchMode && myLocation.Data.ImportedData != null)
             {
-                c.DataSource = meteonorm7DllAccess.DataSource.Mixed;
+                c.DataSource = meteonorm7DllAccess.DataSource.ImportedData;
                 c.DataSourceSpecific = DataSourceSpecific.ImportedMonthlyData;
             }
 
@@ -139,10 +139,10 @@ namespace Meteonorm7.Models
             c.TurbidityVariance = myLocation.Data.TurbidityVariance;
 
             // Meteonorm Settings
-            c.HighHorizonCorrection = Horizoncorrections.NoCorrection;
+            c.HighHorizonCorrection = Horizoncorrections.Standard;
             if (myLocation.HasHighHorizon)
             {
-                c.HighHorizonCorrection = multipleLocationsInQueue ? Horizoncorrections.BHBCorrection : settings.horizonCorrection;
+                c.HighHorizonCorrection = multipleLocationsInQueue ? Horizoncorrections.ReplaceHighHorizons : settings.horizonCorrection;
             }
 
             c.DataDirectory = Directories.DataDirectory;
@@ -239,7 +239,7 @@ namespace Meteonorm7.Models
             locationCalculationResult.CalculationSettings.OutputDataTime = dataTime;
             locationCalculationResult.CalculationSettings.OutputFileName = filename;
             DLLAccess.Output(locationCalculationResult);
-            if (locationCalculationResult.CalculationSettings.OutputFormat == 26 && dataTime == OutputDataTimeFormatCodes.MinuteValues)
+            if (locationCalculationResult.CalculationSettings.OutputFormat == 26 && dataTime == OutputDataTimeFormatCodes.Minutes)
             {
                 Asc2SimuHelper.ConvertOutputForSWSimu(filename, $"{filename}.sw-simu.dat");
             }

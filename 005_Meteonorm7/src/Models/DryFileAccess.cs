@@ -11,7 +11,7 @@ namespace Meteonorm7.Models
         {
             foreach (var location in locations)
             {
-                if (location.type != LocationTypes.DryData)
+                if (location.type != LocationTypes.DRY)
                     continue;
 
                 var dryDataLocation = location as LocationDesignReferenceYear;

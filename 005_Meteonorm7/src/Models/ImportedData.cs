@@ -40,9 +40,9 @@ namespace Meteonorm7.Models
 
         private ImportedDataQuality ConvertPercentageToQualityLevel(float value)
         {
-            if (value <= 6) return ImportedDataQuality.QualityLevel3;
-            if (value <= 10) return ImportedDataQuality.QualityLevel2;
-            return ImportedDataQuality.QualityLevel1;
+            if (value <= 6) return ImportedDataQuality.High;
+            if (value <= 10) return ImportedDataQuality.Medium;
+            return ImportedDataQuality.Low;
         }
 
         private readonly Dictionary<ImportedDataHeaders, float?[]> _values = new Dictionary<ImportedDataHeaders, float?[]>();

@@ -4,14 +4,11 @@ using System.Linq;
 using System.Windows;
 using Meteonorm7.Helpers;
 using Meteonorm7.Helpers.Coordinates;
-using Meteonorm7.Helpers.DataConnection;
 using Meteonorm7.Properties;
-using Meteonorm7.Types;
 using Microsoft.Win32;
 using GMap.NET;
 using Meteonorm7.Helpers.Misc;
 using meteonorm7DllAccess;
-using meteonorm7DllAccess.Horizons.Interpolation;
 
 
 namespace Meteonorm7.Models

@@ -138,7 +138,7 @@ namespace Meteonorm7.Models
             {
                 return true;
             }
-            return l.type == meteonorm7DllAccess.LocationTypes.LT_CITY9 && _alwaysAllowedIDs.Contains(l.id);
+            return l.type == meteonorm7DllAccess.LocationTypes.City && _alwaysAllowedIDs.Contains(l.id);
         }
 
         public bool IsInDemoMode()

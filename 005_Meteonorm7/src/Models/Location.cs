@@ -202,7 +202,7 @@ namespace Meteonorm7.Models
         public LocationWeatherStation()
         {
             metaData = new StationMetaData();
-            type = LocationTypes.LT_STATION3;
+            type = LocationTypes.Weatherstation;
             dbtype = LocationDBTypes.stationwithglobalradiation;
             DataSource = LocationDataSource.none;
         }
@@ -287,7 +287,7 @@ namespace Meteonorm7.Models
     {
         public LocationWeatherStationWithoutGlobalRadiation()
         {
-            type = LocationTypes.LT_WMO_STATION_WITHOUT_GLOBAL_RADIATION10;
+            type = LocationTypes.WeatherstationWithoutGlobalRadiation;
             dbtype = LocationDBTypes.stationwithoutglobalradiation;
         }
     }
@@ -296,7 +296,7 @@ namespace Meteonorm7.Models
     {
         public LocationCity()
         {
-            type = LocationTypes.LT_CITY9;
+            type = LocationTypes.City;
             dbtype = LocationDBTypes.city;
         }
     }
@@ -310,7 +310,7 @@ namespace Meteonorm7.Models
     {
         public LocationDesignReferenceYear()
         {
-            type = LocationTypes.LT_DRY_PAG1;
+            type = LocationTypes.DRY;
             dbtype = LocationDBTypes.dry;
         }
 

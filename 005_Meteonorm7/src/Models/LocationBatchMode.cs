@@ -7,7 +7,7 @@ namespace Meteonorm7.Models
     {
         public LocationBatchMode() : base()
         {
-            this.type = LocationTypes.Batchmode;
+            this.type = LocationTypes.BatchMode;
             this.id = Guid.NewGuid().ToString();
             this.dbtype = LocationDBTypes.userdefined;
         }

@@ -8,7 +8,7 @@ namespace Meteonorm7.Models
         public bool ReallyNewLocation { get; set; }
         public LocationUserDefined(): base()
         {
-            this.type = LocationTypes.UserDefined;
+            this.type = LocationTypes.Userdefined;
             this.id = Guid.NewGuid().ToString();
             this.dbtype = LocationDBTypes.userdefined;
             this.Coordinates = new Coordinates(46.9534, 7.4237, 560);
@@ -23,7 +23,7 @@ namespace Meteonorm7.Models
         }
         public LocationUserDefined(Location originalLocation): base()
         {
-            this.type = LocationTypes.UserDefined;
+            this.type = LocationTypes.Userdefined;
             this.id = Guid.NewGuid().ToString();
             this.dbtype = LocationDBTypes.userdefined;
             this.name = originalLocation.name;

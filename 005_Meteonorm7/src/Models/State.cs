@@ -171,9 +171,9 @@ namespace Meteonorm7.Models
         {
             switch (type)
             {
-                case LocationTypes.LocationUserDefined:
+                case LocationTypes.Userdefined:
                     return CustomLocations;
-                case LocationTypes.LocationBatchMode:
+                case LocationTypes.BatchMode:
                     return BatchModeLocations;
                 default:
                     return Locations.Where(l => l.type == type);

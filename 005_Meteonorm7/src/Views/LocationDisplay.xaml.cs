@@ -25,8 +25,7 @@ namespace Meteonorm7.Views {
 
             switch (currentLocationType) {
                     
-                case LocationTypes.Result:
-                case LocationTypes.PasteResult:
+                case LocationTypes.Undefined:
                     ShowActiveParameters();
                     break;
             }

@@ -1,9 +1,7 @@
 using System.Windows;
 using C1.WPF.C1Chart;
-using C1.WPF.C1Report;
 using meteonorm7DllAccess;
 using Meteonorm7.Helpers.Climatology;
-using Meteonorm7.Helpers.Symbols;
 using Meteonorm7.Models;
 using Meteonorm7.Properties;
 using Application = System.Windows.Application;

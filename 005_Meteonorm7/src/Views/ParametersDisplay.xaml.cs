@@ -1,7 +1,5 @@
 using System.Windows.Controls;
 using meteonorm7DllAccess;
-using Meteonorm7.MeteonormDLLAccessModels;
-using Meteonorm7.Models.Parameters;
 using Meteonorm7.Properties;
 
 namespace Meteonorm7.Views

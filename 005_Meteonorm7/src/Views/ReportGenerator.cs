@@ -1,6 +1,5 @@
 using C1.C1Preview;
 using SelratorGUI.Translation;
-using Meteonorm7.Helpers.Extensions;
 using Meteonorm7.Helpers.Misc;
 using Meteonorm7.Models;
 using Meteonorm7.Windows;
@@ -65,7 +64,7 @@ namespace Meteonorm7.Views
                 additionalInformationList.Add("P90 and P10 of yearly Gh, referenced to average".Translate() + ": " + resultInformations.P10AndP90ForGlobalRadiation);
             }
             if (result.CalculationSettings.GlobalRadiationTimeperiod ==
-                meteonorm7DllAccess.GlobalRadiationTimeperiods.FUTURE_SCENARIO)
+                meteonorm7DllAccess.GlobalRadiationTimeperiods.Future)
             {
                 additionalInformationList.Add("Future scenario".Translate() + ": " + result.CalculationSettings.FutureScenarioName);
             }
@@ -269,7 +268,7 @@ namespace Meteonorm7.Views
                 // fill monthly table
                 ptable.Cells[0, 0].Text = "Month".Translate();
                 ptable.Cells[1, 0].Text = "";
-                var appendCalculationYear = (result.GlobalRadiationDataSource == meteonorm7DllAccess.DataSource.IMPORTED &&
+                var appendCalculationYear = (result.GlobalRadiationDataSource == meteonorm7DllAccess.DataSource.ImportedData &&
                                              result.GlobalRadiationImportedDataMonth > 1);
                 for (int monthRow = 0; monthRow < 12; monthRow++)
                 {
@@ -488,14 +487,14 @@ namespace Meteonorm7.Views
             timePeriods[0] = result.CalculationSettings.MeasurementPeriodGlobalRadiation;
             timePeriods[1] = result.CalculationSettings.MeasurementPeriodTemperature;
 
-            if (result.CalculationSettings.DataSource == meteonorm7DllAccess.DataSource.IMPORTED)
+            if (result.CalculationSettings.DataSource == meteonorm7DllAccess.DataSource.ImportedData)
             {
-                if (result.GlobalRadiationDataSource == meteonorm7DllAccess.DataSource.IMPORTED)
+                if (result.GlobalRadiationDataSource == meteonorm7DllAccess.DataSource.ImportedData)
                 {
                     timePeriods[0] = result.GlobalRadiationImportedDataTimeperiodLocalized;
                 }
 
-                if (result.TemperatureDataSource == meteonorm7DllAccess.DataSource.IMPORTED)
+                if (result.TemperatureDataSource == meteonorm7DllAccess.DataSource.ImportedData)
                 {
                     timePeriods[1] = result.TemperatureImportedDataTimeperiodLocalized;
                 }

@@ -13,6 +13,7 @@ using WPFCustomMessageBox;
 using Meteonorm7.Models.Importers;
 using System.Collections.Generic;
 using BriteFen;
+using Misc = Meteonorm7.Helpers.Misc;
 
 namespace Meteonorm7.Windows
 {

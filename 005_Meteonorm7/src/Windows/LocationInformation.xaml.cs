@@ -7,9 +7,7 @@ using GMap.NET;
 using GMap.NET.WindowsPresentation;
 using Meteonorm7.Helpers.Coordinates;
 using Meteonorm7.Helpers.Misc;
-using Meteonorm7.Helpers.Units;
 using Meteonorm7.Models;
-using Meteonorm7.Pages;
 using Meteonorm7.Views;
 using MeteotestGUI.Translation;
 using Point = System.Windows.Point;
@@ -77,14 +75,14 @@ namespace Meteonorm7.Windows
             // mask per location type
             switch (sendingLocation.type)
             {
-                case LocationTypes.Interpolate:
+                case LocationTypes.City:
                     InformationPanel.Content = new TextBlock { Text = "This is an interpolated location.".Translate() };
                     break;
-                case LocationTypes.UserDefined:
+                case LocationTypes.Userdefined:
                     InformationPanel.Content = new TextBlock { Text = "This is a user defined location.".Translate() };
                     break;
-                case LocationTypes.MeasuredInField:
-                case LocationTypes.Profile:
+                case LocationTypes.Weatherstation:
+                case LocationTypes.WeatherstationWithoutGlobalRadiation:
                     InformationPanel.Header = "Parameters measured at location".Translate();
                     InformationPanel.Content = new LocationParameterDetails { DataContext = sendingLocation };
                     break;

@@ -135,22 +135,22 @@ namespace Meteonorm7.Windows
 
         private void PaintCheckboxes()
         {
-            citiesCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.Internal];
-            weatherstationsCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.Novalinfo];
-            weatherstationsWOglobalRadiationCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.NovalinfoWithoutGlobalRadiation];
-            userdefinedCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.Custom];
-            dryCheckboxEllipse.Fill = _locationBrushes[LocationTypes.Statistik];
+            citiesCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.City];
+            weatherstationsCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.Weatherstation];
+            weatherstationsWOglobalRadiationCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.WeatherstationWithoutGlobalRadiation];
+            userdefinedCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.Userdefined];
+            dryCheckboxEllipse.Fill = _locationBrushes[LocationTypes.DRY];
             batchModeCheckBoxEllipse.Fill = _locationBrushes[LocationTypes.BatchMode];
         }
 
 
         private void ShowCurrentMarkers()
         {
-            ToggleMarkersByType(LocationTypes.Internal, citiesCheckBox.IsChecked); // Cities
-            ToggleMarkersByType(LocationTypes.Novalinfo, weatherstationsCheckBox.IsChecked); // Novalinfo
-            ToggleMarkersByType(LocationTypes.NovalinfoWithoutGlobalRadiation, weatherstationsWOglobalRadiationCheckBox.IsChecked); // Novalinfo
-            ToggleMarkersByType(LocationTypes.Statistik, dryCheckbox.IsChecked); // Statistik
-            ToggleMarkersByType(LocationTypes.Custom, userdefinedCheckBox.IsChecked); // User Defined
+            ToggleMarkersByType(LocationTypes.City, citiesCheckBox.IsChecked); // Cities
+            ToggleMarkersByType(LocationTypes.Weatherstation, weatherstationsCheckBox.IsChecked); // Novalinfo
+            ToggleMarkersByType(LocationTypes.WeatherstationWithoutGlobalRadiation, weatherstationsWOglobalRadiationCheckBox.IsChecked); // Novalinfo
+            ToggleMarkersByType(LocationTypes.DRY, dryCheckbox.IsChecked); // Statistik
+            ToggleMarkersByType(LocationTypes.Userdefined, userdefinedCheckBox.IsChecked); // User Defined
             ToggleMarkersByType(LocationTypes.BatchMode, batchModeCheckBox.IsChecked); // Batch Mode
         }
 
@@ -303,14 +303,14 @@ namespace Meteonorm7.Windows
         private void UpdateUserDefinedLocations()
         {
             // Remove all user defined locations
-            if (_markersByType.ContainsKey(LocationTypes.Custom))
-                foreach (var m in _markersByType[LocationTypes.Custom])
+            if (_markersByType.ContainsKey(LocationTypes.Userdefined))
+                foreach (var m in _markersByType[LocationTypes.Userdefined])
                 {
                     MainMap.Markers.Remove(m);
                 }
            
             // Reset the custom locations
-            _markersByType[LocationTypes.Custom] = new Collection<GMapMarker>();
+            _markersByType[LocationTypes.Userdefined] = new Collection<GMapMarker>();
             AddMarkersToMap(_myApp.State.CustomLocations);
             // If the user defined locations are shown, refresh them
             if (userdefinedCheckBox.IsChecked == true)
@@ -375,19 +375,19 @@ namespace Meteonorm7.Windows
 
             switch (l.type)
             {
-                case LocationTypes.Internal:
+                case LocationTypes.City:
                     citiesCheckBox.IsChecked = true;
                     break;
-                case LocationTypes.Novalinfo:
+                case LocationTypes.Weatherstation:
                     weatherstationsCheckBox.IsChecked = true;
                     break;
-                case LocationTypes.NovalinfoWithoutGlobalRadiation:
+                case LocationTypes.WeatherstationWithoutGlobalRadiation:
                     weatherstationsWOglobalRadiationCheckBox.IsChecked = true;
                     break;
-                case LocationTypes.Statistik:
+                case LocationTypes.DRY:
                     dryCheckbox.IsChecked = true;
                     break;
-                case LocationTypes.Custom:
+                case LocationTypes.Userdefined:
                     userdefinedCheckBox.IsChecked = true;
                     break;
             }

@@ -31,7 +31,7 @@ namespace Meteonorm7.Windows
             _location = location;
             InitializeComponent();
             this.DataContext = _currentFormat = format;
-            Choice = OutputDataTimeFormatCodes.Unknown;
+            Choice = OutputDataTimeFormatCodes.None;
             OutputDirectoryTextBox.Text = OutputDirectory = Directories.OutputDirectory;
             var name = _location == null ? LocationNameToken : _location.SaneName;
             MonthFilename.Text = name + "-mon.txt";
@@ -87,7 +87,7 @@ namespace Meteonorm7.Windows
                     DialogResult = true;
                     break;
                 default:
-                    Choice = OutputDataTimeFormatCodes.Unknown;
+                    Choice = OutputDataTimeFormatCodes.None;
                     _filename = string.Empty;
                     DialogResult = false;
                     break;

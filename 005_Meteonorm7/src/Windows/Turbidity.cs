@@ -106,7 +106,7 @@ namespace Meteonorm7.Windows
             }
 
             InterpolatedText.Foreground = l.Data.TurbidityType == TurbidityType.Interpolated ? orange : black;
-            AeronetText.Foreground = l.Data.TurbidityType == TurbidityType.Aeronet ? orange : black;
+            AeronetText.Foreground = l.Data.TurbidityType == TurbidityType.NearestSite ? orange : black;
             CustomText.Foreground = l.Data.TurbidityType == TurbidityType.Custom ? orange : black;
         }
 

@@ -5,7 +5,6 @@ using System.IO;
 using System.Text.RegularExpressions;
 using System.Windows.Ink;
 using Meteonorm7.Helpers.Misc;
-using Meteonorm7.Models.Produce;
 
 namespace Meteonorm7.Models.Importers
 {

@@ -190,11 +190,11 @@ namespace Meteonorm7.Models.Importers
                             case "hor":
                                 if (field == "auto")
                                 {
-                                    lbm.Data.HorizonType = HorizonType.Moentwald;
+                                    lbm.Data.HorizonType = HorizonType.Automatic;
                                 }
                                 else
                                 {
-                                    lbm.Data.HorizonType = HorizonType.User;
+                                    lbm.Data.HorizonType = HorizonType.Custom;
                                     lbm.Data.FinalHorizonClean = HorizonImporter.LoadFromDisk(field);
                                 }
                                 break;
@@ -373,11 +373,11 @@ namespace Meteonorm7.Models.Importers
                     var horElement = element.Element("hor");
                     if (horElement == null)
                     {
-                        model.Data.HorizonType = HorizonType.Moentwald;
+                        model.Data.HorizonType = HorizonType.Automatic;
                     }
                     else
                     {
-                        model.Data.HorizonType = HorizonType.User;
+                        model.Data.HorizonType = HorizonType.Custom;
                         model.Data.FinalHorizonClean = HorizonImporter.LoadFromDisk(horElement.ToString());
                     }
 

@@ -9,7 +9,7 @@ using System.Xml.Linq;
 using Meteonorm7.Helpers.Coordinates;
 using Meteonorm7.Helpers.Misc;
 using mn7_dataconnection;
-using Directories = Meteonorm7.Helpers.Misc.Directories;
+using Directories = Meteonorm7.Models.Directories;
 
 namespace Meteonorm7.Models.Importers
 {

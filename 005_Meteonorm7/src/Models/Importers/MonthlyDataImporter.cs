@@ -260,7 +260,7 @@ namespace Meteonorm7.Models.Importers
 
         public static bool LocationIsUsedForInterpolation(Location location)
         {
-            if (location.type != LocationTypes.user)
+            if (location.type != LocationTypes.Userdefined)
             {
                 return false;
             }
@@ -315,7 +315,7 @@ namespace Meteonorm7.Models.Importers
 
         public static void SaveDataForInterpolation(Location location, bool saveData)
         {
-            if (location.type != LocationTypes.user)
+            if (location.type != LocationTypes.Userdefined)
             {
                 return;
             }

@@ -1,0 +1,10 @@
+namespace Meteonorm7.Models
+{
+    public enum CalculationTaskState
+    {
+        New,
+        Calculating,
+        Done,
+        Canceled
+    }
+}
