@@ -311,7 +311,7 @@ namespace C1.C1Preview
                 double y = top;
                 foreach (var item in Body.Children.Where(c => c != null))
                 {
-                    var element = item.Build(width, null);
+                    var element = TopLevel(item, width);
                     element.Measure(new Size(width, double.PositiveInfinity));
                     double height = element.DesiredSize.Height;
                     if (y + height > bottom && pages.Last().Count > 0)
@@ -350,10 +350,24 @@ namespace C1.C1Preview
             }
         }
 
+        /// <summary>
+        /// A body object as element; texts and tables span the width of the page (a page does not
+        /// constrain the width of its children itself).
+        /// </summary>
+        static FrameworkElement TopLevel(RenderObject item, double width)
+        {
+            var element = item.Build(width, null);
+            if (double.IsNaN(element.Width) && (item is RenderText || item is RenderTable))
+            {
+                element.Width = Math.Max(0, width - element.Margin.Left - element.Margin.Right);
+            }
+            return element;
+        }
+
         void AddFooter(FixedPage page, int number, int count, double left, double width, double bottom)
         {
             if (PageLayout.PageFooter == null) return;
-            var footer = PageLayout.PageFooter.Build(width, null);
+            var footer = TopLevel(PageLayout.PageFooter, width);
             foreach (var block in Descendants(footer).OfType<TextBlock>())
             {
                 block.Text = block.Text.Replace("[PageNo]", number.ToString(CultureInfo.InvariantCulture))

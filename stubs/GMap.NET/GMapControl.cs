@@ -243,6 +243,8 @@ namespace GMap.NET.WindowsPresentation
         protected override void OnRender(DrawingContext dc)
         {
             base.OnRender(dc);
+            // the whole area takes the mouse, also where no tile has arrived yet
+            dc.DrawRectangle(Background ?? Brushes.Transparent, null, new Rect(RenderSize));
             int zoom = (int)_zoom;
             if (_mapProvider != null && ActualWidth > 0 && ActualHeight > 0)
             {
@@ -329,7 +331,8 @@ namespace GMap.NET.WindowsPresentation
         protected override void OnMouseDown(MouseButtonEventArgs e)
         {
             base.OnMouseDown(e);
-            if (CanDragMap && e.ChangedButton == DragButton)
+            // a press on a marker's shape is the marker's, not a drag of the map
+            if (CanDragMap && e.ChangedButton == DragButton && (e.OriginalSource == this || e.OriginalSource == _layer))
             {
                 _dragStart = e.GetPosition(this);
                 CaptureMouse();
