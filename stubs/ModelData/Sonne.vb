@@ -43,11 +43,11 @@ Public Module Sonne
         Dim dec = declination(dofy)
         Dim sinh = System.Math.Sin(phi) * System.Math.Sin(dec) + System.Math.Cos(phi) * System.Math.Cos(dec) * System.Math.Cos(w)
         elevation = System.Math.Asin(System.Math.Max(-1.0, System.Math.Min(1.0, sinh)))
-        ' azimuth from north, clockwise (east = pi/2)
-        Dim y = -System.Math.Cos(dec) * System.Math.Sin(w)
-        Dim x = System.Math.Sin(dec) * System.Math.Cos(phi) - System.Math.Cos(dec) * System.Math.Sin(phi) * System.Math.Cos(w)
+        ' azimuth from south, clockwise seen from above (east = -pi/2, west = pi/2, north = -pi),
+        ' as part 004's horizon line and part 005's sun views use it
+        Dim y = System.Math.Cos(dec) * System.Math.Sin(w)
+        Dim x = System.Math.Cos(dec) * System.Math.Sin(phi) * System.Math.Cos(w) - System.Math.Sin(dec) * System.Math.Cos(phi)
         azimuth = System.Math.Atan2(y, x)
-        If azimuth < 0 Then azimuth += 2 * System.Math.PI
     End Sub
 
     ''' <summary>Solar elevation (rad).</summary>
@@ -65,7 +65,7 @@ Public Module Sonne
         Return get_hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, hour, flag)
     End Function
 
-    ''' <summary>Solar azimuth (rad, from north, clockwise).</summary>
+    ''' <summary>Solar azimuth (rad, -pi..pi, 0 = south, east negative).</summary>
     Public Function azs_spez(latitude As Single, longitude As Single, altitude As Single, IZZone As Single, IZRM As Single, yearx As Short, dofy As Short, hour As Single, flag As Boolean) As Single
         Dim e, a As Double
         Position(latitude, longitude, IZZone, IZRM, dofy, hour, flag, e, a)
@@ -90,22 +90,22 @@ Public Module Sonne
 
     ''' <summary>
     ''' Direction of the sun's ray mirrored on a plane of azimuth planeAz and inclination
-    ''' planeIncl (rad): fd(0) azimuth, fd(1) elevation of the reflected ray, fd(2) the cosine of
-    ''' the angle of incidence (greater than 0 when the sun shines on the plane's front).
+    ''' planeIncl (rad; azimuths from south, east negative): fd(0) azimuth (-180..180) and fd(1)
+    ''' elevation of the reflected ray in degrees, as part 004's GetReflection hands them to the
+    ''' horizon chart unconverted, fd(2) the cosine of the angle of incidence (greater than 0 when
+    ''' the sun shines on the plane's front).
     ''' </summary>
     Public Function reflex(sunAz As Double, sunEl As Double, planeAz As Double, planeIncl As Double) As mnd_class1.pa2
         Dim r As New mnd_class1.pa2
         r.Initialize()
-        ' unit vectors in east, north, up
+        ' unit vectors along (azimuth 90 = west, azimuth 0 = south, up)
         Dim s() As Double = {System.Math.Cos(sunEl) * System.Math.Sin(sunAz), System.Math.Cos(sunEl) * System.Math.Cos(sunAz), System.Math.Sin(sunEl)}
         Dim n() As Double = {System.Math.Sin(planeIncl) * System.Math.Sin(planeAz), System.Math.Sin(planeIncl) * System.Math.Cos(planeAz), System.Math.Cos(planeIncl)}
         Dim c = s(0) * n(0) + s(1) * n(1) + s(2) * n(2)
         ' the ray travels along -s; its reflection is -s + 2 c n
         Dim rx = -s(0) + 2 * c * n(0), ry = -s(1) + 2 * c * n(1), rz = -s(2) + 2 * c * n(2)
-        Dim az = System.Math.Atan2(rx, ry)
-        If az < 0 Then az += 2 * System.Math.PI
-        r.fd(0) = CSng(az)
-        r.fd(1) = CSng(System.Math.Asin(System.Math.Max(-1.0, System.Math.Min(1.0, rz))))
+        r.fd(0) = CSng(System.Math.Atan2(rx, ry) * 180 / System.Math.PI)
+        r.fd(1) = CSng(System.Math.Asin(System.Math.Max(-1.0, System.Math.Min(1.0, rz))) * 180 / System.Math.PI)
         r.fd(2) = CSng(c)
         Return r
     End Function
