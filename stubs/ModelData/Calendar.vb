@@ -3,8 +3,8 @@ Public Module mndatum
 
     ''' <summary>
     ''' Fills the calendar of yearx: tnr(m, leap) is the day-of-year index of the first day of
-    ''' month m (1..13, 13 = end of year) for a common (0) or leap (1) year, sy(m) selects the
-    ''' column of the current year and DayNumber12(m) is the day of year of the month's 15th.
+    ''' month m (1..13, 13 = end of year) for a common (0) or leap (1) year and sy(m) selects the
+    ''' column of the current year.
     ''' </summary>
     Public Sub DayNrofMonth()
         Dim days() As Short = {31, 28, 31, 30, 31, 30, 31, 31, 30, 31, 30, 31}
@@ -19,10 +19,6 @@ Public Module mndatum
         For m As Short = 1 To 13
             globaldefinitions.sy(m) = leap
         Next
-        For m As Short = 0 To 11
-            globaldefinitions.DayNumber12(m) = globaldefinitions.tnr(m + 1, leap) + 14
-        Next
-        globaldefinitions.DayNumber12(12) = 182
     End Sub
 
 End Module
