@@ -400,7 +400,6 @@ Public Module globaldefinitions
     Public MonDkHel(12) As Single ' monthly Dk helio
     Public MonBeam(12) As Single ' monthly beam
     Public moneh(12) As Single ' monthly emissivity horizontal
-    Public DayNumber12(12) As Short ' day number of mid-month (per month)
     Public enthmon(12) As Single ' monthly enthalpy
     Public aotdbi(12) As Single ' monthly aerosol optical depth
     Public phpp_array(10, 15, 1) As Single ' PHPP result table (row 0..10, month/col 0..15, run 0..1)
@@ -477,6 +476,15 @@ Public Module globaldefinitions
         End Get
         Set(value As Short())
             rri = value
+        End Set
+    End Property
+    ' heating degree days 20/12, printed by the writers beside DJ10 and DJ14
+    Public Property DayNumber12 As Integer()
+        Get
+            Return DJ12
+        End Get
+        Set(value As Integer())
+            DJ12 = value
         End Set
     End Property
     Public Property MonthlyGkValues As Single(,)
