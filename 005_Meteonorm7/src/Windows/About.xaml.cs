@@ -1,4 +1,5 @@
 using Meteonorm7.Models;
+using meteonorm7DllAccess;
 
 namespace Meteonorm7.Windows
 {
@@ -11,7 +12,8 @@ namespace Meteonorm7.Windows
         {
             InitializeComponent();
             VersionText.Text = UpdateManager.GetApplicationVersion().ToString();
-            DataDirectoryText.Text = Directories.DataDirectory;
+            LibraryVersionText.Text = Utilities.GetMeteonormVersion();
+            LibraryBuildDateText.Text = Utilities.GetMetenormBuildDate();
         }
     }
 }
