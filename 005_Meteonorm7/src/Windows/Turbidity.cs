@@ -42,6 +42,11 @@ namespace Meteonorm7.Windows
                 t.VerticalAlignment = VerticalAlignment.Center;
             }
 
+            foreach (var choice in new[] { InterpolatedChoice, AeronetChoice, CustomChoice })
+            {
+                choice.IsChecked = (TurbidityType)choice.Tag == l.Data.TurbidityType;
+            }
+
             SelectionChanged(null, null);
         }
 
@@ -103,6 +108,12 @@ namespace Meteonorm7.Windows
             if (l == null)
             {
                 return;
+            }
+
+            var choice = sender as RadioButton;
+            if (choice != null)
+            {
+                l.Data.TurbidityType = (TurbidityType)choice.Tag;
             }
 
             InterpolatedText.Foreground = l.Data.TurbidityType == TurbidityType.Interpolated ? orange : black;
