@@ -34,6 +34,7 @@ namespace Meteonorm7.Models
 
 		private readonly Queue<CalculationTask> _queue = new Queue<CalculationTask>();
 		private readonly System.ComponentModel.BackgroundWorker _worker = new System.ComponentModel.BackgroundWorker();
+		private System.ComponentModel.DoWorkEventHandler _doWork;
 
 		/// <summary>
 		/// callback function, when calculation in background
@@ -144,7 +145,9 @@ namespace Meteonorm7.Models
 
 			var multipleLocationsInQueue = app.State.SelectedLocations.Count > 1;
 
-			_worker.DoWork += (s, args) =>
+			// One task at a time: the handler of the previous task is replaced, not added to
+			_worker.DoWork -= _doWork;
+			_doWork = (s, args) =>
 				{
 					// do work on the task if its new
 					if (currentTask.State == CalculationTaskState.New)
@@ -170,6 +173,7 @@ namespace Meteonorm7.Models
 					//Hack to transfer result
 					args.Result = currentTask;
 				};
+			_worker.DoWork += _doWork;
 
 			if (!_worker.IsBusy)
 			{

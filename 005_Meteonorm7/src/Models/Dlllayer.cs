@@ -197,7 +197,7 @@ namespace Meteonorm7.Models
             result = meteonorm7DllAccess.DLLAccess.Calculate(c);
             myLocation.CalculationResult = result;
 
-            myLocation.SunriseSunsets = SunriseSunset.CreateYearFromLegacy(result.SAUDaily, c.HourlyImportYear, c.Timezone);
+            myLocation.SunriseSunsets = SunriseSunset.CreateYearFromLegacy(result.SAUDaily, (int)result.Year, c.Timezone);
         }
 
 
