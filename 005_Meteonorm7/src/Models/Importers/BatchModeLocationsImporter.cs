@@ -378,7 +378,7 @@ namespace Meteonorm7.Models.Importers
                     else
                     {
                         model.Data.HorizonType = HorizonType.Custom;
-                        model.Data.FinalHorizonClean = HorizonImporter.LoadFromDisk(horElement.ToString());
+                        model.Data.FinalHorizonClean = HorizonImporter.LoadFromDisk(horElement.Value);
                     }
 
                     model.HasUrbanHeat = UrbanHeatCityLimits.Contains(model.Coordinates);
@@ -434,6 +434,11 @@ namespace Meteonorm7.Models.Importers
             if (datamonths == null)
             {
                 var app = (App) Application.Current;
+                if (app.LicenseManager.CurrentLicense == null)
+                {
+                    Logger.Information($"No license: monthly data for '{startDate}' cannot be requested.");
+                    return null;
+                }
                 var url = WebserviceLayer.FetchTimeSeriesDataURL(location, year, month, @"monthly", app.LicenseManager.CurrentLicense.Serial);
 
                 using (var wclient = new WebClient())
