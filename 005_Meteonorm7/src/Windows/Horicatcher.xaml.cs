@@ -245,11 +245,15 @@ namespace Meteonorm7.Windows
 
         private void ImageBrightness_ValueChanged(object sender, RoutedPropertyChangedEventArgs<double> e)
         {
+            // The slider runs from -1 to 1; the editor takes brightness as -255 to 255
+            HorizonEditor.ImageBrightness = (int)(e.NewValue * 255);
             HorizonEditor.ChangeImageBrightnessAndContrast();
         }
 
         private void ImageContrast_ValueChanged(object sender, RoutedPropertyChangedEventArgs<double> e)
         {
+            // The slider runs from -1 to 1; the editor takes contrast as -100 to 100 percent
+            HorizonEditor.ImageContrast = (int)(e.NewValue * 100);
             HorizonEditor.ChangeImageBrightnessAndContrast();
         }
     }
