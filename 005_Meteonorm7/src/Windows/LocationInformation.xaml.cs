@@ -34,6 +34,8 @@ namespace Meteonorm7.Windows
 
             _originalLocation = sendingLocation;
             InitializeBackgroundWorker();
+            LocationTypeComboBox.ItemsSource = Enum.GetValues(typeof(LocationTypes));
+            LocationSituationComboBox.ItemsSource = Enum.GetValues(typeof(LocationSituations));
 
             if (sendingLocation is LocationUserDefined)
             {
