@@ -82,6 +82,12 @@ namespace Meteonorm7
             UserDefinedLocations.ItemsSource = _myApp.State.CustomLocations;
             UserDefinedLocations.Items.SortDescriptions.Add(new SortDescription("name", ListSortDirection.Ascending));
 
+            futureTimePeriod.ItemsSource = Enum.GetValues(typeof(FuturePeriods));
+            randomSeedBox.ItemsSource = Enum.GetValues(typeof(RandomSeeds));
+            temperatureExtremeSummerBox.ItemsSource = Enum.GetValues(typeof(TemperatureExtremesSummer));
+            temperatureExtremeWinterBox.ItemsSource = Enum.GetValues(typeof(TemperatureExtremesWinter));
+            radiationExtremeSummerBox.ItemsSource = Enum.GetValues(typeof(RadiationExtremesSummer));
+            radiationExtremeWinterBox.ItemsSource = Enum.GetValues(typeof(RadiationExtremesWinter));
             DataExpander.DataContext = _myApp.State.DataSettings;
             HorizonCorrectionOptions.DataContext = _myApp.State.DataSettings;
 
@@ -100,6 +106,8 @@ namespace Meteonorm7
             }
 
             new TextSearchFilter(CollectionViewSource.GetDefaultView(LocationsListBox.ItemsSource), SearchBox);
+            var textSearch = CollectionViewSource.GetDefaultView(LocationsListBox.ItemsSource).Filter;
+            CollectionViewSource.GetDefaultView(LocationsListBox.ItemsSource).Filter = l => textSearch(l) && _myApp.State.LocationFilter.Shows((Location)l);
             new TextSearchFilter(CollectionViewSource.GetDefaultView(UserDefinedLocations.ItemsSource), SearchUserDefinedBox);
 
             RegistrationMenuItem.IsEnabled = !(RevokeRegistrationMenuItem.IsEnabled = _myApp.LicenseManager.LicenseIsValid());
@@ -246,10 +254,12 @@ namespace Meteonorm7
                 ModificationLocationSpecifics.Visibility = Visibility.Visible;
                 ModificationLocationSpecificText.Visibility = Visibility.Collapsed;
                 Location loc = _myApp.State.SelectedLocations[0];
+                ModificationLocationSpecifics.DataContext = loc.Data;
                 HorizonCorrectionOptions.IsEnabled = loc.HasHighHorizon;
             }
             ShowCurrentResults();
             UpdateQuickinfo();
+            CheckUrbanHeatSelection();
             _loc = OutputLocationsBox.SelectedItem as Location;
             _hori = null;
         }
@@ -694,9 +704,14 @@ namespace Meteonorm7
         private void ResetDataSettingsClick(object sender, RoutedEventArgs e)
         {
             int outputFormatID = _myApp.State.DataSettings.GetOutputFormatID();
+            var customOutputformat = _myApp.State.DataSettings.customOutputformat;
             _myApp.State.DataSettings = new DataSettings();
             _myApp.State.DataSettings.SetOutputFormatByID(outputFormatID);
+            _myApp.State.DataSettings.customOutputformat = customOutputformat;
             DataExpander.DataContext = _myApp.State.DataSettings;
+            HorizonCorrectionOptions.DataContext = _myApp.State.DataSettings;
+            _myApp.State.DataSettings.PropertyChanged += (s, args) => UpdateQuickinfo();
+            UpdateQuickinfo();
         }
 
         private void CreateUserLocationButtonClick(object sender, RoutedEventArgs e)
@@ -898,11 +913,11 @@ namespace Meteonorm7
             foreach (Location loc in _myApp.State.SelectedLocations)
             {
                 Location myLocation = loc;
-                string myFilename = sdd.Filename.Replace("LOCATIONNAME", loc.SaneName);
-                myFilename = myFilename.Replace("AZIMUTH", loc.CalculationResult.CalculationSettings.Azimuth.ToString());
-                myFilename = myFilename.Replace("INCLINATION", loc.CalculationResult.CalculationSettings.Inclination.ToString());
                 if (myLocation.Data.IsCalculated)
                 {
+                    string myFilename = sdd.Filename.Replace("LOCATIONNAME", loc.SaneName);
+                    myFilename = myFilename.Replace("AZIMUTH", loc.CalculationResult.CalculationSettings.Azimuth.ToString());
+                    myFilename = myFilename.Replace("INCLINATION", loc.CalculationResult.CalculationSettings.Inclination.ToString());
                     switch (_myApp.State.DataSettings.radiationModel)
                     {
                         case RadiationModels.Standard:
@@ -938,7 +953,7 @@ namespace Meteonorm7
             pv.Show();
             DLLResult result = l.CalculationResult;
             Horicatcher h = null;
-            if (l.Data.HorizonType == HorizonType.Custom)
+            if (l.Data.HorizonType != HorizonType.None)
             {
                 if (_hori != null && _loc == l)
                 {
@@ -946,7 +961,7 @@ namespace Meteonorm7
                 }
                 else
                 {
-                    h = GetHoricatcher(true);
+                    h = GetHoricatcher(true, l);
                     _hori = h;
                 }
             }
@@ -966,9 +981,9 @@ namespace Meteonorm7
 
         }
 
-        public Horicatcher GetHoricatcher(bool isCustomHorizon)
+        public Horicatcher GetHoricatcher(bool isCustomHorizon, Location location)
         {
-            Horicatcher hori = new Horicatcher(GetCurrentSingleLocationFromModificationsLocationsListBox())
+            Horicatcher hori = new Horicatcher(location)
             {
                 Owner = this,
                 Visibility = Visibility.Hidden
@@ -1257,10 +1272,6 @@ namespace Meteonorm7
             }
         }
 
-        private void DataSourceImportUnchecked(object sender, MouseButtonEventArgs e)
-        {
-        }
-
         private void FuturePeriodSelected(object sender, RoutedEventArgs e)
         {
             _myApp.State.DataSettings.radiationTimeperiod = GlobalRadiationTimeperiods.Future;
@@ -1307,6 +1318,7 @@ namespace Meteonorm7
 
             if (be != null)
                 be.UpdateTarget();
+            CollectionViewSource.GetDefaultView(LocationsListBox.ItemsSource).Refresh();
         }
 
         private void ImportUserDefinedLocationsClick(object sender, RoutedEventArgs e)

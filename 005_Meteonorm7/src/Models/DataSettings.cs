@@ -175,7 +175,7 @@ namespace Meteonorm7.Models
                     return;
                 }
                 _globalRadiationTimeperiod = value;
-                OnPropertyChanged("globalRadiationTimeperiod");
+                OnPropertyChanged("radiationTimeperiod");
             }
         }
 

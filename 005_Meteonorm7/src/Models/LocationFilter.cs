@@ -1,6 +1,7 @@
 using System.ComponentModel;
 using System.Linq.Expressions;
 using System.Runtime.CompilerServices;
+using meteonorm7DllAccess;
 
 namespace Meteonorm7.Models
 {
@@ -129,6 +130,27 @@ namespace Meteonorm7.Models
                     !ShowUSA ||
                     !ShowWeatherstations ||
                     !ShowWeatherstationsWithoutGlobalRadiation;
+            }
+        }
+
+        /// <summary>
+        /// Whether the location list shows the location, by its type. Locations carry no region,
+        /// so the region switches do not filter the list.
+        /// </summary>
+        public bool Shows(Location location)
+        {
+            switch (location.type)
+            {
+                case LocationTypes.Weatherstation:
+                    return ShowWeatherstations;
+                case LocationTypes.WeatherstationWithoutGlobalRadiation:
+                    return ShowWeatherstationsWithoutGlobalRadiation;
+                case LocationTypes.City:
+                    return ShowInterpolatedCities;
+                case LocationTypes.DRY:
+                    return ShowDRY;
+                default:
+                    return true;
             }
         }
 
