@@ -872,7 +872,12 @@ namespace Meteonorm7
 
         private void MonthlyValuesImportClick(object sender, RoutedEventArgs e)
         {
-            MonthlyValues mv = new MonthlyValues(GetCurrentSingleLocationFromModificationsLocationsListBox())
+            Location loc = GetCurrentSingleLocationFromModificationsLocationsListBox();
+            if (loc == null)
+            {
+                return;
+            }
+            MonthlyValues mv = new MonthlyValues(loc)
             {
                 Owner = this
             };
