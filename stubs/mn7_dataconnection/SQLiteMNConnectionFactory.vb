@@ -7,17 +7,15 @@ Public Class SQLiteMNConnectionFactory
     ''' <summary>File name of the main station and climate database in the data directory.</summary>
     Public Const MainDatabaseFileName As String = "climate.sqlite"
 
-    ''' <summary>Opens the main database of the data directory datadir.</summary>
+    ''' <summary>Connection to the main database of the data directory datadir.</summary>
     Public Shared Function Meteonorm7Connection(datadir As String) As SQLiteConnection
         Return GenericConnection(datadir, MainDatabaseFileName)
     End Function
 
-    ''' <summary>Opens the database file fileName in directory.</summary>
+    ''' <summary>Connection (not yet open: every caller opens it) to the database file fileName in directory.</summary>
     Public Shared Function GenericConnection(directory As String, fileName As String) As SQLiteConnection
         Dim path = System.IO.Path.Combine(directory.TrimEnd("\"c, "/"c), fileName)
-        Dim connection As New SQLiteConnection("Data Source=" & path & ";FailIfMissing=True")
-        connection.Open()
-        Return connection
+        Return New SQLiteConnection("Data Source=" & path & ";FailIfMissing=True")
     End Function
 
 End Class
