@@ -28,7 +28,7 @@ Public Module globaldefinitions
     Public MeasurementPeriodGlobalRadiation As String ' text of Gh measurement period
     Public MeasurementPeriodTemperature As String ' text of Ta measurement period
     Public yearx As Short ' year of the generated data (2005 default, 2010+10*period for future, import year)
-    Public imp2 As mnd_class1.impdata ' monthly imported data fd(0..10,0..11): Gh,Ta,FF,Td,RR,RD,Dh,Tmin,Tmax (004 copies Tmin into row 8),Thmin,Thmax
+    Public imp2 As mnd_class1.impdata ' monthly imported data fd(0..10,0..11): Gh,Ta,FF,Td,RR,RD,Dh,Tmin,Tmax,Thmin,Thmax (-999 = not given)
     Public importfilename As String ' hourly import file name, "" = none
     Public ImportDataStartMonth As Short ' first month of imported data
     Public ImportDataPeriodLocalized As String ' localized period text of imported data
@@ -111,7 +111,7 @@ Public Module globaldefinitions
     Public CMTabName As String ' path datadir & "cmtable.rdm"
     Public NotPossFlag As Short ' flag reset on errors
     Public ModuleEfficiency As Single ' PV module efficiency
-    Public End0 As Single ' constant 999 (used as -End0 = missing value)
+    Public End0 As Single = 999 ' constant 999 (used as -End0 = missing value)
 
     ' result scalars (written by library/001, read by 003/004)
     Public imp_gh As Boolean ' Gh came from imported data
@@ -274,7 +274,7 @@ Public Module globaldefinitions
     Public taday(365) As Single ' daily mean Ta
     Public tamaxday(365) As Single ' daily max Ta
     Public taminday(365) As Single ' daily min Ta
-    Public SAU(1, 365) As Single ' daily 2-D float array (004 float[,]); first bound unknown
+    Public SAU(7, 365) As Single ' sunrise and sunset (local hours) per day: up to four pairs (part 005 reads 8 fields)
     Public gcuvad(365) As Single ' daily UV
     Public duvad(365) As Single ' daily UV
     Public gcuvbd(365) As Single ' daily UV

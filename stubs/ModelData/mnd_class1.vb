@@ -131,7 +131,7 @@ Public Class mnd_class1
         End Sub
     End Structure
 
-    ''' <summary>Hourly sun elevation (row 0) and azimuth (row 1) in radians.</summary>
+    ''' <summary>Hourly sun azimuth (row 0, from north, clockwise) and elevation (row 1) in radians.</summary>
     Public Structure get_sp_data
         Public fd(,) As Double
         Public Sub Initialize()
@@ -139,7 +139,7 @@ Public Class mnd_class1
         End Sub
     End Structure
 
-    ''' <summary>Quarter-hourly sun elevation (row 0) and azimuth (row 1) in radians.</summary>
+    ''' <summary>Quarter-hourly sun azimuth (row 0) and elevation (row 1) in radians.</summary>
     Public Structure get_sp_data15
         Public fd(,) As Double
         Public Sub Initialize()
