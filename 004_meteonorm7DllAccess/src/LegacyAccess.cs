@@ -912,7 +912,7 @@ namespace meteonorm7DllAccess
                 impdata.fd[5, i] = GetFieldFromImportedDataArray(monthlyImportedData.RainDays, i);
                 impdata.fd[6, i] = GetFieldFromImportedDataArray(monthlyImportedData.DiffuseRadiationHorizontal, i);
                 impdata.fd[7, i] = GetFieldFromImportedDataArray(monthlyImportedData.TemperatureDailyMinimum, i);
-                impdata.fd[8, i] = GetFieldFromImportedDataArray(monthlyImportedData.TemperatureDailyMinimum, i);
+                impdata.fd[8, i] = GetFieldFromImportedDataArray(monthlyImportedData.TemperatureDailyMaximum, i);
                 impdata.fd[9, i] = GetFieldFromImportedDataArray(monthlyImportedData.TemperatureHourlyMinimum, i);
                 impdata.fd[10, i] = GetFieldFromImportedDataArray(monthlyImportedData.TemperatureHourlyMaximum, i);
             }
