@@ -30,7 +30,7 @@ Friend Module MinuteModel
                     Dim t = h + (mi + 0.5) / 60
                     Dim e = Sonne.get_hs(r.Latitude, r.Longitude, r.Altitude, r.TimeZone, r.TimeReference, r.Year, CShort(d), t, False)
                     sh(mi) = Sin(e)
-                    az(mi) = Sonne.azs_spez(r.Latitude, r.Longitude, r.Altitude, r.TimeZone, r.TimeReference, r.Year, CShort(d), CSng(t), False)
+                    az(mi) = Sonne.azs_spez(r.Latitude, r.Longitude, r.Altitude, r.TimeZone, r.TimeReference, r.Year, CShort(d), CSng(t), False) + PI ' from north
                     elevation((d * 24 + h) * 60 + mi) = CSng(e)
                     Dim b, df As Double
                     SyntheticYear.ClearSky(sh(mi), i0, tl, pr, b, df)

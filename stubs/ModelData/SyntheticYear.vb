@@ -303,7 +303,7 @@ Friend Module SyntheticYear
             For h = 0 To 23
                 Dim e = Sonne.get_hs(r.Latitude, r.Longitude, r.Altitude, r.TimeZone, r.TimeReference, r.Year, CShort(d), h, True)
                 sinH(d, h) = Sin(e)
-                azimuth(d, h) = Sonne.azs_spez(r.Latitude, r.Longitude, r.Altitude, r.TimeZone, r.TimeReference, r.Year, CShort(d), h, True)
+                azimuth(d, h) = Sonne.azs_spez(r.Latitude, r.Longitude, r.Altitude, r.TimeZone, r.TimeReference, r.Year, CShort(d), h, True) + PI ' from north
                 tsol(d, h) = Sonne.get_ts(r.Latitude, r.Longitude, r.Altitude, r.TimeZone, r.TimeReference, r.Year, CShort(d), h, True)
                 Dim b, df As Double
                 ClearSky(sinH(d, h), i0, tl, pr, b, df)

@@ -131,7 +131,7 @@ Public Class mnd_class1
         End Sub
     End Structure
 
-    ''' <summary>Hourly sun azimuth (row 0, from north, clockwise) and elevation (row 1) in radians.</summary>
+    ''' <summary>Hourly sun azimuth (row 0, from south, west positive) and elevation (row 1) in radians.</summary>
     Public Structure get_sp_data
         Public fd(,) As Double
         Public Sub Initialize()

@@ -3,8 +3,8 @@
 ' as the library's hourly generators do) and returns the rows its caller in part 001 reads; the
 ' minute generators add the minute model of MinuteModel.vb. An error code goes where the caller
 ' looks for it (0 = no error, 105 = unreadable hourly import file, 110 = no database).
-' get_solar_position(_15min) give the sun's azimuth (row 0, from north, clockwise) and elevation
-' (row 1) in radians, as part 004 reads them into DoublePoint X (azimuth) and Y (elevation).
+' get_solar_position(_15min) give the sun's azimuth (row 0, from south, west positive, as
+' Sonne.azs_spez gives it) and elevation (row 1) in radians, as part 004 reads them into DoublePoint X (azimuth) and Y (elevation).
 Imports System.Math
 
 Public Module mnd_module2
