@@ -54,6 +54,12 @@ CREATE TABLE mn50_cities (
 );
 INSERT INTO mn50_cities VALUES (1, 'Luzern', 47.050, 8.310, 436, -1, 4);
 INSERT INTO mn50_cities VALUES (2, 'Melbourne', -37.814, 144.963, 31, -10, 4);
+-- the five cities that are favorites at the first start and whose output demo mode saves
+INSERT INTO mn50_cities VALUES (400, 'Berlin', 52.520, 13.405, 34, -1, 4);
+INSERT INTO mn50_cities VALUES (1288, 'London', 51.507, -0.128, 11, 0, 4);
+INSERT INTO mn50_cities VALUES (1524, 'Madrid', 40.417, -3.704, 657, -1, 4);
+INSERT INTO mn50_cities VALUES (2182, 'New York', 40.713, -74.006, 10, 5, 4);
+INSERT INTO mn50_cities VALUES (2460, 'Tokyo', 35.690, 139.692, 40, -9, 4);
 
 CREATE TABLE KS_TREG7 (
     SIndexdb INTEGER PRIMARY KEY,
