@@ -86,7 +86,7 @@ Partial Module OutPut3
             PrintLine(fnr, ("Ta:"), TAB(10), tx, TAB(40), "Td:", TAB(48), tdx)
             PrintLine(fnr, ("Tf:"), TAB(10), tfx, TAB(40), "mx:", TAB(48), mxx)
             PrintLine(fnr, ("RH:"), TAB(10), rhx, TAB(40), "RR:", TAB(48), rrx)
-            PrintLine(fnr, ("FF:"), TAB(10), windx, TAB(40), "DD:", TAB(48), windx)
+            PrintLine(fnr, ("FF:"), TAB(10), windx, TAB(40), "DD:", TAB(48), translateX("chk_WindR"))
             PrintLine(fnr, ("PP:"), TAB(10), ppx, TAB(40), "N:", TAB(48), nx)
             PrintLine(fnr, ("G_Gh:"), TAB(10), gx)
             PrintLine(fnr, ("G_Dh:"), TAB(10), dx)

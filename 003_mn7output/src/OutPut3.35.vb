@@ -150,6 +150,7 @@ Partial Module OutPut3
 
             Legende_Temp = translateX("chk_Lufttemp")
             WLD = translateX("chk_GHlum")
+            B = translateX("chk_DHlum")
 
 
             If shf = True Then

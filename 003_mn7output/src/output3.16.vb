@@ -361,9 +361,8 @@ Partial Module OutPut3
             PrintLine(hfile2, TAB(0), "Dh:", TAB(12), Bezndh)
             PrintLine(hfile2, TAB(0), "G_Lin:", TAB(12), Bez_envdE)
             PrintLine(hfile2, TAB(0), "G_Lv:", TAB(12), Bez_envdS)
-            ' eh and ev share one legend line. ev's key and text are joined by tab characters
-            ' after column 12.
-            PrintLine(hfile2, TAB(0), "eh:", TAB(12), delimiter + "ev:" + delimiter + Bez_ev)
+            ' eh and ev share one legend line, ev's pair from column 40 as in the lines below.
+            PrintLine(hfile2, TAB(0), "eh:", TAB(12), Bez_eh, TAB(40), "ev:", TAB(48), Bez_ev)
             PrintLine(hfile2, TAB(0), "Bn:", TAB(12), Bez_Bn)
             PrintLine(hfile2, TAB(0), "Ta:", TAB(12), Bez_ta)
             ' The last three legend lines hold two entries each. The second entry starts at column
