@@ -373,6 +373,7 @@ Partial Public Module Chain_algorithms
                             tti(mth) += ta(dofy, hi)
                             tdi(mth) += td(dofy, hi)
                             rhi(mth) += rh(dofy, hi)
+                            ppi(mth) += prs(dofy, hi)
                             ghi(mth) += Gh(dofy, hi)
                             bgi(mth) += bew(dofy, hi)
                             irumon(mth) += iru(dofy, hi)
@@ -400,6 +401,7 @@ Partial Public Module Chain_algorithms
                     tti(mth) /= dpm * 24
                     tdi(mth) /= dpm * 24
                     rhi(mth) /= dpm * 24
+                    ppi(mth) /= dpm * 24
                     ghi(mth) /= dpm * 24
                     bgi(mth) /= dpm * 24
                     irumon(mth) = irumon(mth) / (dpm * 24)

@@ -957,9 +957,19 @@ Friend Module SyntheticYear
             globaldefinitions.rrday(d) = CSng(rain)
             globaldefinitions.Guvid(d) = uvi
         Next
-        ' mean daily erythemal dose (J/m2)
-        For m = 0 To 12
-            globaldefinitions.Guvemm(m) = globaldefinitions.guvem(m) * 86400
+        ' mean daily maximum of the erythemal irradiance (W/m2); the writers print 40 times it as UV index
+        globaldefinitions.Guvemm(12) = 0
+        For m = 0 To 11
+            Dim peak = 0.0
+            For d = MonthStart(m) To MonthEnd(m)
+                Dim dayPeak = 0.0F
+                For h = 0 To 23
+                    dayPeak = Math.Max(dayPeak, globaldefinitions.guve(d, h))
+                Next
+                peak += dayPeak / (MonthEnd(m) - MonthStart(m) + 1)
+            Next
+            globaldefinitions.Guvemm(m) = CSng(peak)
+            globaldefinitions.Guvemm(12) += CSng(peak / 12)
         Next
         ' design temperatures: lowest two-day mean (DIN) and lowest daily mean (SIA)
         Dim din = Double.MaxValue, sia = Double.MaxValue

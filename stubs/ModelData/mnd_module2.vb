@@ -133,6 +133,10 @@ Public Module mnd_module2
         Dim result As New mnd_class1.f8762_17s
         result.Initialize()
         If SyntheticYear.Generate(ReferenceRun(latitude, longitude, altitude, IZZone, lokal, datadir, Period_Adaption, Period_AdaptionR, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, SeedOf(RandomSeed, latitude, longitude))) = 0 Then ReferenceRows(result.fd, 0)
+        ' the caller adds the year (index 12) of these monthly means up itself from zero
+        For Each values In {globaldefinitions.ffi, globaldefinitions.tti, globaldefinitions.tdi, globaldefinitions.rhi, globaldefinitions.ppi, globaldefinitions.ghi, globaldefinitions.bgi, globaldefinitions.irumon, globaldefinitions.irdmon}
+            values(12) = 0
+        Next
         Return result
     End Function
 
