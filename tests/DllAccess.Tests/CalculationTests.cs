@@ -27,7 +27,7 @@ namespace DllAccess.Tests
                 Altitude = altitude,
                 Timezone = timezone,
                 RandomSeed = RandomSeeds.One,
-                DataDirectory = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"),
+                DataDirectory = Path.Combine(Path.GetDirectoryName(typeof(Site).Assembly.Location), "data"),
                 UserDirectory = Dir,
                 OutputDirectory = Dir,
                 TemporaryDirectory = Dir
