@@ -42,6 +42,7 @@ Friend NotInheritable Class Site
         globaldefinitions.outputdir = Dir & "\"
         globaldefinitions.tempdir = Dir & "\"
         globaldefinitions.gen_variante = 1
+        globaldefinitions.Tilt_model = 0
         globaldefinitions.RandomSeed = 1
         globaldefinitions.scenX = 0
         globaldefinitions.Ta_extr = 0 : globaldefinitions.Ta_year = 1 : globaldefinitions.Ta_WiMo = 1 : globaldefinitions.Ta_SoMo = 1
