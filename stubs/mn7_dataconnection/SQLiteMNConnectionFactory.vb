@@ -5,7 +5,7 @@ Imports System.Data.SQLite
 Public Class SQLiteMNConnectionFactory
 
     ''' <summary>File name of the main station and climate database in the data directory.</summary>
-    Public Const MainDatabaseFileName As String = "climate.sqlite"
+    Private Const MainDatabaseFileName As String = "climate.sqlite"
 
     ''' <summary>Connection to the main database of the data directory datadir.</summary>
     Public Shared Function Meteonorm7Connection(datadir As String) As SQLiteConnection
