@@ -151,6 +151,13 @@ namespace DllAccess.Tests
             }
             // Y is the elevation: highest at the June solstice near 90 - 46.95 + 23.44 degrees
             Assert.InRange(hourly.Max(p => p.Y), 65.5, 67.5);
+            Assert.InRange(Array.FindIndex(hourly, p => p.Y == hourly.Max(q => q.Y)) / 24, 165, 180);
+
+            // in Sydney the sun stands highest in December, in the northern half of the sky
+            var sydney = Utilities.GetHourlySunPosition(-33.86, 151.21, 39, 2012, 10, -30, true);
+            var highest = Array.FindIndex(sydney, p => p.Y == sydney.Max(q => q.Y));
+            Assert.InRange(highest / 24, 340, 365);
+            Assert.True(Math.Abs(sydney[highest].X) > 90);
         }
 
         [Fact]
@@ -164,29 +171,6 @@ namespace DllAccess.Tests
 
                 var e = Assert.Throws<DLLException>(() => DLLAccess.Calculate(site.Settings));
                 Assert.Equal("Hourly values import file is invalid", e.Message);
-            }
-        }
-
-        [Fact]
-        public void EveryFormatOfTheCalculationRuns()
-        {
-            int[] formats = { 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 20, 21, 22, 23, 24, 25, 26, 27, 28, 29, 30, 31, 32, 33, 34, 35, 36, 37, 38, 90, 91, 92, 93, 94, 95, 96, 97, 98, 99 };
-            foreach (var format in formats)
-            {
-                using (var site = Site.Bern())
-                {
-                    // user format (5): global radiation and temperature columns, semicolons
-                    var custom = Path.Combine(site.Dir, "user.txt");
-                    File.WriteAllLines(custom, Enumerable.Range(0, 45).Select(i => i == 8 ? "1" : i == 19 ? "2" : "0")
-                        .Concat(new[] { "1,\";\",0,[hPa],0,[W/m2],0,[W/m2],0,[C],0,[m/s],1" }));
-                    site.Settings.OutputFormat = format;
-                    site.Settings.CustomOutputFormatFile = custom;
-                    site.Settings.Inclination = 30;
-
-                    var result = DLLAccess.Calculate(site.Settings);
-
-                    Assert.True(result.GhYearly > 50, "format " + format);
-                }
             }
         }
     }

@@ -157,7 +157,8 @@ namespace DllAccess.Tests
             // and 98 the minute resolutions (1 minute in MinuteFileHoldsTheMinuteValuesOfTheYear)
             int[] monthly = { 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 21, 22, 23, 24, 26, 27, 28, 29, 30, 31, 32, 33, 34, 35, 36, 37, 38, 39, 90, 95, 96, 97, 98, 99, 101 };
             int[] hourly = { 1, 2, 3, 4, 5, 6, 7, 8, 9, 12, 13, 15, 16, 17, 18, 19, 21, 22, 23, 26, 27, 30, 31, 32, 33, 34, 35, 37, 38, 39, 95, 99 };
-            foreach (var format in monthly.Concat(new[] { 91, 92, 93, 94 }))
+            // codes 20, 25 and 91 to 94 are calculated but have no writer
+            foreach (var format in monthly.Concat(new[] { 20, 25, 91, 92, 93, 94 }))
             {
                 using (var site = Site.Bern())
                 {
@@ -177,7 +178,7 @@ namespace DllAccess.Tests
                             Assert.Contains("<City>Bern</City>", File.ReadAllText(Path.ChangeExtension(file, ".xml")));
                             Assert.Equal(10, Directory.GetFiles(site.Dir, "*.w6").Count(f => new FileInfo(f).Length > 0));
                         }
-                        else if (format >= 91 && format <= 94)
+                        else if (format == 20 || format == 25 || format >= 91 && format <= 94)
                             Assert.False(File.Exists(file), $"format {format} writes nothing");
                         else
                             Assert.True(File.Exists(file) && new FileInfo(file).Length > 0, $"format {format}, {time}");

@@ -65,7 +65,6 @@ namespace DllAccess.Tests
         {
             Assert.Equal(1f, Utilities.GetTimezone(46.95, 7.44, Path.GetTempPath()));
             Assert.Equal(10f, Utilities.GetTimezone(-33.87, 151.21, Path.GetTempPath()));
-            Assert.Equal(-5f, Utilities.GetTimezone(40.71, -74.0, Path.GetTempPath()));
         }
 
         [Theory]

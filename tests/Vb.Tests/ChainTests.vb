@@ -1,5 +1,3 @@
-Imports mn70_mid
-
 ' The calculation keeps its state in the shared globaldefinitions, so tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -1,5 +1,3 @@
-Imports mn70_mid
-
 ''' <summary>
 ''' Rules that several output formats share, through the save routine of the chain
 ''' (Chain_algorithms.cmd_save_sub) after a calculation of the site.
