@@ -78,7 +78,7 @@ namespace Meteonorm7.Helpers.Misc
             }
         }
 
-        private static string HashToHex(byte[] bytes, bool upperCase)
+        internal static string HashToHex(byte[] bytes, bool upperCase)
         {
             StringBuilder result = new StringBuilder(bytes.Length * 2);
 

@@ -1,6 +1,5 @@
 using System.IO;
 using System.Security.Cryptography;
-using System.Text;
 
 namespace Meteonorm7.Helpers.Misc
 {
@@ -13,18 +12,8 @@ namespace Meteonorm7.Helpers.Misc
         {
             using (var sha256 = SHA256.Create())
             {
-                return ToHex(sha256.ComputeHash(data));
+                return Files.HashToHex(sha256.ComputeHash(data), false);
             }
-        }
-
-        public static string ToHex(byte[] bytes)
-        {
-            var result = new StringBuilder(bytes.Length * 2);
-            foreach (var b in bytes)
-            {
-                result.Append(b.ToString("x2"));
-            }
-            return result.ToString();
         }
     }
 

@@ -1,5 +1,4 @@
 using System;
-using System.Security.Cryptography;
 using System.Text;
 
 namespace Meteonorm7.Helpers.Misc
@@ -11,10 +10,7 @@ namespace Meteonorm7.Helpers.Misc
         /// </summary>
         public static string Hash(string text)
         {
-            using (var sha256 = SHA256.Create())
-            {
-                return Hasher.ToHex(sha256.ComputeHash(Encoding.UTF8.GetBytes(text)));
-            }
+            return Hasher.Calculate(Encoding.UTF8.GetBytes(text));
         }
 
         /// <summary>
