@@ -34,6 +34,9 @@ namespace DllAccess.Tests
             };
         }
 
+        /// <summary>Day of year of the first day of each month in a common year, and 365.</summary>
+        public static readonly int[] FirstDayOfMonth = { 0, 31, 59, 90, 120, 151, 181, 212, 243, 273, 304, 334, 365 };
+
         public static Site Bern() => new Site("Bern", 46.95f, 7.44f, 540, 1);
 
         public void Dispose() => Directory.Delete(Dir, true);
@@ -41,15 +44,13 @@ namespace DllAccess.Tests
 
     public class CalculationTests
     {
-        static readonly int[] FirstDayOfMonth = { 0, 31, 59, 90, 120, 151, 181, 212, 243, 273, 304, 334, 365 };
-
         static float MonthMean(float[,] hourly, int month)
         {
             double sum = 0;
-            for (int d = FirstDayOfMonth[month]; d < FirstDayOfMonth[month + 1]; d++)
+            for (int d = Site.FirstDayOfMonth[month]; d < Site.FirstDayOfMonth[month + 1]; d++)
                 for (int h = 0; h < 24; h++)
                     sum += hourly[d, h];
-            return (float)(sum / ((FirstDayOfMonth[month + 1] - FirstDayOfMonth[month]) * 24));
+            return (float)(sum / ((Site.FirstDayOfMonth[month + 1] - Site.FirstDayOfMonth[month]) * 24));
         }
 
         [Theory]

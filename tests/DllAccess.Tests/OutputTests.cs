@@ -9,7 +9,6 @@ namespace DllAccess.Tests
 {
     public class OutputTests
     {
-        static readonly int[] FirstDayOfMonth = { 0, 31, 59, 90, 120, 151, 181, 212, 243, 273, 304, 334, 365 };
         static readonly string[] Months = { "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec" };
 
         /// <summary>Calculates the site in the format, as part 005 does before it saves.</summary>
@@ -60,7 +59,7 @@ namespace DllAccess.Tests
                 for (int m = 0; m < 12; m++)
                 {
                     var row = Fields(lines.Single(l => l.StartsWith(Months[m] + "\t")));
-                    var hours = (FirstDayOfMonth[m + 1] - FirstDayOfMonth[m]) * 24;
+                    var hours = (Site.FirstDayOfMonth[m + 1] - Site.FirstDayOfMonth[m]) * 24;
                     Assert.Equal(result.GhMonthly[m] * hours / 1000, Number(row[1]), 0);
                     Assert.Equal(result.TaMonthly[m], Number(row[6]), 1);
                 }
