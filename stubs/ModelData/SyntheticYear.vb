@@ -5,7 +5,7 @@
 ' - sun: Sonne, taken in the middle of each hourly value (time reference IZRM); extraterrestrial
 '   G0 = I0 sin(hs).
 ' - clear sky: ESRA model (Rigollier, Bauer and Wald 2000) with the Linke turbidity tli, or where
-'   tli is 0 a climatology by latitude, altitude and season.
+'   tli is 0 the turbidity climatology of Turbidity.TLxx_scs.
 ' - cloud cover N (octas): a monthly mean by latitude band and season with day-to-day and
 '   hour-to-hour AR(1) anomalies; Gh = Gcs (1 - 0.75 (N/8)^3.4) (Kasten and Czeplak 1980).
 ' - diffuse: Erbs, Klein and Duffie (1982) from the hourly clearness index; beam normal
@@ -270,8 +270,7 @@ Friend Module SyntheticYear
 
     Private Function Turbidity(r As WeatherRun, m As Integer) As Double
         If r.Turbidity IsNot Nothing AndAlso r.Turbidity.Length > m AndAlso r.Turbidity(m) > 0 Then Return r.Turbidity(m)
-        Dim aphi = Abs(r.Latitude)
-        Return Max(2.0, 2.8 + 1.2 * Cos(aphi * Deg) - r.Altitude / 1800.0 + 0.6 * Season(r, MidMonth(m)) + 0.8 * Exp(-((aphi - 25) / 8) ^ 2))
+        Return TLxx_scs(r.DataDir, m, r.Latitude, r.Longitude, r.Altitude)
     End Function
 
     Private Function PressureRatio(r As WeatherRun) As Double
