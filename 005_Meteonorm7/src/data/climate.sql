@@ -72,7 +72,9 @@ CREATE TABLE KS_TREG7 (
 );
 INSERT INTO KS_TREG7 VALUES (1, 'Lugano', 46.004, 8.952, 273, -1, 0);
 
--- Design reference years need DRY files, which are not shipped; the table is empty.
+-- Design reference year stations: real sites, with the station abbreviation that names their
+-- DRY file (<abbreviation>ry2.rdm) and the timezone of opposite sign to the tables above. The DRY
+-- files are not shipped: the program downloads them before it calculates.
 CREATE TABLE DRY_Stations (
     SIndexdb REAL,
     Skuerzeldb TEXT,
@@ -86,6 +88,11 @@ CREATE TABLE DRY_Stations (
     wmo REAL,
     MetBasdb TEXT
 );
+INSERT INTO DRY_Stations VALUES (1, 'BAS', 1, 'Basel-Binningen', 47.541, 7.584, 316, 1, 0, 6601, '1984-2003');
+INSERT INTO DRY_Stations VALUES (2, 'BER', 1, 'Bern-Zollikofen', 46.991, 7.464, 553, 1, 0, 6631, '1984-2003');
+INSERT INTO DRY_Stations VALUES (3, 'GVE', 1, 'Geneve-Cointrin', 46.248, 6.128, 411, 1, 0, 6700, '1984-2003');
+INSERT INTO DRY_Stations VALUES (4, 'LUG', 1, 'Lugano', 46.004, 8.960, 273, 1, 0, 6770, '1984-2003');
+INSERT INTO DRY_Stations VALUES (5, 'SMA', 1, 'Zuerich-Fluntern', 47.378, 8.566, 556, 1, 4, 6660, '1984-2003');
 
 -- Tabulated values of Swiss design reference years (read by position: Kuerzel, then 6 blocks of
 -- 13 monthly/annual values); empty, since DRY sites are not shipped.
