@@ -134,10 +134,14 @@ namespace Meteonorm7.Models
         }
 
         /// <summary>
-        /// Whether the location list shows the location, by its type. Locations carry no region,
-        /// so the region switches do not filter the list.
+        /// Whether the location list shows the location, by its type and by its region.
         /// </summary>
         public bool Shows(Location location)
+        {
+            return ShowsType(location) && ShowsRegion(location.Coordinates);
+        }
+
+        private bool ShowsType(Location location)
         {
             switch (location.type)
             {
@@ -152,6 +156,30 @@ namespace Meteonorm7.Models
                 default:
                     return true;
             }
+        }
+
+        /// <summary>
+        /// The switch of the location's region, decided by plain latitude/longitude boxes (checked in
+        /// this order), so places close to a border may fall on its other side.
+        /// </summary>
+        private bool ShowsRegion(Coordinates coordinates)
+        {
+            double lat = coordinates.Latitude, lon = coordinates.Longitude;
+            if (lat >= 45.8 && lat <= 47.9 && lon >= 5.9 && lon <= 10.5)
+                return ShowSwitzerland;
+            if ((lat < -10 && lon >= 110) || (lat < 25 && lon >= 140) || (lat < 0 && lon < -140))
+                return ShowOceania;
+            if (lon < -30)
+                return lat >= 15 ? ShowUSA : ShowAmericas;
+            // Maghreb and West Africa, the Algerian and Tunisian coast, Libya and Egypt, the Red Sea
+            // coast, Sudan, then East Africa with Madagascar
+            if ((lat <= 35.95 && lon <= 11.7) || (lat <= 37.4 && lon >= -1.2 && lon <= 11.7) ||
+                (lat <= 34 && lon <= 32.5) || (lat <= 29.4 && lon <= 34.5) || (lat <= 22 && lon <= 38.6) ||
+                (lat <= 12 && lon <= 52))
+                return ShowAfrica;
+            if ((lat >= 35 && lon <= 26.5) || (lat >= 42 && lon <= 60))
+                return ShowEurope;
+            return ShowAsia;
         }
 
         public LocationFilter()
