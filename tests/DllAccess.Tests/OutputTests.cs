@@ -107,6 +107,32 @@ namespace DllAccess.Tests
             }
         }
 
+        static void ConvertForSWSimu()
+        {
+            var file = (string)AppDomain.CurrentDomain.GetData("file");
+            Meteonorm7.Models.Asc2SimuHelper.ConvertOutputForSWSimu(file, $"{file}.sw-simu.dat");
+        }
+
+        [Fact]
+        public void Format26InMinutesIsSavedAndConvertedForTheSimulation()
+        {
+            using (var site = Site.Bern())
+            {
+                var result = Calculate(site, 26);
+
+                // as Dlllayer.SaveOutput does: the file, then the converter, which the helper finds in
+                // Resources/Bin of the program's directory (a domain based on the test's output folder)
+                var file = Output(result, OutputDataTimeFormatCodes.Minutes, Path.Combine(site.Dir, "bern-min.dat"));
+                var program = AppDomain.CreateDomain("program", null, new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(typeof(Site).Assembly.Location) });
+                program.SetData("file", file);
+                program.DoCallBack(ConvertForSWSimu);
+                AppDomain.Unload(program);
+
+                Assert.Equal(9210, File.ReadLines(file).Count());
+                Assert.True(new FileInfo($"{file}.sw-simu.dat").Length > 0);
+            }
+        }
+
         [Fact]
         public void UserFormatFileHasTheChosenColumnsInTheirOrderAndUnits()
         {
