@@ -23,8 +23,7 @@ namespace Meteonorm7.Models
         [Description("MJ/m2")] MJm2 = 1,
         [Description("kJ/m2")] kJm2 = 2,
         [Description("btu/ft2")] btuft2 = 3,
-        [Description("kWh/m2")] kWhm2 = 4,
-        [Description("Wh/m2")] Whm2 = 5
+        [Description("kWh/m2")] kWhm2 = 4
     }
 
     public enum UnitTemperature
