@@ -100,7 +100,7 @@ Public Module globaldefinitions
     Public useranz As Short ' number of user-selected parameters
     Public ParamX(44) As Short ' user parameter selection, copied into f42s.fd(0..44)
     Public chkKopfzeilen As Short ' header lines flag (0/1)
-    Public MNReg As Short ' registration/licence type passed to output_m
+    Public MNReg As Short ' climate region passed to output_m (OutPut3.29.vb prints its region code)
     Public StraMonEinh As String ' radiation unit text (monthly)
     Public StrahlEinh As String ' radiation unit text (hourly)
     Public DruckEinh As String ' pressure unit text
