@@ -689,7 +689,7 @@ namespace BriteFen
                 var horizontalDelta = leftMostPoint.X + 180 + (180 - rightMostPoint.X);
                 var verticalDelta = (leftMostPoint.Y - rightMostPoint.Y);
                 var slopePerXDegrees = verticalDelta/horizontalDelta;
-                var horizontalDistanceLeftPointToMinus180 = 180 - Math.Abs(leftMostPoint.X);
+                var horizontalDistanceLeftPointToMinus180 = leftMostPoint.X + 180;
                 y180 = leftMostPoint.Y - (horizontalDistanceLeftPointToMinus180)*slopePerXDegrees;
             }
             return y180;
@@ -1132,7 +1132,9 @@ namespace BriteFen
                 bmp = AdjustContrast(bmp, ImageContrast);
 
                 // Update image
-                var bitmapSource = Imaging.CreateBitmapSourceFromHBitmap(bmp.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions());
+                var hBitmap = bmp.GetHbitmap();
+                var bitmapSource = Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions());
+                DeleteObject(hBitmap);
                 bmp.Dispose();
                 imageBrush.ImageSource = bitmapSource;
                 Canvas.Background = imageBrush;
@@ -1211,11 +1213,15 @@ namespace BriteFen
                 BitmapEncoder enc = new BmpBitmapEncoder();
                 enc.Frames.Add(BitmapFrame.Create(bitmapImage));
                 enc.Save(outStream);
-                Bitmap bitmap = new System.Drawing.Bitmap(outStream);
-
-                return bitmap;
+                using (Bitmap bitmap = new System.Drawing.Bitmap(outStream))
+                {
+                    return new Bitmap(bitmap);
+                }
             }
         }
+
+        [System.Runtime.InteropServices.DllImport("gdi32.dll")]
+        private static extern bool DeleteObject(IntPtr hObject);
 
         #endregion ImageProperties
 
