@@ -58,7 +58,7 @@ namespace Meteonorm7.Helpers.Misc
         public static string GetHash(string filename)
         {
             byte[] data;
-            using (Stream file = new FileStream(filename, FileMode.Open))
+            using (Stream file = new FileStream(filename, FileMode.Open, FileAccess.Read))
             using (Stream inputStream = new BufferedStream(file, 1200000))
             {
                 data = Streams.ReadFully(inputStream);
