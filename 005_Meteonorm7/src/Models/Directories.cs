@@ -340,6 +340,7 @@ namespace Meteonorm7.Models
         public static string GetTemporaryFilename(string extension = ".data")
         {
             string filename;
+            System.IO.Directory.CreateDirectory(TempDirectory);
             while (true)
             {
                 filename = Path.Combine(TempDirectory, Guid.NewGuid() + extension);
@@ -351,6 +352,7 @@ namespace Meteonorm7.Models
                 catch (Exception exception)
                 {
                     Logger.Exception(exception);
+                    throw;
                 }
                 if (System.IO.File.Exists(filename)) break;
             }
