@@ -179,7 +179,7 @@ namespace Meteonorm7.Models
 
             // Output Formats
             c.OutputFormat = settings.GetOutputFormatID();
-            c.CustomOutputFormatFile = settings.customOutputformat.Filename;
+            c.CustomOutputFormatFile = settings.customOutputformat?.Filename;
             PrepareCustomFormatFile(settings, c, allCustomFormatsParameters);
 
             //PHPP Settings
