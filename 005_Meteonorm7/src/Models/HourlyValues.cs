@@ -119,6 +119,11 @@ namespace Meteonorm7.Models
                 }
             }
 
+            if (fileObject.qualityGh == null || fileObject.qualityTa == null || fileObject.qualityGhMonthly == null || fileObject.qualityTaMonthly == null)
+            {
+                return null;
+            }
+
             string outName = string.Format("{0}_{1}_{2}_{3}_{4}_{5}.tsv", fileObject.year, fileObject.month, fileObject.qualityGh, fileObject.qualityTa, fileObject.qualityGhMonthly, fileObject.qualityTaMonthly);
             fileObject.filename = Path.Combine(pathToData, outName);
             File.WriteAllText(fileObject.filename, result);
