@@ -245,7 +245,10 @@ namespace Meteonorm7.Models.Importers
                         continue;
                     }
                     double latitude;
-                    double.TryParse(latitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out latitude);
+                    if (!double.TryParse(latitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out latitude))
+                    {
+                        continue;
+                    }
 
                     var longitudeElement = l.Element("longitude");
                     if (longitudeElement == null)
@@ -253,7 +256,10 @@ namespace Meteonorm7.Models.Importers
                         continue;
                     }
                     double longitude;
-                    double.TryParse(longitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out longitude);
+                    if (!double.TryParse(longitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out longitude))
+                    {
+                        continue;
+                    }
                     var coordinates = new Coordinates(latitude, longitude);
 
                     var uniqueIdAttribute = l.Attribute("id");
