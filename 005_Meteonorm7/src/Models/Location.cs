@@ -178,6 +178,10 @@ namespace Meteonorm7.Models
             {
                 return 0;
             }
+            catch (ArgumentNullException)
+            {
+                return 0;
+            }
         }
 
         public override string ToString()
