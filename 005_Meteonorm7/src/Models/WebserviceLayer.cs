@@ -221,10 +221,10 @@ namespace Meteonorm7.Models
             for (int i = 1; i <= 12; i++)
             {
                 string[] values = responses[firstDataLine + i - 1].Split('\t');
-                if (values.Length <= headers.Length) // Sometimes there is an additional \t at the end of the data, don't know why
+                if (values.Length <= headers.Length + 1) // Sometimes there is an additional \t at the end of the data, don't know why
                 {
                     var d = new Dictionary<string, string>();
-                    for (int j = 0; j < values.Length; j++)
+                    for (int j = 0; j < values.Length && j < headers.Length; j++)
                     {
                         string key = headers[j].ToLowerInvariant();
                         d.Add(key, values[j]);
