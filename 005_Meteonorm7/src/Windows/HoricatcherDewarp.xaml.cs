@@ -263,6 +263,12 @@ namespace Meteonorm7.Windows
             Logger.Exception( ex );
             return;
          }
+         catch( Exception ex )
+         {
+            CustomMessageBox.Show( ex.Message, Translate( "Error" ), MessageBoxButton.OK, MessageBoxImage.Error );
+            Logger.Exception( ex );
+            return;
+         }
 
          cnvMirrorImage.Background = new ImageBrush( _inputBitmap );
          cnvMirrorImage.ToolTip = _inputFile;
@@ -581,6 +587,7 @@ namespace Meteonorm7.Windows
          }
 
          //show informational panel: click on sun position
+         cnvPreview.MouseDown -= cnvPreview_Click;
          cnvPreview.MouseDown += cnvPreview_Click;
          panelClickOnSun.Visibility = Visibility.Visible;
       }
@@ -595,7 +602,10 @@ namespace Meteonorm7.Windows
          if( datePicker.SelectedDate.HasValue )
             picturedate = new DateTime( datePicker.SelectedDate.Value.Year, datePicker.SelectedDate.Value.Month, datePicker.SelectedDate.Value.Day, (int) comboHour.SelectedItem, (int) comboMinute.SelectedItem, 0 );
          else
-            throw new Exception( "Error: image date is missing!" );
+         {
+            CustomMessageBox.Show( Translate( "Enter date and time of the image" ), Translate( "Error" ) );
+            return;
+         }
 
          double calculatedSunAzimuth = SunPaths.CalculateSunAzimuth( _location, picturedate );
          txtNorthDeviation.Value = Calculations.CalculateNorthSouthDeviation( calculatedSunAzimuth, azimuthOfClickedPixel, onNorthernHemisphere( _location ) );
