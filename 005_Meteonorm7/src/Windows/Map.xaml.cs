@@ -439,7 +439,7 @@ namespace Meteonorm7.Windows
             if (String.IsNullOrWhiteSpace(searchTerm)) return;
             SearchBox.IsEnabled = false;
             if (_mapBoxWebClient.IsBusy)
-                _mapBoxWebClient.CancelAsync();
+                return;
             _mapBoxWebClient.DownloadStringAsync(new Uri(String.Format(MapBoxGeocoderURL, Uri.EscapeDataString(searchTerm))));
         }
 
