@@ -71,14 +71,17 @@ namespace Meteonorm7.Windows
                 return;
             }
 
-            var actualHash = Files.GetSHA256Hash(DownloadedFile);
-
-            if (actualHash == _updateVersionInfo.SHA256Hash)
+            if (e.Error == null && !e.Cancelled)
             {
-                DialogResult = true;
-                return;
+                var actualHash = Files.GetSHA256Hash(DownloadedFile);
+
+                if (actualHash == _updateVersionInfo.SHA256Hash)
+                {
+                    DialogResult = true;
+                    return;
+                }
+                Logger.Information(String.Format("Download of '{0}' to '{1}' failed, expected {2}, got {3}, expected '{4}', got '{5}'.", _updateVersionInfo.URL, DownloadedFile, Files.BytesToHumanReadableString(_updateVersionInfo.Size), Files.BytesToHumanReadableString(new FileInfo(DownloadedFile).Length), _updateVersionInfo.SHA256Hash, Files.GetHash(DownloadedFile)));
             }
-            Logger.Information(String.Format("Download of '{0}' to '{1}' failed, expected {2}, got {3}, expected '{4}', got '{5}'.", _updateVersionInfo.URL, DownloadedFile, Files.BytesToHumanReadableString(_updateVersionInfo.Size), Files.BytesToHumanReadableString(new FileInfo(DownloadedFile).Length), _updateVersionInfo.SHA256Hash, Files.GetHash(DownloadedFile)));
 
             MessageBox.Show(
                             "The download of the newest version of Meteonorm 7 has failed. Please go to https://go.selrator.ch/meteonorm-downloads and install the update from the website.".Translate(),
