@@ -310,11 +310,11 @@ namespace Meteonorm7.Models.Importers
                     var name = _name.Value;
                     var latitudeElement = element.Element("latitude");
                     if (latitudeElement == null) continue;
-                    double.TryParse(latitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out var latitude);
+                    if (!double.TryParse(latitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out var latitude)) continue;
 
                     var longitudeElement = element.Element("longitude");
                     if (longitudeElement == null) continue;
-                    double.TryParse(longitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out var longitude);
+                    if (!double.TryParse(longitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out var longitude)) continue;
 
                     Coordinates coordinates = new Coordinates(latitude, longitude);
 
