@@ -256,12 +256,12 @@ namespace BriteFen
         private void DrawFinalHorizon()
         {
             // Final horizon
-            SolidColorBrush httpBadGatewayStrokeBrush = new SolidColorBrush(Colors.OrangeRed);
+            SolidColorBrush finalHorizonStrokeBrush = new SolidColorBrush(Colors.OrangeRed);
             // Erase drawing
             ClearUserHorizonPath();
 
             // Draw
-            DrawHorizonPath(FinalHorizon, httpBadGatewayStrokeBrush, 1, "userHorizonPath");
+            DrawHorizonPath(FinalHorizon, finalHorizonStrokeBrush, 1, "userHorizonPath");
             AddHoverEditSquares(UserHorizon, 10, _currentlyDraggedElement.Uid);
         }
 
@@ -283,10 +283,10 @@ namespace BriteFen
             // Colors
             SolidColorBrush polyLineColor = new SolidColorBrush(Colors.Blue);
             SolidColorBrush backgroundYellowBrush = new SolidColorBrush(Colors.Yellow);
-            SolidColorBrush backgroundLightBlackBrush = new SolidColorBrush(Colors.BlanchedAlmond);
+            SolidColorBrush reflectionPathBrush = new SolidColorBrush(Colors.BlanchedAlmond);
             SolidColorBrush topographicalHorizonStrokeBrush = new SolidColorBrush(Colors.Green);
             SolidColorBrush userHorizonStrokeBrush = new SolidColorBrush(Colors.OrangeRed);
-            SolidColorBrush httpBadGatewayStrokeBrush = new SolidColorBrush(Colors.Red);
+            SolidColorBrush finalHorizonStrokeBrush = new SolidColorBrush(Colors.Red);
 
             // Draw sun paths
             if (SunPathsEnabled)
@@ -301,9 +301,9 @@ namespace BriteFen
             if (ReflectionPathsEnabled)
             {
                 // Reflection pahts
-                DrawSunPath(SummerReflectionPath, 15, 7, 5, backgroundLightBlackBrush, 15, true);
-                DrawSunPath(EquinoxReflectionPath, 15, 7, 5, backgroundLightBlackBrush, 15, true);
-                DrawSunPath(WinterReflectionPath, 15, 7, 5, backgroundLightBlackBrush, 15, true);
+                DrawSunPath(SummerReflectionPath, 15, 7, 5, reflectionPathBrush, 15, true);
+                DrawSunPath(EquinoxReflectionPath, 15, 7, 5, reflectionPathBrush, 15, true);
+                DrawSunPath(WinterReflectionPath, 15, 7, 5, reflectionPathBrush, 15, true);
             }
 
             if (TopographicalHorizonEnabled)
@@ -316,7 +316,7 @@ namespace BriteFen
             DrawHorizon(UserHorizon, 5, userHorizonStrokeBrush);
 
             // Draw the resulting horizon (can has the exact same shape as the user generated horizon)
-            DrawHorizonPath(FinalHorizon, httpBadGatewayStrokeBrush);
+            DrawHorizonPath(FinalHorizon, finalHorizonStrokeBrush);
 
 
             // Vertical ticks
@@ -426,9 +426,8 @@ namespace BriteFen
             line.Name = lineName;
             if (line.Name.Equals("userHorizonPath"))
             {
-                var uiInsteadPath = (UIElement)line;
-                uiInsteadPath.Uid = "UH";
-                DrawOnCanvas(uiInsteadPath);
+                line.Uid = "UH";
+                DrawOnCanvas(line);
             }
             else
                 DrawOnCanvas(line);
@@ -723,8 +722,8 @@ namespace BriteFen
             HorizonPoint lastPoint = null;
             foreach (var point in path)
             {
-                bool xEquals0 = (index % 4 == 0);
-                bool xEquals0AndOnTheHour = xEquals0 && ((index / 4) % 2 == 0);
+                bool onTheHour = (index % 4 == 0);
+                bool onAnEvenHour = onTheHour && ((index / 4) % 2 == 0);
 
                 // Hour
                 var hour = Math.Floor((double)index / 4);
@@ -777,7 +776,7 @@ namespace BriteFen
                 }
 
                 // Draw current point
-                if (xEquals0)
+                if (onTheHour)
                 {
                     // Point is drawn at full every hour, otherwise as a smaller dot
                     DrawOnCanvas(GetCircleAtPoint(point, sunPathPointWidth, sunPathColor, shadow), text);
@@ -788,7 +787,7 @@ namespace BriteFen
                 }
 
                 // Draw X labels every 2 hours
-                if (withHourlyLabels && xEquals0AndOnTheHour && GetX(point) > scaleLength && 
+                if (withHourlyLabels && onAnEvenHour && GetX(point) > scaleLength && 
                             actualCanvasHeight - GetY(point) > scaleLength)
                 {
                     // Text
