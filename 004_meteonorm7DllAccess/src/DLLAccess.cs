@@ -57,8 +57,7 @@ namespace meteonorm7DllAccess
         /// <param name="timezone"></param>
         /// <returns>Sun azimuth in degrees</returns>
         public static double GetSunAzimuth(double latitude, double longitude, double altitude, DateTime time, double timezone) {
-            int atemp = (int)(time.DayOfYear - 1);
-            return Helpers.RadiansToDegrees(Sonne.azs_spez((float)latitude, (float)longitude, (float)altitude, (float)timezone, 0, (short)time.Year, (short)atemp, (float)(time.Hour + time.Minute / 60.0), false));
+            return Helpers.RadiansToDegrees(Sonne.azs_spez((float)latitude, (float)longitude, (float)altitude, (float)timezone, 0, (short)time.Year, (short)(time.DayOfYear - 1), (float)(time.Hour + time.Minute / 60.0), false));
         }
         /// <summary>
         /// Return the solar height 
@@ -71,8 +70,7 @@ namespace meteonorm7DllAccess
         /// <returns>Sun altidude in degrees</returns>
         public static double GetSunAltitude(double latitude, double longitude, double altitude, DateTime time, double timezone)
         {
-            int atemp = (int)(time.DayOfYear - 1);
-            return Helpers.RadiansToDegrees(Sonne.hs_spez((float)latitude, (float)longitude, (float)altitude, (float)timezone, 0, (short)time.Year, (short)atemp, (float)(time.Hour + time.Minute / 60.0), false));
+            return Helpers.RadiansToDegrees(Sonne.hs_spez((float)latitude, (float)longitude, (float)altitude, (float)timezone, 0, (short)time.Year, (short)(time.DayOfYear - 1), (float)(time.Hour + time.Minute / 60.0), false));
         }
 
         public static DoublePoint GetReflection(double azimuth, double inclination, DoublePoint sunPosition) {

@@ -25,15 +25,15 @@ namespace meteonorm7DllAccess.Calculations
 
             int gridWidth = (int)Math.Truncate(3601 * Math.Cos((lat + 1) / 57.296));
             int x0 = Math.Max(0, (int)((longitude - lon) * (gridWidth / 3d)) - 300);
-            int gridWidthInTrr = Math.Min(gridWidth, (int)((longitude - lon) * (gridWidth / 3d)) + 300);
+            int gridEndWidth = Math.Min(gridWidth, (int)((longitude - lon) * (gridWidth / 3d)) + 300);
             int gridStartHeight = Math.Max(0, (int)((latitude - lat) * 1200.3) - 300);
             int gridEndHeight = Math.Min(3600, (int)((latitude - lat) * 1200.3) + 300);
-            int gridWidthInZzz = gridWidthInTrr - x0;
+            int gridWidthInZzz = gridEndWidth - x0;
             int gridHeightInZzz = gridEndHeight - gridStartHeight;
 
             var zzz = new short[gridWidthInZzz, gridHeightInZzz];
 
-            // Read horizon from co-monton file
+            // Read horizon from DTM file
             using (var bReader = new BinaryReader(File.OpenRead(dtmFilePath)))
             {
                 int temp1 = (gridStartHeight * gridWidth + x0) * 2;
@@ -110,12 +110,12 @@ namespace meteonorm7DllAccess.Calculations
 
             for (int i = 0; i < 360; i++)
             {
-                double sineI = Math.PI * i / 180;
+                double azimuth = Math.PI * i / 180;
 
-                for (int formerWorldRadius = 1; formerWorldRadius < numberOfPoints; formerWorldRadius++)
+                for (int radius = 1; radius < numberOfPoints; radius++)
                 {
-                    int dx = (int)Math.Round(formerWorldRadius * Math.Sin(sineI) + numberOfPoints);
-                    int dy = (int)Math.Round(formerWorldRadius * Math.Cos(sineI) + numberOfPoints);
+                    int dx = (int)Math.Round(radius * Math.Sin(azimuth) + numberOfPoints);
+                    int dy = (int)Math.Round(radius * Math.Cos(azimuth) + numberOfPoints);
                     double distance = 92.6 * Math.Sqrt(Math.Pow(dx - 300, 2) + Math.Pow(dy - 300, 2));
                     dx = Math.Min(dx, gridWidth - 1);
                     dy = Math.Min(dy, gridHeight - 1);
@@ -128,7 +128,7 @@ namespace meteonorm7DllAccess.Calculations
                     }
 
                     horizon[i] = (short)Math.Round(tempInDegree);
-                    horizonDistance[i] = formerWorldRadius;
+                    horizonDistance[i] = radius;
                 }
             }
 
