@@ -23,7 +23,7 @@ namespace meteonorm7DllAccess
             globaldefinitions.lokal = (short)settings.Situation;
             globaldefinitions.FlNeigDeg = settings.Inclination;
             globaldefinitions.FlAziDeg = settings.Azimuth;
-            globaldefinitions.Fix_Albedo = settings.AlbedoType == AlbedoType.Custom ? settings.Albedo : -999f;
+            globaldefinitions.Fix_Albedo = settings.AlbedoType == AlbedoType.Custom ? settings.Albedo : LegacyValueExtensions.NullValue;
             globaldefinitions.drypath = settings.LocationType == LocationTypes.DRY ? settings.DRYFilePath : "";
 
             globaldefinitions.altitude = settings.Altitude.AsNonNullable();
@@ -657,10 +657,10 @@ namespace meteonorm7DllAccess
             globaldefinitions.dhlumm = JoinMonthlyAndYearlyValueInArray(result.LdMonthly, result.LdYearly);
             globaldefinitions.bgi = JoinMonthlyAndYearlyValueInArray(result.NMonthly, result.NYearly);
             globaldefinitions.tti = JoinMonthlyAndYearlyValueInArray(result.TaMonthly, result.TaYearly);
-            globaldefinitions.tamaxdm = JoinMonthlyAndYearlyValueInArray(result.TaMaxDMonthly, -999f);
-            globaldefinitions.tamindm = JoinMonthlyAndYearlyValueInArray(result.TaMinDMonthly, -999f);
-            globaldefinitions.maxti = JoinMonthlyAndYearlyValueInArray(result.TaMaxMonthly, -999f);
-            globaldefinitions.minti = JoinMonthlyAndYearlyValueInArray(result.TaMinMonthly, -999f);
+            globaldefinitions.tamaxdm = JoinMonthlyAndYearlyValueInArray(result.TaMaxDMonthly, LegacyValueExtensions.NullValue);
+            globaldefinitions.tamindm = JoinMonthlyAndYearlyValueInArray(result.TaMinDMonthly, LegacyValueExtensions.NullValue);
+            globaldefinitions.maxti = JoinMonthlyAndYearlyValueInArray(result.TaMaxMonthly, LegacyValueExtensions.NullValue);
+            globaldefinitions.minti = JoinMonthlyAndYearlyValueInArray(result.TaMinMonthly, LegacyValueExtensions.NullValue);
             globaldefinitions.tdi = JoinMonthlyAndYearlyValueInArray(result.TdMonthly, result.TdYearly);
             globaldefinitions.rhi = JoinMonthlyAndYearlyValueInArray(result.RhMonthly, result.RhYearly);
             globaldefinitions.ppi = JoinMonthlyAndYearlyValueInArray(result.PMonthly, result.PYearly);
@@ -677,7 +677,7 @@ namespace meteonorm7DllAccess
             globaldefinitions.irvmon = JoinMonthlyAndYearlyValueInArray(result.LvMonthly, result.LvYearly);
             globaldefinitions.sdi = Array.ConvertAll(JoinMonthlyAndYearlyValueInArray(result.SdMonthly, result.SdYearly), element => (short) element);
             globaldefinitions.sdic = JoinMonthlyAndYearlyValueInArray(result.SdcMonthly, result.SdcYearly);
-            globaldefinitions.sda = Array.ConvertAll(JoinMonthlyAndYearlyValueInArray(result.SdaMonthly, -999f), element => (short) element);
+            globaldefinitions.sda = Array.ConvertAll(JoinMonthlyAndYearlyValueInArray(result.SdaMonthly, LegacyValueExtensions.NullValue), element => (short) element);
             globaldefinitions.tsi = JoinMonthlyAndYearlyValueInArray(result.TsMonthly, result.TsYearly);
             globaldefinitions.ghparm = JoinMonthlyAndYearlyValueInArray(result.ParMonthly, result.ParYearly);
             globaldefinitions.drrmon = Array.ConvertAll(JoinMonthlyAndYearlyValueInArray(result.DrMonthly, result.DrYearly), element => (short) element);
@@ -761,7 +761,7 @@ namespace meteonorm7DllAccess
         {
             if (values == null || values.Count <= index)
             {
-                return -999f;
+                return LegacyValueExtensions.NullValue;
             }
             return values[index];
         }
