@@ -91,12 +91,9 @@ namespace Meteonorm7
             DataExpander.DataContext = _myApp.State.DataSettings;
             HorizonCorrectionOptions.DataContext = _myApp.State.DataSettings;
 
-            var parent = FilterPopup;
-            var child = FilterButton;
             var filter = _myApp.State.LocationFilter;
-            object obj = filter;
-            child.DataContext = filter;
-            parent.DataContext = obj;
+            FilterButton.DataContext = filter;
+            FilterPopup.DataContext = filter;
 
             OutputFormatsComboBox.DataContext = _myApp.State.CustomFormats;
 

@@ -147,14 +147,14 @@ namespace Meteonorm7.Views {
             var sda  = ConvertMissingValuesToNull(result.SdaMonthly);
             var diff = sda.Zip(sd, (a, r) => a - r);
 
-            var i = (int)result.Year;
+            var year = (int)result.Year;
 
             var sdaDays = diff.Select(
                 (value, month) =>
-                    value / DateTime.DaysInMonth(i, month + 1));
+                    value / DateTime.DaysInMonth(year, month + 1));
             var sdDays = sd.Select(
                 (value, month) =>
-                    value / DateTime.DaysInMonth(i, month + 1));
+                    value / DateTime.DaysInMonth(year, month + 1));
 
             var sd1  = new DataSeries {
                 Label  = "Sunshine duration [h]".Translate(),

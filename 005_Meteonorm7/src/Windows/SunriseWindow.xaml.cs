@@ -71,8 +71,7 @@ namespace Meteonorm7.Windows
                 }
             }
 
-            var path = sb.ToString();
-            System.IO.File.WriteAllText(saveFileDialog.FileName, path);
+            System.IO.File.WriteAllText(saveFileDialog.FileName, sb.ToString());
         }
     }
 

@@ -76,7 +76,7 @@ namespace Meteonorm7.Windows
 
         private void OnTextChanged(object sender, TextChangedEventArgs textChangedEventArgs)
         {
-            float[] production;
+            float[] customTurbidity;
             TextBox t = null;
 
             // Find the current monthly average text box.
@@ -96,7 +96,7 @@ namespace Meteonorm7.Windows
             }
 
             // Trigger update of the monthly average.
-            t.Text = FetchCustomTurbidityFromGrid(out production) ? string.Format("{0:0.00}", Math.Round(production.Average(), Precision)) : "";
+            t.Text = FetchCustomTurbidityFromGrid(out customTurbidity) ? string.Format("{0:0.00}", Math.Round(customTurbidity.Average(), Precision)) : "";
         }
 
         private void SelectionChanged(object sender, RoutedEventArgs e)
@@ -123,7 +123,7 @@ namespace Meteonorm7.Windows
 
         private void SaveClick(object sender, RoutedEventArgs e)
         {
-            float[] production;
+            float[] customTurbidity;
 
             var l = DataContext as Location;
             if (l == null)
@@ -131,15 +131,15 @@ namespace Meteonorm7.Windows
                 return;
             }
 
-            if (!FetchCustomTurbidityFromGrid(out production))
+            if (!FetchCustomTurbidityFromGrid(out customTurbidity))
             {
                 return;
             }
 
             var toStore = new float[13];
 
-            production.CopyTo(toStore, 0);
-            toStore[12] = production.Average();
+            customTurbidity.CopyTo(toStore, 0);
+            toStore[12] = customTurbidity.Average();
 
             l.Data.CustomTurbidity = toStore;
 

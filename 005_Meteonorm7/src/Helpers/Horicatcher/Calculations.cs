@@ -27,20 +27,20 @@ namespace Meteonorm7.Helpers.Horicatcher
                 throw (new System.Exception("xPos must be in [0,...,imageWidth]"));
             }
 
-            double po100 = 360.0 / imageWidth * xPos;
+            double degreesFromLeftEdge = 360.0 / imageWidth * xPos;
             if (northernHemisphere)
             {
-                return po100 - 180.0;
+                return degreesFromLeftEdge - 180.0;
             }
             else
             {
-                if (po100 <= 180.0)
+                if (degreesFromLeftEdge <= 180.0)
                 {
-                    return po100;
+                    return degreesFromLeftEdge;
                 }
                 else
                 {
-                    return po100 - 360.0;
+                    return degreesFromLeftEdge - 360.0;
                 }
             }
         }

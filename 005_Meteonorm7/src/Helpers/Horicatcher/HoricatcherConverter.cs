@@ -214,7 +214,7 @@ namespace Meteonorm7.Helpers.Horicatcher
                     {
                         pixelCount++;
 
-                        int wallClockZ = (int)Math.Floor((this.resolution) * (57.2958f * rad - this.elevation) + 0.5);
+                        int elevationIndex = (int)Math.Floor((this.resolution) * (57.2958f * rad - this.elevation) + 0.5);
                         fi = fi + cameraAziOffset;
                         if (fi > 360)
                         {
@@ -225,36 +225,36 @@ namespace Meteonorm7.Helpers.Horicatcher
                             fi += 360;
                         }
 
-                        int wallClockA = (int)Math.Floor((this.resolution) * ((fi) + (this.northSouthDeviation)) + 0.5);
+                        int azimuthIndex = (int)Math.Floor((this.resolution) * ((fi) + (this.northSouthDeviation)) + 0.5);
 
-                        if (wallClockA >= (360 * this.resolution))
+                        if (azimuthIndex >= (360 * this.resolution))
                         {
-                            wallClockA -= (360 * this.resolution);
+                            azimuthIndex -= (360 * this.resolution);
                         }
-                        if (wallClockA < 0)
+                        if (azimuthIndex < 0)
                         {
-                            wallClockA += (360 * this.resolution);
+                            azimuthIndex += (360 * this.resolution);
                         }
-                        if (wallClockZ > (90 - this.elevation) * this.resolution - 1)
+                        if (elevationIndex > (90 - this.elevation) * this.resolution - 1)
                         {
-                            wallClockZ = (90 - this.elevation) * this.resolution - 1;
-                        }
-
-                        if (wallClockZ < 0)
-                        {
-                            wallClockZ = 0;
+                            elevationIndex = (90 - this.elevation) * this.resolution - 1;
                         }
 
-                        if (wallClockA > (360 * this.resolution - 1))
+                        if (elevationIndex < 0)
                         {
-                            wallClockA = (360 * this.resolution - 1);
+                            elevationIndex = 0;
                         }
 
-                        rgbaTemp[wallClockA, wallClockZ, 0] += tmpA[imgX - cxl, imgY - cyt];
-                        rgbaTemp[wallClockA, wallClockZ, 1] += tmpR[imgX - cxl, imgY - cyt];
-                        rgbaTemp[wallClockA, wallClockZ, 2] += tmpG[imgX - cxl, imgY - cyt];
-                        rgbaTemp[wallClockA, wallClockZ, 3] += tmpB[imgX - cxl, imgY - cyt];
-                        nTemp[wallClockA, wallClockZ] += 1;
+                        if (azimuthIndex > (360 * this.resolution - 1))
+                        {
+                            azimuthIndex = (360 * this.resolution - 1);
+                        }
+
+                        rgbaTemp[azimuthIndex, elevationIndex, 0] += tmpA[imgX - cxl, imgY - cyt];
+                        rgbaTemp[azimuthIndex, elevationIndex, 1] += tmpR[imgX - cxl, imgY - cyt];
+                        rgbaTemp[azimuthIndex, elevationIndex, 2] += tmpG[imgX - cxl, imgY - cyt];
+                        rgbaTemp[azimuthIndex, elevationIndex, 3] += tmpB[imgX - cxl, imgY - cyt];
+                        nTemp[azimuthIndex, elevationIndex] += 1;
                     }
                 }
 

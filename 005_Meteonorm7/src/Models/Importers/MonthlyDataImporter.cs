@@ -18,7 +18,7 @@ namespace Meteonorm7.Models.Importers
         public static ImportedData ImportDataFromFile(String filename)
         {
             var data = new ImportedData();
-            var eveningDewPoints = new float?[12];
+            var relativeHumidities = new float?[12];
 
             var parser = new TextFieldParser(filename)
             {
@@ -113,7 +113,7 @@ namespace Meteonorm7.Models.Importers
                             data.SetValue(ImportedDataHeaders.rr, month, value.AsNullable());
                             break;
                         case "rh":
-                            eveningDewPoints[month - 1] = value.AsNullable(); // used for td.
+                            relativeHumidities[month - 1] = value.AsNullable(); // used for td.
                             break;
                         case "td":
                             data.SetValue(ImportedDataHeaders.td, month, value.AsNullable());
@@ -146,17 +146,17 @@ namespace Meteonorm7.Models.Importers
 
             for (var i = 1; i <= 12; i++)
             {
-                var evening = eveningDewPoints[i - 1];
-                if (!evening.HasValue)
+                var relativeHumidity = relativeHumidities[i - 1];
+                if (!relativeHumidity.HasValue)
                 {
                     continue;
                 }
                 if (!data.GetValue(ImportedDataHeaders.td, i).HasValue)
                 {
-                    var driesel = data.GetValue(ImportedDataHeaders.tt, i);
-                    if (driesel.HasValue)
+                    var airTemperature = data.GetValue(ImportedDataHeaders.tt, i);
+                    if (airTemperature.HasValue)
                     {
-                        data.SetValue(ImportedDataHeaders.td, i, (float) Temperature.DewPoint(driesel.Value, evening.Value));
+                        data.SetValue(ImportedDataHeaders.td, i, (float) Temperature.DewPoint(airTemperature.Value, relativeHumidity.Value));
                     }
                 }
             }
