@@ -109,11 +109,11 @@ namespace Meteonorm7
 
             RegistrationMenuItem.IsEnabled = !(RevokeRegistrationMenuItem.IsEnabled = _myApp.LicenseManager.LicenseIsValid());
 
-            var outputFormatID = 1;
+            var outputFormatID = OutputFormatsHelper.IDForStandardOutputFormat;
             if (Settings.Default.persistOutputFormat)
             {
                 _myApp.State.DataSettings.SetOutputFormatByID(outputFormatID = Settings.Default.outputFormatID);
-                if (Settings.Default.outputFormatID == 5)
+                if (Settings.Default.outputFormatID == OutputFormatsHelper.IDForCustomOutputFormats)
                 {
                     if (_myApp.State.CustomFormats.Count > 0)
                     {
@@ -122,7 +122,7 @@ namespace Meteonorm7
                     }
                     else
                     {
-                        _myApp.State.DataSettings.SetOutputFormatByID(outputFormatID = 1);
+                        _myApp.State.DataSettings.SetOutputFormatByID(outputFormatID = OutputFormatsHelper.IDForStandardOutputFormat);
                     }
                 }
                 if (OutputFormatsHelper.GetOutputFormatByID(Settings.Default.outputFormatID).HasMinutesOutput)
@@ -556,7 +556,7 @@ namespace Meteonorm7
             {
                 if (OutputFormatsComboBox.Items.Count == 0)
                 {
-                    _myApp.State.DataSettings.SetOutputFormatByID(1);
+                    _myApp.State.DataSettings.SetOutputFormatByID(OutputFormatsHelper.IDForStandardOutputFormat);
                 }
                 else
                 {
@@ -580,7 +580,7 @@ namespace Meteonorm7
                 new EditUserFormatsDialog(newOutputFormat) { Owner = this }.ShowDialog();
                 //if user pressed cancel in EditUserFormatsDialog, the new  OutputFormat will not have any texts and is of no use
                 if (OutputFormatsComboBox.SelectedItem == null) { OutputFormatsComboBox.SelectedIndex = 0; }
-                if (OutputFormatsComboBox.Items.Count == 0) { _myApp.State.DataSettings.SetOutputFormatByID(1); }
+                if (OutputFormatsComboBox.Items.Count == 0) { _myApp.State.DataSettings.SetOutputFormatByID(OutputFormatsHelper.IDForStandardOutputFormat); }
 
             }
         }
@@ -789,7 +789,7 @@ namespace Meteonorm7
             _myApp.State.DataSettings.outputFormat = ((FrameworkElement)sender).Name;
             int outputFormatID = _myApp.State.DataSettings.GetOutputFormatID();
             SystemOutputFormat format = OutputFormatsHelper.GetOutputFormatByID(outputFormatID);
-            if (outputFormatID == 5 && OutputFormatsComboBox.Items.Count > 0 && !(OutputFormatsComboBox.SelectedItem is CustomOutputformat))
+            if (outputFormatID == OutputFormatsHelper.IDForCustomOutputFormats && OutputFormatsComboBox.Items.Count > 0 && !(OutputFormatsComboBox.SelectedItem is CustomOutputformat))
             {
                 OutputFormatsComboBox.SelectedIndex = 0;
             }
@@ -800,7 +800,7 @@ namespace Meteonorm7
             }
 
             Settings.Default.outputFormatID = outputFormatID;
-            if (outputFormatID == 5)
+            if (outputFormatID == OutputFormatsHelper.IDForCustomOutputFormats)
             {
                 CustomOutputformat customformat = OutputFormatsComboBox.SelectedItem as CustomOutputformat;
                 if (customformat != null)
@@ -1152,14 +1152,14 @@ namespace Meteonorm7
             {
                 if (!currentlyUsedOutputFormat.HasMinutesOutput)
                 {
-                    _myApp.State.DataSettings.SetOutputFormatByID(98);
+                    _myApp.State.DataSettings.SetOutputFormatByID(OutputFormatsHelper.IDForMinuteOutputFormat);
                 }
             }
             else
             {
                 if (currentlyUsedOutputFormat.HasMinutesOutput)
                 {
-                    _myApp.State.DataSettings.SetOutputFormatByID(1);
+                    _myApp.State.DataSettings.SetOutputFormatByID(OutputFormatsHelper.IDForStandardOutputFormat);
                 }
             }
         }

@@ -594,7 +594,7 @@ namespace Meteonorm7.Models
         /// <returns></returns>
         public int GetOutputFormatID()
         {
-            var outputFormatID = 1;
+            var outputFormatID = OutputFormatsHelper.IDForStandardOutputFormat;
             var outputFormatIDs = outputFormat.Split(new[] { '_' });
             if (outputFormatIDs.Length == 2)
             {
@@ -651,7 +651,7 @@ namespace Meteonorm7.Models
             var format = OutputFormatsHelper.GetOutputFormatByID(formatID);
 
             //if it's a custom format, apply the selected extension (different extensions can have the same ID)
-            if (formatID == 5 && customOutputformat != null)
+            if (formatID == OutputFormatsHelper.IDForCustomOutputFormats && customOutputformat != null)
             {
                 format.Extension = customOutputformat.Extension;
             }
