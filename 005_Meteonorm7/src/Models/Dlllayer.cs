@@ -223,7 +223,7 @@ namespace Meteonorm7.Models
         /// <param name="filename">Filename without extension</param>
         public static void SaveOutput(Location location, OutputDataTimeFormatCodes dataTime, string filename)
         {
-            var locationCalculationResult = location.CalculationResult as DLLResult;
+            var locationCalculationResult = location.CalculationResult;
             if (locationCalculationResult == null)
             {
                 return;

@@ -72,7 +72,7 @@ namespace Meteonorm7.Windows
 		{
 			if (HorizonEditor.TopographicalHorizon != null)
 				return;
-			var altitude = _location.Coordinates.Altitude == null? 0 : (double) _location.Coordinates.Altitude.Value;
+			var altitude = _location.Coordinates.Altitude == null? 0 : _location.Coordinates.Altitude.Value;
 			try
 			{
 				HorizonEditor.TopographicalHorizon = Utilities.GetHorizon(_location.Coordinates.Latitude, _location.Coordinates.Longitude, altitude,

@@ -135,7 +135,7 @@ namespace Meteonorm7.Windows
                         args.Cancel = true;
                         return;
                     }
-                    result.Timezone = (float) Utilities.GetTimezone(latitude, longitude, Directories.DataDirectory);
+                    result.Timezone = Utilities.GetTimezone(latitude, longitude, Directories.DataDirectory);
                     args.Result = result;
                 }
                 catch (Exception e)
