@@ -302,12 +302,12 @@ namespace Meteonorm7.Models
             switch (AlbedoType)
             {
                 case (AlbedoType.Automatic):
-                    return -999f;
+                    return LegacyValueExtensions.NullValue;
                 case (AlbedoType.Custom):
                     return Albedo;
             }
 
-            return -999f;
+            return LegacyValueExtensions.NullValue;
         }
 
 
