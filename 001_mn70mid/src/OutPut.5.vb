@@ -21,14 +21,14 @@ Partial Module OutPut
         Try
             Dim latS As Single
             Dim longS As Single
-            Dim cos_dx_rad As Single
             Dim sin_dx_rad As Single
-            Dim cos_dy_rad As Single
+            Dim cos_dx_rad As Single
             Dim sin_dy_rad As Single
-            Dim cos_breite_rad As Single
+            Dim cos_dy_rad As Single
             Dim sin_breite_rad As Single
-            Dim cos_laenge_rad As Single
+            Dim cos_breite_rad As Single
             Dim sin_laenge_rad As Single
+            Dim cos_laenge_rad As Single
             Dim Bestimmungsstring As String
             Dim conMS As Object
 
@@ -50,34 +50,33 @@ Partial Module OutPut
                 longS = dbreader.Item("lon")
             End While
 
-            ' Despite the names, each pair holds the sine and then the cosine of its angle; the
-            ' products below build unit vectors on the sphere for station and site.
-            cos_dx_rad = Math.Sin(longS * 0.01745329)
-            sin_dx_rad = Math.Cos(longS * 0.01745329)
-            cos_dy_rad = Math.Sin(lonrad)
-            sin_dy_rad = Math.Cos(lonrad)
+            ' The products below build unit vectors on the sphere for station and site.
+            sin_dx_rad = Math.Sin(longS * 0.01745329)
+            cos_dx_rad = Math.Cos(longS * 0.01745329)
+            sin_dy_rad = Math.Sin(lonrad)
+            cos_dy_rad = Math.Cos(lonrad)
 
-            cos_breite_rad = Math.Sin(latS * 0.01745329)
-            sin_breite_rad = Math.Cos(latS * 0.01745329)
-            cos_laenge_rad = Math.Sin(latrad)
-            sin_laenge_rad = Math.Cos(latrad)
+            sin_breite_rad = Math.Sin(latS * 0.01745329)
+            cos_breite_rad = Math.Cos(latS * 0.01745329)
+            sin_laenge_rad = Math.Sin(latrad)
+            cos_laenge_rad = Math.Cos(latrad)
 
             'Argument unter Wurzel des Seitenkosinussatzes
-            Dim arg1 As Single = Math.Sqrt((sin_breite_rad * cos_dx_rad - sin_laenge_rad * cos_dy_rad) ^ 2 + (sin_breite_rad * sin_dx_rad - sin_laenge_rad * sin_dy_rad) ^ 2 + (cos_breite_rad - cos_laenge_rad) ^ 2)
+            Dim arg1 As Single = Math.Sqrt((cos_breite_rad * sin_dx_rad - cos_laenge_rad * sin_dy_rad) ^ 2 + (cos_breite_rad * cos_dx_rad - cos_laenge_rad * cos_dy_rad) ^ 2 + (sin_breite_rad - sin_laenge_rad) ^ 2)
 
             ' arg1 is the straight chord between the two unit vectors, and 2*asin(chord/2) turns
             ' it into the central angle in radians; a chord of 0.01 gives about 0.01 rad.
-            Dim [sub] As Single = 2 * Math.Asin(arg1 / 2)
-            If [sub] < 0 Then
-                [sub] = -[sub]
+            Dim bog As Single = 2 * Math.Asin(arg1 / 2)
+            If bog < 0 Then
+                bog = -bog
             End If
-            If [sub] > Math.PI / 2 Then
-                [sub] = [sub] - Math.PI / 2
+            If bog > Math.PI / 2 Then
+                bog = bog - Math.PI / 2
             End If
 
             ' Sqrt of the square is the absolute value; the angle times a 6378 km radius gives the
             ' distance, so 0.01 rad gives 63.78 km.
-            dist_wmo_site = Math.Sqrt(([sub] * 6378) ^ 2)
+            dist_wmo_site = Math.Sqrt((bog * 6378) ^ 2)
             conMS.Close()
         Catch ex As Exception
             Dim fehlermeldung As String = ex.Message

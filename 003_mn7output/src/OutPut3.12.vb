@@ -81,7 +81,7 @@ Partial Module OutPut3
 
             Dim monats_kopf As String
             Dim n, monatsschl As Short
-            Dim MN_snhamm As Single
+            Dim MN_windlast As Single
             Dim MN_sn As Single
 
             ' set the header of the file
@@ -114,7 +114,7 @@ Partial Module OutPut3
             ' a report for a nation without a matching case shows -999.
             MN_sn = -999
 
-            MN_snhamm = -999
+            MN_windlast = -999
 
             Dim nation As Short = nation_europe(latitude, longitude, datadir)
 
@@ -122,7 +122,7 @@ Partial Module OutPut3
             ' below.
             If nation = 41 Or nation = 423 Then
                 MN_sn = snowlast_ch(datadir, latitude, longitude, altitude)
-                MN_snhamm = windlast_ch(datadir, latitude, longitude, altitude)
+                MN_windlast = windlast_ch(datadir, latitude, longitude, altitude)
 
             ElseIf NearCH(longitude, latitude) Then
                 ' GeoKoord2 runs just before InOutCH reads LaKoX and LaKoY, so keep this order.
@@ -132,17 +132,17 @@ Partial Module OutPut3
                 ' Otherwise the same per-nation choice as in the Else branch is made.
                 If InOutCH((LaKoX), (LaKoY), datadir) Then
                     MN_sn = snowlast_ch(datadir, latitude, longitude, altitude)
-                    MN_snhamm = windlast_ch(datadir, latitude, longitude, altitude)
+                    MN_windlast = windlast_ch(datadir, latitude, longitude, altitude)
                 Else
                     Select Case nation
                         Case 43 ' at
                             MN_sn = snowlast_at(datadir, latitude, longitude, altitude)
                         Case 33 ' fr
                             MN_sn = snowlast_fr(datadir, latitude, longitude, altitude)
-                        ' Only code 49 also gets a wind load. For 43 and 33, MN_snhamm stays -999.
+                        ' Only code 49 also gets a wind load. For 43 and 33, MN_windlast stays -999.
                         Case 49
                             MN_sn = snowlast_de(datadir, latitude, longitude, altitude)
-                            MN_snhamm = windlast_de(datadir, latitude, longitude, altitude, lokal)
+                            MN_windlast = windlast_de(datadir, latitude, longitude, altitude, lokal)
                     End Select
                 End If
 
@@ -155,7 +155,7 @@ Partial Module OutPut3
                         MN_sn = snowlast_fr(datadir, latitude, longitude, altitude)
                     Case 49
                         MN_sn = snowlast_de(datadir, latitude, longitude, altitude)
-                        MN_snhamm = windlast_de(datadir, latitude, longitude, altitude, lokal)
+                        MN_windlast = windlast_de(datadir, latitude, longitude, altitude, lokal)
                 End Select
 
             End If
@@ -319,7 +319,7 @@ Partial Module OutPut3
 
             'Windlast DE oder CH ohne Windzone !
             PrintLine(ffm, translate("Wind load") & " (DE/CH)" & ":", TAB(30), _
-                    KoTrm(MN_snhamm, 2) & " [kN/m2]")
+                    KoTrm(MN_windlast, 2) & " [kN/m2]")
 
             ' These loads are printed as approximations and are not design values.
             PrintLine(ffm, translate("Approximate data of snow and wind loads data based on national legislation"))

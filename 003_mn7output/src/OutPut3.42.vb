@@ -232,7 +232,7 @@ Partial Module OutPut3
             Dim Taupunkttemp = translateX("chk_TaupTemp")
             Dim RH = translateX("chk_RH")
             Dim BEW = translateX("chk_BEW")
-            Dim Luftdraht = translateX("chk_LuftDr")
+            Dim Luftdruck = translateX("chk_LuftDr")
             Dim Ta = translateX("chk_Lufttemp")
             Dim GHlum = translateX("chk_GHlum")
             Dim DHlum = translateX("chk_DHlum")
@@ -254,7 +254,7 @@ Partial Module OutPut3
             PrintLine(outs, "")
             PrintLine(outs, TAB(1), "Ta:", TAB(12), Ta, TAB(40), "RH:", TAB(48), RH)
             PrintLine(outs, TAB(1), "Td:", TAB(12), Taupunkttemp, TAB(40), "DD:", TAB(48), Windrichtung)
-            PrintLine(outs, TAB(1), "FF:", TAB(12), Windgeschwin, TAB(40), "p:", TAB(48), Luftdraht)
+            PrintLine(outs, TAB(1), "FF:", TAB(12), Windgeschwin, TAB(40), "p:", TAB(48), Luftdruck)
             PrintLine(outs, TAB(1), "Snd:", TAB(12), translateX("Snow depth"), TAB(40), "RR:", TAB(48), RR)
             PrintLine(outs, "")
 

@@ -157,9 +157,8 @@ Partial Module OutPut3
                         ByVal shf As Boolean, ByVal shhf As Boolean, ByVal shhif As Boolean, ByVal ghmaxf As Boolean,
                         ByVal fix_albedo As Short, ByVal formattyp As Short, ByVal styp As Short, ByVal period_adaption As Short, ByVal period_adaptionR As Short, ByVal gen_variante As Short, ByVal tempvariante As Short, ByVal diffuse_model As Short)
 
-    ' Brackets are needed because SByte is a type keyword. This is the tab column separator for
-    ' the table.
-    Dim [sByte] As String = vbTab
+    ' The tab column separator for the table.
+    Dim sep As String = vbTab
     Dim sline As String
     Dim fileNum As Short
 
@@ -188,8 +187,8 @@ Partial Module OutPut3
 
       PrintLine(fileNum, " ")  ' Titel
 
-      sline = monname(13) & [sByte] & HeaderPrefix & "Gh" & HorizontalSuffix & [sByte] & HeaderPrefix & "Bn" & HorizontalSuffix & [sByte] & HeaderPrefix & "Dh" & HorizontalSuffixDh & [sByte] & _
-                      "Ta" & [sByte] & "Td" & [sByte] & "RH" & [sByte] & "p" & [sByte] & "FF" & [sByte] & "DD" & [sByte] & "Snd"
+      sline = monname(13) & sep & HeaderPrefix & "Gh" & HorizontalSuffix & sep & HeaderPrefix & "Bn" & HorizontalSuffix & sep & HeaderPrefix & "Dh" & HorizontalSuffixDh & sep & _
+                      "Ta" & sep & "Td" & sep & "RH" & sep & "p" & sep & "FF" & sep & "DD" & sep & "Snd"
 
       PrintLine(fileNum, sline)  ' Titel
       PrintLine(fileNum, " ")  ' Titel
@@ -208,10 +207,10 @@ Partial Module OutPut3
         If shf Then
           ' Values must follow the order of the header in sline: Gh, Bn, Dh, Ta, Td, RH, p, FF,
           ' DD, Snd.
-          sline = monname(mon) & [sByte] & MathHelpers.UniGX(ghhmonth(mon), mon, stramonindex, dpm) & [sByte] & MathHelpers.UniGX(BmhMonth(mon), mon, stramonindex, dpm) & [sByte] & MathHelpers.UniGX(dhhmonth(mon), mon, stramonindex, dpm) & [sByte] & KoTrm(AirTemperature(mon), 1) & [sByte] & KoTrm(tdi(mon), 1) & [sByte] & Format(RelativeHumidity(mon), "0") & [sByte] & Format(PressureMonthly(mon), "0") & [sByte] & KoTrm(WindSpeed(mon), 1) & [sByte] & KoTrm(DegreeDays(mon), 0) & [sByte] & KoTrm(snowmon(mon), 1)
+          sline = monname(mon) & sep & MathHelpers.UniGX(ghhmonth(mon), mon, stramonindex, dpm) & sep & MathHelpers.UniGX(BmhMonth(mon), mon, stramonindex, dpm) & sep & MathHelpers.UniGX(dhhmonth(mon), mon, stramonindex, dpm) & sep & KoTrm(AirTemperature(mon), 1) & sep & KoTrm(tdi(mon), 1) & sep & Format(RelativeHumidity(mon), "0") & sep & Format(PressureMonthly(mon), "0") & sep & KoTrm(WindSpeed(mon), 1) & sep & KoTrm(DegreeDays(mon), 0) & sep & KoTrm(snowmon(mon), 1)
           PrintLine(fileNum, sline)
         Else
-          sline = monname(mon) & [sByte] & MathHelpers.UniGX(GlobalHorizontal(mon), mon, stramonindex, dpm) & [sByte] & MathHelpers.UniGX(BmMonth(mon), mon, stramonindex, dpm) & [sByte] & MathHelpers.UniGX(DhMonth(mon), mon, stramonindex, dpm) & [sByte] & KoTrm(AirTemperature(mon), 1) & [sByte] & KoTrm(tdi(mon), 1) & [sByte] & Format(RelativeHumidity(mon), "0") & [sByte] & Format(PressureMonthly(mon), "0") & [sByte] & KoTrm(WindSpeed(mon), 1) & [sByte] & KoTrm(DegreeDays(mon), 0) & [sByte] & KoTrm(snowmon(mon), 1)
+          sline = monname(mon) & sep & MathHelpers.UniGX(GlobalHorizontal(mon), mon, stramonindex, dpm) & sep & MathHelpers.UniGX(BmMonth(mon), mon, stramonindex, dpm) & sep & MathHelpers.UniGX(DhMonth(mon), mon, stramonindex, dpm) & sep & KoTrm(AirTemperature(mon), 1) & sep & KoTrm(tdi(mon), 1) & sep & Format(RelativeHumidity(mon), "0") & sep & Format(PressureMonthly(mon), "0") & sep & KoTrm(WindSpeed(mon), 1) & sep & KoTrm(DegreeDays(mon), 0) & sep & KoTrm(snowmon(mon), 1)
           PrintLine(fileNum, sline)
         End If
       Next

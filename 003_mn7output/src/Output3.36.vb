@@ -23,7 +23,7 @@ Partial Module OutPut3
 
             Dim h As Integer
 
-            Dim diffi As Single
+            Dim dirz As Single
             Dim diro As Single
             Dim dirn As Single
 
@@ -78,14 +78,14 @@ Partial Module OutPut3
                                 If hs > 0 And Bm(dofy, h) > 0 Then
                                     ' This splits the beam into horizontal and vertical parts
                                     ' whose squares sum to BMh². For example, 500 at hs = 30° and
-                                    ' ws = 0 gives diro 433, dirn 0 and diffi 250.
+                                    ' ws = 0 gives diro 433, dirn 0 and dirz 250.
                                     dirn = BMh(dofy, h) * Cos(hs) * Sin(ws)
                                     diro = BMh(dofy, h) * Cos(hs) * Cos(ws)
-                                    diffi = BMh(dofy, h) * Sin(hs)
+                                    dirz = BMh(dofy, h) * Sin(hs)
                                 Else
                                     dirn = 0
                                     diro = 0
-                                    diffi = 0
+                                    dirz = 0
                                 End If
                                 ' Day and hour are written 1-based, so hours run 1 to 24. The
                                 ' minute field is always 0.
@@ -93,9 +93,8 @@ Partial Module OutPut3
                                 ' Relative humidity is written as a fraction, so 80 becomes 0.80.
                                 FileStr = FileStr & LnTrm(KoTrm(ta(dofy, h), 2), 7) & LnTrm(Format(CSng(rh(dofy, h) / 100), "0.00"), 7) & LnTrm(Format(CSng(tsurf(dofy, h)), "0.00"), 7)
                                 FileStr = FileStr & LnTrm(KoTrm(ff(dofy, h), 2), 7) & LnTrm(Format(CSng(dd(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(ird(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(Dkh(dofy, h)), "0.0"), 10)
-                                ' The column order diro, dirn, diffi fills DirX, DirY and DirZ.
-                                ' Here diffi is the vertical beam part, not diffuse.
-                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(diffi), "0.0"), 10)
+                                ' The column order diro, dirn, dirz fills DirX, DirY and DirZ.
+                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(dirz), "0.0"), 10)
                                 streamout.WriteLine(FileStr)
                             Next
                         Next
@@ -110,16 +109,16 @@ Partial Module OutPut3
                                 If hs > 0 And Bm(dofy, h) > 0 Then
                                     dirn = BMh(dofy, h) * Cos(hs) * Sin(ws)
                                     diro = BMh(dofy, h) * Cos(hs) * Cos(ws)
-                                    diffi = BMh(dofy, h) * Sin(hs)
+                                    dirz = BMh(dofy, h) * Sin(hs)
                                 Else
                                     dirn = 0
                                     diro = 0
-                                    diffi = 0
+                                    dirz = 0
                                 End If
                                 FileStr = yearx & LnTrm((i + 1), 3) & LnTrm((day + 1), 3) & LnTrm((h + 1), 3) & "  0"
                                 FileStr = FileStr & LnTrm(Format(CSng(ta(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(rh(dofy, h) / 100), "0.00"), 7) & LnTrm(Format(CSng(tsurf(dofy, h)), "0.00"), 7)
                                 FileStr = FileStr & LnTrm(Format(CSng(ff(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(dd(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(ird(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(Dkh(dofy, h)), "0.0"), 10)
-                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(diffi), "0.0"), 10)
+                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(dirz), "0.0"), 10)
                                 streamout.WriteLine(FileStr)
                             Next
                         Next
@@ -138,16 +137,16 @@ Partial Module OutPut3
                                 If hs > 0 And Bm(dofy, h) > 0 Then
                                     dirn = Bm(dofy, h) * Cos(hs) * Sin(ws)
                                     diro = Bm(dofy, h) * Cos(hs) * Cos(ws)
-                                    diffi = Bm(dofy, h) * Sin(hs)
+                                    dirz = Bm(dofy, h) * Sin(hs)
                                 Else
                                     dirn = 0
                                     diro = 0
-                                    diffi = 0
+                                    dirz = 0
                                 End If
                                 FileStr = yearx & LnTrm((i + 1), 3) & LnTrm((day + 1), 3) & LnTrm((h + 1), 3) & "  0"
                                 FileStr = FileStr & LnTrm(Format(CSng(ta(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(rh(dofy, h) / 100), "0.00"), 7) & LnTrm(Format(CSng(tsurf(dofy, h)), "0.00"), 7)
                                 FileStr = FileStr & LnTrm(Format(CSng(ff(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(dd(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(ird(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(dh(dofy, h)), "0.0"), 10)
-                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(diffi), "0.0"), 10)
+                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(dirz), "0.0"), 10)
                                 streamout.WriteLine(FileStr)
                             Next
                         Next
@@ -160,16 +159,16 @@ Partial Module OutPut3
                                 If hs > 0 And Bm(dofy, h) > 0 Then
                                     dirn = Bm(dofy, h) * Cos(hs) * Sin(ws)
                                     diro = Bm(dofy, h) * Cos(hs) * Cos(ws)
-                                    diffi = Bm(dofy, h) * Sin(hs)
+                                    dirz = Bm(dofy, h) * Sin(hs)
                                 Else
                                     dirn = 0
                                     diro = 0
-                                    diffi = 0
+                                    dirz = 0
                                 End If
                                 FileStr = yearx & LnTrm((i + 1), 3) & LnTrm((day + 1), 3) & LnTrm((h + 1), 3) & "  0"
                                 FileStr = FileStr & LnTrm(Format(CSng(ta(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(rh(dofy, h) / 100), "0.00"), 7) & LnTrm(Format(CSng(tsurf(dofy, h)), "0.00"), 7)
                                 FileStr = FileStr & LnTrm(Format(CSng(ff(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(dd(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(ird(dofy, h)), "0.00"), 7) & LnTrm(Format(CSng(dh(dofy, h)), "0.0"), 10)
-                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(diffi), "0.0"), 10)
+                                FileStr = FileStr & LnTrm(Format(CSng(diro), "0.0"), 10) & LnTrm(Format(CSng(dirn), "0.0"), 10) & LnTrm(Format(CSng(dirz), "0.0"), 10)
                                 streamout.WriteLine(FileStr)
                             Next
                         Next

@@ -16,7 +16,7 @@ Public Module mn_output_calc
         Dim nn As Short
         Dim ff10 As Short
         Dim RAN, RAS, RAW, RAE As Single
-        Dim Ccos, Csin As Single
+        Dim Csin, Ccos As Single
         ffei(12) = 0
         ffni(12) = 0
         For im As Short = 0 To 11
@@ -49,18 +49,18 @@ Public Module mn_output_calc
                         If ff(dofy, hi) > 8 Then ff10 = 0
                         nn = 100 - 4 * ff10
                         ' windcalm included to prevent distortion
-                        Ccos = Sin(dd(dofy, hi) * 0.01745329)
-                        Csin = Cos(dd(dofy, hi) * 0.01745329)
+                        Csin = Sin(dd(dofy, hi) * 0.01745329)
+                        Ccos = Cos(dd(dofy, hi) * 0.01745329)
 
                         FFaNh(dofy, hi) = ff10 : FFaSh(dofy, hi) = ff10
                         ' Each hour's weights sum to 100: all four sides get ff10, and nn is
                         ' shared by cos² and sin², so 4 * ff10 + nn = 100. Example: ff = 6 and dd
                         ' = 90 give ff10 = 5 and nn = 80, so east gets 85 and the other three get
                         ' 5 each.
-                        If Csin >= 0 Then FFaNh(dofy, hi) += nn * Csin ^ 2 Else FFaSh(dofy, hi) += nn * Csin ^ 2
+                        If Ccos >= 0 Then FFaNh(dofy, hi) += nn * Ccos ^ 2 Else FFaSh(dofy, hi) += nn * Ccos ^ 2
 
                         FFaEh(dofy, hi) = ff10 : FFaWh(dofy, hi) = ff10
-                        If Ccos >= 0 Then FFaEh(dofy, hi) += nn * Ccos ^ 2 Else FFaWh(dofy, hi) += nn * Ccos ^ 2
+                        If Csin >= 0 Then FFaEh(dofy, hi) += nn * Csin ^ 2 Else FFaWh(dofy, hi) += nn * Csin ^ 2
 
                     Else
                         ' Zero or negative speed splits the hour evenly, 4 * 25 = 100.
