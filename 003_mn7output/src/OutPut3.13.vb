@@ -285,9 +285,9 @@ Partial Module OutPut3
             Dim sversch As String = Sprache_output.translateX("param_RR")
 
             If shf Then
-                PrintLine(handle, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", whor) '22.07.2020 aenderung bei SW427
+                PrintLine(handle, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", whor)
             Else
-                PrintLine(handle, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", gh) '22.07.2020 aenderung bei SW427
+                PrintLine(handle, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", gh)
             End If
             PrintLine(handle, "Ta:", ";", tabb)
             PrintLine(handle, "Td:", ";", tabt)

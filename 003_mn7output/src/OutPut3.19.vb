@@ -171,7 +171,7 @@ Partial Module OutPut3
         Dim bs As String
         Dim ts As String
         Dim hsweg As String
-        Dim FnrS As String = CStr(FreeFile())
+        Dim FnrS As Short = CShort(FreeFile())
         Dim dgdm As Short
         Dim VMon As Short
         Dim RMon As Short
@@ -181,7 +181,7 @@ Partial Module OutPut3
         Dim Rhour As Integer
         Try
             'open file
-            FileOpen(CInt(FnrS), HourSaveName, OpenMode.Output)
+            FileOpen(FnrS, HourSaveName, OpenMode.Output)
 
             Select Case shf
                 Case True
@@ -200,7 +200,7 @@ Partial Module OutPut3
                                 ' Beam, global and temperature are joined with no separator. In
                                 ' this branch their widths vary with the values.
                                 ts = bs & hsweg & gs
-                                PrintLine(CInt(FnrS), TAB(0), ts, TAB(14), Format(10 * td(dofy, Vhour), "0"), TAB(19), Format(10 * ff(dofy, Vhour), "0"))
+                                PrintLine(FnrS, TAB(0), ts, TAB(14), Format(10 * td(dofy, Vhour), "0"), TAB(19), Format(10 * ff(dofy, Vhour), "0"))
                             Next
                         Next
                     Next
@@ -216,17 +216,17 @@ Partial Module OutPut3
                                 ' ends before the dew point column at TAB(14).
                                 gs = LnTrmLeft(Format(10 * ta(dofy, Rhour), "0"), 5)
                                 ts = bs & hsweg & gs
-                                PrintLine(CInt(FnrS), TAB(0), ts, TAB(14), Format(10 * td(dofy, Rhour), "0"), TAB(19), Format(10 * ff(dofy, Rhour), "0"))
+                                PrintLine(FnrS, TAB(0), ts, TAB(14), Format(10 * td(dofy, Rhour), "0"), TAB(19), Format(10 * ff(dofy, Rhour), "0"))
                             Next
                         Next
                     Next
             End Select
             'close file
-            FileClose(CInt(FnrS))
+            FileClose(FnrS)
 
             'error handler
         Catch ex As System.Exception
-            FileClose(CInt(FnrS))
+            FileClose(FnrS)
             Throw New System.Exception(ex.Message)
         End Try
     End Sub

@@ -233,24 +233,24 @@ Partial Module OutPut3
                         ' blanks leave the weather event W empty. IK is always 2 and IL always 9.
                         ' E is negated so upward radiation prints as negative, as the header
                         ' states.
-                        zeilen = LnTrm(CStr(Format(tryr, "0")), 2) & _
+                        zeilen = LnTrm(Format(tryr, "0"), 2) & _
                             LnTrm("1", 6) & _
-                            LnTrm(CStr(Format(cntr + 1, "0")), 4) & _
-                            LnTrm(CStr(Format(doy + 1, "0")), 4) & _
-                            LnTrm(CStr(Format(hod + 1, "0")), 4) & _
-                            LnTrm(CStr(Format(bew(dofy, hod), "0")), 3) & _
-                            LnTrm(CStr(Format(dd(dofy, hod), "0")), 5) & _
+                            LnTrm(Format(cntr + 1, "0"), 4) & _
+                            LnTrm(Format(doy + 1, "0"), 4) & _
+                            LnTrm(Format(hod + 1, "0"), 4) & _
+                            LnTrm(Format(bew(dofy, hod), "0"), 3) & _
+                            LnTrm(Format(dd(dofy, hod), "0"), 5) & _
                             LnTrm((KoTrm(ff(dofy, hod), 1)), 8) & _
                             LnTrm((KoTrm(ta(dofy, hod), 1)), 8) & _
                             LnTrm((KoTrm(prs(dofy, hod), 1)), 8) & _
                             LnTrm((KoTrm(mx(dofy, hod), 1)), 9) & _
-                            LnTrm(CStr(Format(rh(dofy, hod), "0")), 5) & _
+                            LnTrm(Format(rh(dofy, hod), "0"), 5) & _
                             "    " & _
                             LnTrm(CStr(h), 6) & _
-                            LnTrm(CStr(Format(dh(dofy, hod), "0")), 6) & _
+                            LnTrm(Format(dh(dofy, hod), "0"), 6) & _
                             "  2" & _
-                            LnTrm(CStr(Format(ird(dofy, hod), "0")), 5) & _
-                            LnTrm(CStr(Format(-iru(dofy, hod), "0")), 7) & _
+                            LnTrm(Format(ird(dofy, hod), "0"), 5) & _
+                            LnTrm(Format(-iru(dofy, hod), "0"), 7) & _
                             "  9"
                         PrintLine(FileNr, zeilen)
                     Next
