@@ -22,6 +22,7 @@ Partial Public Module Chain_algorithms
             ghi(12) = 0
             BmMonth(12) = 0
             DhMonth(12) = 0
+            tti(12) = 0
             ffi(12) = 0
             rho(12) = 0
 
@@ -50,6 +51,7 @@ Partial Public Module Chain_algorithms
                 ghi(m) = 0
                 BmMonth(m) = 0
                 DhMonth(m) = 0
+                tti(m) = 0
                 ffi(m) = 0
                 rho(m) = 0
 
@@ -251,7 +253,7 @@ Partial Public Module Chain_algorithms
                     tamindm(m) = -999
                 End If
 
-                If ni > 10 Then
+                If o > 10 Then
                     tamaxdm(m) /= o
                 Else
                     tamaxdm(m) = -999
