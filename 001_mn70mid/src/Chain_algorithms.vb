@@ -42,6 +42,9 @@ Partial Public Module Chain_algorithms
             Dim dummy4 As Single = pa31.fd(2)
 
         Catch ex As Exception
+            formattyp = formattyp_alt
+            tempvariante = tempvariante_alt
+            Throw
 
         End Try
 
