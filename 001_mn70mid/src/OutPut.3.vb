@@ -245,16 +245,20 @@ Partial Module OutPut
             End If
             ' Divides by design days times 24 to give a mean hourly value. With 4 cold days the
             ' divisor is 96.
-            For k = 0 To 9
-                TabGk_phpp_sum(k) = TabGk_phpp_sum(k) / (nr_cold_days * 24)
-            Next
-            TTDayPer_k_sum = TTDayPer_k_sum / (nr_cold_days * 24)
-            For k = 10 To 14
-                TabGk_phpp_sum(k) = TabGk_phpp_sum(k) / (nr_hot_days * 24)
-            Next
-            Tmittel_r = Tmittel_r / (nr_hot_days * 24)
+            If nr_cold_days > 0 Then
+                For k = 0 To 9
+                    TabGk_phpp_sum(k) = TabGk_phpp_sum(k) / (nr_cold_days * 24)
+                Next
+                TTDayPer_k_sum = TTDayPer_k_sum / (nr_cold_days * 24)
+            End If
+            If nr_hot_days > 0 Then
+                For k = 10 To 14
+                    TabGk_phpp_sum(k) = TabGk_phpp_sum(k) / (nr_hot_days * 24)
+                Next
+                Tmittel_r = Tmittel_r / (nr_hot_days * 24)
 
-            TTDayPer_c_sum = TTDayPer_c_sum / (nr_hot_days * 24)
+                TTDayPer_c_sum = TTDayPer_c_sum / (nr_hot_days * 24)
+            End If
 
             ' jj counts months with tti above 24. SDMaxM and Anz keep the warmest month and its
             ' index; on a tie the first such month wins.
@@ -364,6 +368,8 @@ Partial Module OutPut
                     connection.Close()
                 Catch ex As Exception
 
+                Finally
+                    If connection IsNot Nothing Then connection.Close()
                 End Try
 
             End If
@@ -491,6 +497,7 @@ Partial Module OutPut
                 phpp_array(k, ii, 1) = phpp_array(k, ii, 1) / phpp_runs
             Next
         Next
+        phpp_array(10, 14, 0) = phpp_array(10, 14, 0) / phpp_runs
         For ii = 0 To 4
             phpp_array(ii, 0, 0) = phpp_array(ii, 0, 0) / phpp_runs
 
@@ -501,6 +508,7 @@ Partial Module OutPut
         If phpp_array(8, 14, 1) < 0 Then phpp_array(8, 14, 1) = phpp_array(8, 14, 1) + 365
 
         snowdaysM = snowdaysM / phpp_runs
+        snowdaysMorning = snowdaysM
         Ageb = 6
         ' Ageb is fixed at 6, so only STyp and the code decide. Tabulated SIA values and STyp 6
         ' are left uncorrected.
