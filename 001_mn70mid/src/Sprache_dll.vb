@@ -110,13 +110,15 @@ Module Sprache_dll
             Dim Bestimmungsstring As String = "SELECT S.SYSTEMBESCHR FROM SYSTEMBESCHR S, BESCHRELEMENT B WHERE S.SPRACHTYP_FS = " & Language
             Bestimmungsstring = Bestimmungsstring & " AND S.BESCHRELEMENT_FS = B.BESCHRELEMENT_ID AND B.BESCHRELEMENTNAME = @ctrltagkey"
             conMS.Open()
-            Dim dbcommand_Systembeschr As New SQLiteCommand(Bestimmungsstring, conMS)
-            dbcommand_Systembeschr.Parameters.AddWithValue("@ctrltagkey", CtrlTagKey)
-            Dim dbreader_Systembeschr As SQLiteDataReader = dbcommand_Systembeschr.ExecuteReader
-            ' Only the first row is used. With no match, Item throws, the exception is caught and
-            ' "" is returned.
-            dbreader_Systembeschr.Read()
-            CtrlBeschriftung = (dbreader_Systembeschr.Item("Systembeschr"))
+            Using dbcommand_Systembeschr As New SQLiteCommand(Bestimmungsstring, conMS)
+                dbcommand_Systembeschr.Parameters.AddWithValue("@ctrltagkey", CtrlTagKey)
+                Using dbreader_Systembeschr As SQLiteDataReader = dbcommand_Systembeschr.ExecuteReader
+                    ' Only the first row is used. With no match, Item throws, the exception is
+                    ' caught and "" is returned.
+                    dbreader_Systembeschr.Read()
+                    CtrlBeschriftung = (dbreader_Systembeschr.Item("Systembeschr"))
+                End Using
+            End Using
             conMS.Close()
             Exit Function
 
