@@ -51,7 +51,7 @@ Module mn_main_calc
         Catch ex As Exception
             Dim exstr As String = ex.Message
 
-            Throw New Exception
+            Throw New Exception(exstr, ex)
         End Try
 
     End Sub
@@ -101,6 +101,9 @@ End Sub
         Dim ic As Short
         Dim im As Short
         Dim i9 As Short
+        Dim mbad As Boolean
+        Dim mt10, mt12, mt14, mth12, mth24 As Double
+        Dim mg10(4), mg12(4), mg14(4) As Double
 
         Try
             For i9 = 0 To 4
@@ -152,6 +155,11 @@ End Sub
                 JCh12(im) = 0
                 DJh12(im) = 0
                 dpm = DaysPM(im)
+                mbad = False
+                mt10 = 0 : mt12 = 0 : mt14 = 0 : mth12 = 0 : mth24 = 0
+                For ic = 0 To 4
+                    mg10(ic) = 0 : mg12(ic) = 0 : mg14(ic) = 0
+                Next
 
                 For dofm = 0 To dpm - 1
                     dofy = dofm + tnr(im + 1, sy(im + 1))
@@ -168,13 +176,13 @@ End Sub
                                 JCh12(im) += 1
                                 DJh12(im) += hdhcrit_up - ta(dofy, hi)
 
-                                tijh12 = tijh12 + ta(dofy, hi)
+                                mth12 = mth12 + ta(dofy, hi)
                             End If
                             If ta(dofy, hi) > cdhcrit Then
                                 JCh24(im) += 1
                                 DJh24(im) += ta(dofy, hi) - cdhcrit
 
-                                tijh24 = tijh24 + ta(dofy, hi)
+                                mth24 = mth24 + ta(dofy, hi)
                             End If
                         End If
                     Next hi
@@ -189,27 +197,27 @@ End Sub
                             JC10(im) += 1
                             DJ10(im) += 18 - taday(dofy)
 
-                            tij10 = tij10 + taday(dofy)
+                            mt10 = mt10 + taday(dofy)
                             For ic = 0 To 4
-                                GkvJ10(ic) += gkheld(ic, dofy)
+                                mg10(ic) += gkheld(ic, dofy)
                             Next
                         End If
                         If taday(dofy) <= 12 Then
                             JC12(im) += 1
                             DJ12(im) += 20 - taday(dofy)
 
-                            tij12 = tij12 + taday(dofy)
+                            mt12 = mt12 + taday(dofy)
                             For ic = 0 To 4
-                                GkvJ12(ic) += gkheld(ic, dofy)
+                                mg12(ic) += gkheld(ic, dofy)
                             Next
                         End If
                         If taday(dofy) <= 14 Then
                             JC14(im) += 1
                             DJ14(im) += 22 - taday(dofy)
 
-                            tij14 = tij14 + taday(dofy)
+                            mt14 = mt14 + taday(dofy)
                             For ic = 0 To 4
-                                GkvJ14(ic) += gkheld(ic, dofy)
+                                mg14(ic) += gkheld(ic, dofy)
                             Next
                         End If
                         ' Every valid day falls in exactly one of the two 18-degree sums.
@@ -223,22 +231,33 @@ End Sub
                         End If
                     Else
                         taday(dofy) = -999
-                        JC10(im) = -999
-                        DJ10(im) = -999
-                        JC12(im) = -999
-                        DJ12(im) = -999
-                        JC14(im) = -999
-                        DJ14(im) = -999
-                        JC18h(im) = -999
-                        DJ18h(im) = -999
-                        JC18c(im) = -999
-                        DJ18c(im) = -999
-                        JCh12(im) = -999
-                        DJh12(im) = -999
-                        JCh24(im) = -999
-                        DJh24(im) = -999
+                        mbad = True
                     End If
                 Next dofm
+                If mbad Then
+                    JC10(im) = -999
+                    DJ10(im) = -999
+                    JC12(im) = -999
+                    DJ12(im) = -999
+                    JC14(im) = -999
+                    DJ14(im) = -999
+                    JC18h(im) = -999
+                    DJ18h(im) = -999
+                    JC18c(im) = -999
+                    DJ18c(im) = -999
+                    JCh12(im) = -999
+                    DJh12(im) = -999
+                    JCh24(im) = -999
+                    DJh24(im) = -999
+                Else
+                    tij10 += mt10 : tij12 += mt12 : tij14 += mt14
+                    tijh12 += mth12 : tijh24 += mth24
+                    For ic = 0 To 4
+                        GkvJ10(ic) += mg10(ic)
+                        GkvJ12(ic) += mg12(ic)
+                        GkvJ14(ic) += mg14(ic)
+                    Next
+                End If
                 If JC10(im) >= 0 Then JC10(12) += JC10(im)
                 If DJ10(im) >= 0 Then DJ10(12) += DJ10(im)
                 If JC12(im) >= 0 Then JC12(12) += JC12(im)
@@ -303,6 +322,7 @@ End Sub
 
 
         Catch
+            Throw
         End Try
 
     End Sub
