@@ -1051,7 +1051,7 @@ Endxp:
                                 Ta_extr, gh_extr, RandomSeed, phpp_runs, imp_gh, imp_ta, SIndex, bn_quality, gh_quality_Ip,
                                 gh_qualityM, gh_variabilityM, gk_quality, tt_quality_Ip, gh_trendM, SHF, SHHF, SHHIF, GhMaxF,
                                 Fix_Albedo, STyp, Period_Adaption, Period_AdaptionR, Language, yearx, SHFGT5, lokal,
-                                snmax, snowdaysMorning, datadir, cdhcrit, hdhcrit_low, hdhcrit_up, phpp_type, Ta_extr, Ta_year,
+                                snmax, snowdays, datadir, cdhcrit, hdhcrit_low, hdhcrit_up, phpp_type, Ta_extr, Ta_year,
                                 WindIndex, DruckIndex, useranz, aparam, SKuerzel, taminsia, IZZone, IZRM)
 
     End Sub
