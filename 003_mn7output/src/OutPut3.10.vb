@@ -396,6 +396,9 @@ Partial Module OutPut3
             file.Close()
 
         Catch
+            Throw
+        Finally
+            file.Close()
         End Try
 
     End Sub
