@@ -94,13 +94,12 @@ Partial Module OutPut3
                 End If
 
                 If shf = False Then
-                    ' For this station type below this drynr, sdi and sdic swap columns: sdi fills
-                    ' the monthly column and sdic / damax the daily one. The else branch does the
-                    ' reverse.
+                    ' For this station type below this drynr, sdi fills the monthly column. The
+                    ' daily column always uses sdic / damax.
                     If styp = 1 And drynr < 34 Then
                         PrintLine(k, monname(j), ";", mn_output_calc.KoTrm(AirTemperature(j), 1), ";", mn_output_calc.KoTrm(minti(j), 1), ";", mn_output_calc.KoTrm(tamindm(j), 1), ";", mn_output_calc.KoTrm(tamaxdm(j), 1), ";", mn_output_calc.KoTrm(maxti(j), 1), ";", Format(RelativeHumidity(j), "0"), ";", Format(MathHelpers.UnitkWh(GlobalHorizontal(j), j, mn_output_calc.DaysPM(j)), "0"), ";", Format(sdi(j), "0"), ";", mn_output_calc.KoTrm(sdic(j) / damax, 1), ";", mn_output_calc.KoTrm(laenge, 1), ";", Format(Precipitation(j), "0"), ";", mn_output_calc.KoTrm(rdi(j), 1), ";", mn_output_calc.KoTrm(WindSpeed(j), 1), ";", Format(DegreeDays(j), "0"))
                     Else
-                        PrintLine(k, monname(j), ";", mn_output_calc.KoTrm(AirTemperature(j), 1), ";", mn_output_calc.KoTrm(minti(j), 1), ";", mn_output_calc.KoTrm(tamindm(j), 1), ";", mn_output_calc.KoTrm(tamaxdm(j), 1), ";", mn_output_calc.KoTrm(maxti(j), 1), ";", Format(RelativeHumidity(j), "0"), ";", Format(MathHelpers.UnitkWh(GlobalHorizontal(j), j, mn_output_calc.DaysPM(j)), "0"), ";", Format(sdic(j), "0"), ";", mn_output_calc.KoTrm(sdi(j) / damax, 1), ";", mn_output_calc.KoTrm(laenge, 1), ";", Format(Precipitation(j), "0"), ";", mn_output_calc.KoTrm(rdi(j), 1), ";", mn_output_calc.KoTrm(WindSpeed(j), 1), ";", Format(DegreeDays(j), "0"))
+                        PrintLine(k, monname(j), ";", mn_output_calc.KoTrm(AirTemperature(j), 1), ";", mn_output_calc.KoTrm(minti(j), 1), ";", mn_output_calc.KoTrm(tamindm(j), 1), ";", mn_output_calc.KoTrm(tamaxdm(j), 1), ";", mn_output_calc.KoTrm(maxti(j), 1), ";", Format(RelativeHumidity(j), "0"), ";", Format(MathHelpers.UnitkWh(GlobalHorizontal(j), j, mn_output_calc.DaysPM(j)), "0"), ";", Format(sdic(j), "0"), ";", mn_output_calc.KoTrm(sdic(j) / damax, 1), ";", mn_output_calc.KoTrm(laenge, 1), ";", Format(Precipitation(j), "0"), ";", mn_output_calc.KoTrm(rdi(j), 1), ";", mn_output_calc.KoTrm(WindSpeed(j), 1), ";", Format(DegreeDays(j), "0"))
                     End If
                 Else
                     ' With shf set, both sunshine columns come from sdich and global radiation
@@ -133,7 +132,7 @@ Partial Module OutPut3
             languageextra9 = Sprache_output.translateX("chk_lowEx")
             languageextra10 = Sprache_output.translateX("chk_highEx")
             languageextra11 = Sprache_output.translateX("param_MinTa")
-            languageextra12 = Sprache_output.translate("param_MaxTa")
+            languageextra12 = Sprache_output.translateX("param_MaxTa")
             languageextra13 = Sprache_output.translateX("Astronom")
             languageextra16 = Sprache_output.translateX("chk_WindR")
 
