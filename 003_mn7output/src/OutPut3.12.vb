@@ -294,7 +294,7 @@ Partial Module OutPut3
                 ' RR, RD, FF and DD stay under their headers. The per-day mean divides by a fixed
                 ' 365.
                 monats_kopf = (monname(monatsschl) & h & Format(UnitkWh(GlobalHorizontal(monatsschl), monatsschl, CShort(DaysPM(monatsschl))), "0")) & h & Format(sdic(monatsschl), "0") & h & _
-                        KoTrm(sdi(monatsschl) / 365.0, 1) & h & _
+                        KoTrm(sdic(monatsschl) / 365.0, 1) & h & _
                          h & Format(Precipitation(monatsschl), "0") & h & KoTrm(rdi(monatsschl), 1) & h & _
                          KoTrm(WindSpeed(monatsschl), 1) & h & Format(DegreeDays(monatsschl), "0")
 
@@ -353,7 +353,7 @@ Partial Module OutPut3
 
             Dim prnTadmin As String = translateX("param_MinTa")
 
-            Dim prnTadmax As String = translate("param_MaxTa")
+            Dim prnTadmax As String = translateX("param_MaxTa")
 
             Dim prnSDastr As String = translateX("Astronom")
 
