@@ -166,7 +166,7 @@ Partial Module OutPut3
             ' nr is still 12 here, so this is the annual row. The daily mean divides by a fixed
             ' 365 days, and the astronomical column is left empty.
             If shf = False Then
-                tbuffer2 = monname(nr) + tb + Format(MathHelpers.UnitkWh(GlobalHorizontal(nr), nr, CShort(DaysPM(nr))), "0") + tb + Format(sdic(nr), "0") + tb + KoTrm(CSng(sdi(nr) / 365), 1) + tb + tb + Format(Precipitation(nr), "0") + tb + Format(rdi(nr), "0") + tb + KoTrm(WindSpeed(nr), 1) + tb + Format(DegreeDays(nr), "0")
+                tbuffer2 = monname(nr) + tb + Format(MathHelpers.UnitkWh(GlobalHorizontal(nr), nr, CShort(DaysPM(nr))), "0") + tb + Format(sdic(nr), "0") + tb + KoTrm(CSng(sdic(nr) / 365), 1) + tb + tb + Format(Precipitation(nr), "0") + tb + Format(rdi(nr), "0") + tb + KoTrm(WindSpeed(nr), 1) + tb + Format(DegreeDays(nr), "0")
             Else
                 tbuffer2 = monname(nr) + tb + Format(MathHelpers.UnitkWh(ghhmonth(nr), nr, CShort(DaysPM(nr))), "0") + tb + Format(sdich(nr), "0") + tb + KoTrm(CSng(sdich(nr) / 365), 1) + tb + tb + Format(Precipitation(nr), "0") + tb + Format(rdi(nr), "0") + tb + KoTrm(WindSpeed(nr), 1) + tb + Format(DegreeDays(nr), "0")
             End If
@@ -193,7 +193,7 @@ Partial Module OutPut3
             Dim uversch As String = Sprache_output.translateX("chk_lowEx")
             Dim oversch As String = Sprache_output.translateX("chk_highEx")
             Dim mintemp As String = Sprache_output.translateX("param_MinTa")
-            Dim maxtemp As String = Sprache_output.translate("param_MaxTa")
+            Dim maxtemp As String = Sprache_output.translateX("param_MaxTa")
             Dim astro As String = Sprache_output.translateX("Astronom")
             Dim windric As String = Sprache_output.translateX("chk_WindR")
 
