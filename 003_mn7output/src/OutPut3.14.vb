@@ -161,6 +161,9 @@ Partial Module OutPut3
             s.Flush()
             s.Close()
         Catch ex As Exception
+            Throw
+        Finally
+            s.Close()
         End Try
     End Sub
     Friend Sub GeoKoord2()
