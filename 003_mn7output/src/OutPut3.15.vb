@@ -275,6 +275,7 @@ Partial Module OutPut3
             svString.Close()
 
         Catch ex As Exception
+            If svObj IsNot Nothing Then svObj.Close()
             Throw New Exception(ex.Message)
         End Try
 
