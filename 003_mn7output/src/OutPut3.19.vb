@@ -194,11 +194,11 @@ Partial Module OutPut3
                             ' hourly arrays.
                             dofy = CShort(Vdgdm + tnr(VMon + 1, sy(VMon + 1)))
                             For Vhour = 0 To 23
-                                hsweg = Format(UnitkJh(Gkh(dofy, Vhour)), "0")
-                                bs = Format(UnitkJh(BMh(dofy, Vhour)), "0")
-                                gs = Format(10 * ta(dofy, Vhour), "0")
-                                ' Beam, global and temperature are joined with no separator. In
-                                ' this branch their widths vary with the values.
+                                hsweg = LnTrmLeft(Format(UnitkJh(Gkh(dofy, Vhour)), "0"), 4)
+                                bs = LnTrmLeft(Format(UnitkJh(BMh(dofy, Vhour)), "0"), 4)
+                                gs = LnTrmLeft(Format(10 * ta(dofy, Vhour), "0"), 5)
+                                ' Beam, global and temperature are joined with no separator. Their
+                                ' fixed widths of 4 + 4 + 5 end before the TAB(14) column.
                                 ts = bs & hsweg & gs
                                 PrintLine(FnrS, TAB(0), ts, TAB(14), Format(10 * td(dofy, Vhour), "0"), TAB(19), Format(10 * ff(dofy, Vhour), "0"))
                             Next
