@@ -660,12 +660,14 @@ Partial Module OutPut3
         Next
 
         ' The last field gets no trailing separator, and the same "c" cut applies. This step
-        ' expects i >= 0, which means at least one matched parameter.
-        If Right(zf(i), 1) = "c" Then
-            hstr = Trim(Left$(zf(i), 9))
-            m1 = m1 & hstr
-        Else
-            m1 = m1 & Trim(zf(i))
+        ' is skipped when i is -1, which means no matched parameter.
+        If i >= 0 Then
+            If Right(zf(i), 1) = "c" Then
+                hstr = Trim(Left$(zf(i), 9))
+                m1 = m1 & hstr
+            Else
+                m1 = m1 & Trim(zf(i))
+            End If
         End If
 
         Return m1
