@@ -324,10 +324,9 @@ Partial Module OutPut3
                                     LnTrmLeft(Format(Bm(dofy, hi), "0"), 3)
                             End If
 
-                            ' Cloud cover is indexed by stag, the day of the month, while every
-                            ' other value here is indexed by dofy. The wind goes through Unitkn,
-                            ' as in the monthly table's [kt] column.
-                            stream(hpos) = stream(hpos) & Format(bew(stag, hi), "0") & _
+                            ' Cloud cover is indexed by dofy, like every other value here. The
+                            ' wind goes through Unitkn, as in the monthly table's [kt] column.
+                            stream(hpos) = stream(hpos) & Format(bew(dofy, hi), "0") & _
                                          LnTrmLeft(Format(Unitkn(ff(dofy, hi)), "0"), 2)
                         Next hpos
                         ' Each record is the day code, the line digit, and then the four hourly
