@@ -35,8 +35,8 @@ Partial Module OutPut3
             index4 = 100
         End If
 
-        ' Any error ends the write and closes the file number. The exception is not passed on, so
-        ' the caller gets no signal and a partly written file may remain.
+        ' Any error ends the write and closes the file number. The exception is then passed on to
+        ' the caller, and a partly written file may remain.
         Try
             index1 = FreeFile()
             FileOpen(index1, HourSaveName, OpenMode.Output)
@@ -78,6 +78,7 @@ Partial Module OutPut3
             FileClose(index1)
         Catch ex As Exception
             FileClose(index1)
+            Throw
         End Try
     End Sub
 
@@ -134,9 +135,9 @@ Partial Module OutPut3
             PrintLine(index1, tmk)
             PrintLine(index1, "")
 
-            ' Rows 0 to 11 are months and row 12 is the year. RH and pressure are rounded to whole
-            ' numbers.
-            For index = 0 To 12
+            ' Rows 0 to 11 are months; row 12, the year, follows below. RH and pressure are rounded
+            ' to whole numbers.
+            For index = 0 To 11
                 tmk = globaldefinitions.monname(index) + tB + KoTrm(globaldefinitions.ffei(index), 1) + tB + KoTrm( _
                       globaldefinitions.ffni(index), 1) + tB + KoTrm(globaldefinitions.AirTemperature(index), 1) + tB + _
                       Format(globaldefinitions.RelativeHumidity(index), "0") + tB + Format(globaldefinitions.PressureMonthly(index), "0") + tB + _
@@ -146,7 +147,7 @@ Partial Module OutPut3
             Next index
             PrintLine(index1, "")
 
-            ' Row 12 is printed again below the table, set off by a blank line.
+            ' Row 12 is printed below the table, set off by a blank line.
             index = 12
             tmk = globaldefinitions.monname(index) + tB + KoTrm(globaldefinitions.ffei(index), 1) + tB + KoTrm( _
                      globaldefinitions.ffni(index), 1) + tB + KoTrm(globaldefinitions.AirTemperature(index), 1) + tB + _
@@ -270,7 +271,7 @@ Partial Module OutPut3
                 PrintLine(index1, TAB(1), HeaderPrefix + "Gh" + HorizontalSuffix + ":", TAB(12), ziel)
             Else
                 ziel = translateX("Leg_H_Gh")
-                PrintLine(index1, TAB(1), HeaderPrefix + "Gh" + HorizontalSuffix + ":", TAB(12), ziel)
+                PrintLine(index1, TAB(1), HeaderPrefix + "Gh" + _horizontalSuffixAlt + ":", TAB(12), ziel)
             End If
 
             ziel = translateX("param_Sd")
