@@ -79,7 +79,7 @@ Partial Module OutPut3
             If shf Then
                 PrintLine(hfile, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", gh_s)
             Else
-                PrintLine(hfile, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", gh_plain_s)
+                PrintLine(hfile, HeaderPrefix & "Gh" & _horizontalSuffixAlt & ":", ";", gh_plain_s)
             End If
             PrintLine(hfile, "Sd:", ";", sd_s)
             PrintLine(hfile, "FF:", ";", ff_s)
