@@ -58,7 +58,7 @@ Partial Module OutPut3
                 PrintLine(fn, HeaderPrefix & "Bh" & HorizontalSuffix & ":", ";", status12)
                 PrintLine(fn, HeaderPrefix & "Dh" & HorizontalSuffix & ":", ";", status5)
             Else
-                PrintLine(fn, HeaderPrefix & "Bn" & HorizontalSuffix & ":", ";", status3)
+                PrintLine(fn, HeaderPrefix & "Bh" & HorizontalSuffix & ":", ";", status3)
                 PrintLine(fn, HeaderPrefix & "Dh" & HorizontalSuffix & ":", ";", status6)
             End If
             FileClose(fn)
@@ -89,8 +89,8 @@ Partial Module OutPut3
 
             'Stationsname ohne Landeskennzeichen und sstring
             'das Parameter shf ist übergeben, ob es horizontal gemittelte Werte abzuspeichern gibt
-            stastr = Right(sname, 12)
-            ' If the character 12 places from the end is a blank, the last two characters go to
+            stastr = Right(sname, 3)
+            ' If the character 3 places from the end is a blank, the last two characters go to
             ' nrstr. The last three characters, including that blank, are then dropped from the
             ' name.
             If Left(stastr, 1) = " " Then
