@@ -175,8 +175,8 @@ Partial Module OutPut3
                           TAB(12), Dh)
             End If
             PrintLine(FileNummer, TAB(0), "Lg:", TAB(12), Dd)
-            PrintLine(FileNummer, TAB(0), "Lup:", TAB(12), Lin)
-            PrintLine(FileNummer, TAB(0), "Lin:", TAB(12), Lup)
+            PrintLine(FileNummer, TAB(0), "Lup:", TAB(12), Lup)
+            PrintLine(FileNummer, TAB(0), "Lin:", TAB(12), Lin)
             PrintLine(FileNummer, "")
 
             ' The variable holds a lookup key before the call, and whatever it holds afterwards is
@@ -246,8 +246,9 @@ Partial Module OutPut3
                 ' Any failure while loading is swallowed and the file is still written from
                 ' whatever the arrays hold at that point, including rows partly overwritten before
                 ' the error.
+                Dim MNConn As SQLiteConnection = Nothing
                 Try
-                    Dim MNConn As SQLiteConnection = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
+                    MNConn = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
                     MNConn.Open()
                     Dim sitetable As String = "SELECT * FROM sia_dry"
                     Dim dataadapterP As New SQLiteDataAdapter(sitetable, MNConn)
@@ -299,6 +300,8 @@ Partial Module OutPut3
                     End If
                     MNConn.Close()
                 Catch ex As Exception
+                Finally
+                    If MNConn IsNot Nothing Then MNConn.Close()
                 End Try
             End If
             ' This header row and the units row below must keep the same number of fields as each
@@ -321,7 +324,7 @@ Partial Module OutPut3
                       "[C]", ";", _
                       "[%]", ";", _
                       "[m/s]", ";", _
-                      "[MJ/s]", ";", _
+                      "[MJ/m2]", ";", _
                       "[MJ/m2]", ";", _
                       "[MJ/m2]", ";", _
                       "[MJ/m2]", ";", _
