@@ -76,11 +76,12 @@ Partial Module OutPut3
 			' failure inside this block is caught here, so the file is still written with the
 			' values already in memory.
 			If styp = 1 And Right(skuerzel, 2) = "DN" And fix_albedo = -999 Then
+				Dim oldTa, oldGh, oldGk As Array
 				Try
-					Dim dataConnection As SQLiteConnection = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
+					Using dataConnection As SQLiteConnection = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
 					dataConnection.Open()
 					Dim sql As String = "SELECT * FROM sia_dry"
-					Dim dataAdapter As New System.Data.SQLite.SQLiteDataAdapter(sql, dataConnection)
+					Using dataAdapter As New System.Data.SQLite.SQLiteDataAdapter(sql, dataConnection)
 					Dim data As New DataTable("data")
 					dataAdapter.Fill(data)
 					' Single quotes are doubled because the DataTable filter expression delimits
@@ -94,6 +95,9 @@ Partial Module OutPut3
 					' When no row matches, nothing is overwritten. When several rows match, only
 					' the first is used.
 					If foundRows.Length > 0 Then
+						oldTa = CType(AirTemperature.Clone(), Array)
+						oldGh = CType(GlobalHorizontal.Clone(), Array)
+						oldGk = CType(MonthlyGkValues.Clone(), Array)
 						' Index 12 of each series holds the yearly mean. It is reset here because
 						' the loop below adds each month onto it.
 						MonthlyGkValues(0, 12) = 0.0
@@ -132,7 +136,14 @@ Partial Module OutPut3
 						taminsia = foundRows(0).Item("ttmink")
 					End If
 					dataConnection.Close()
+					End Using
+					End Using
 				Catch ex As Exception
+					If oldGk IsNot Nothing Then
+						Array.Copy(oldTa, AirTemperature, oldTa.Length)
+						Array.Copy(oldGh, GlobalHorizontal, oldGh.Length)
+						Array.Copy(oldGk, MonthlyGkValues, oldGk.Length)
+					End If
 				End Try
 			End If
 			PrintLine(named, "Situation = " & sitsua)
