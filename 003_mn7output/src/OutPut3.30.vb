@@ -31,10 +31,12 @@ Partial Module OutPut3
             ' printed instead.
             If (styp = 1 And Right(skuerzel, 2) = "DN" And fix_albedo = -999) Then
                 'dry for Kanton
+                Dim savedTa As Array = CType(AirTemperature.Clone(), Array)
+                Dim savedGh As Array = CType(GlobalHorizontal.Clone(), Array)
+                Dim savedGk As Array = CType(MonthlyGkValues.Clone(), Array)
                 Try
 
-                    Dim conn As SQLite.SQLiteConnection
-                    conn = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
+                    Using conn As SQLite.SQLiteConnection = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
                     conn.Open()
                     Dim strsq As String = "SELECT * FROM sia_dry"
                     Dim da As New SQLite.SQLiteDataAdapter(strsq, conn)
@@ -58,8 +60,10 @@ Partial Module OutPut3
                         ' Columns 2 to 13 hold temperature, and each further quantity starts 13
                         ' columns later (15, 28, 41, 54, 67 for January). The 13th column of each
                         ' block is never read.
+                        AirTemperature(12) = 0
                         For t = 0 To 11
                             AirTemperature(t) = rows(0)(2 + t)
+                            AirTemperature(12) += AirTemperature(t)
                             GlobalHorizontal(t) = rows(0)(2 + t + 13)
                             MonthlyGkValues(0, t) = rows(0)(2 + t + 13)
                             MonthlyGkValues(1, t) = rows(0)(2 + t + 26)
@@ -79,25 +83,32 @@ Partial Module OutPut3
                         MonthlyGkValues(2, 12) /= 12
                         MonthlyGkValues(3, 12) /= 12
                         MonthlyGkValues(4, 12) /= 12
+                        AirTemperature(12) /= 12
+                        GlobalHorizontal(12) = MonthlyGkValues(0, 12)
 
-                        ' AirTemperature(12) and GlobalHorizontal(12) are not touched by this
-                        ' block, so the annual row of those arrays keeps its earlier value.
+                        ' AirTemperature(12) is the mean of the months, and GlobalHorizontal(12)
+                        ' follows MonthlyGkValues(0, 12).
                         taminsia = rows(0)("ttmink")
 
                     End If
                     conn.Close()
+                    End Using
 
 
                 Catch ex As Exception
-
+                    Array.Copy(savedTa, AirTemperature, savedTa.Length)
+                    Array.Copy(savedGh, GlobalHorizontal, savedGh.Length)
+                    Array.Copy(savedGk, MonthlyGkValues, savedGk.Length)
                 End Try
             End If
             If (styp = 1 And Right(skuerzel, 2) = "DN" And fix_albedo = -999) Then
                 'dry for Kanton
+                Dim savedTa As Array = CType(AirTemperature.Clone(), Array)
+                Dim savedGh As Array = CType(GlobalHorizontal.Clone(), Array)
+                Dim savedGk As Array = CType(MonthlyGkValues.Clone(), Array)
                 Try
 
-                    Dim conn As SQLite.SQLiteConnection
-                    conn = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
+                    Using conn As SQLite.SQLiteConnection = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
                     conn.Open()
                     Dim strsq As String = "SELECT * FROM sia_dry"
                     Dim da As New SQLite.SQLiteDataAdapter(strsq, conn)
@@ -113,8 +124,10 @@ Partial Module OutPut3
                         MonthlyGkValues(2, 12) = 0
                         MonthlyGkValues(3, 12) = 0
                         MonthlyGkValues(4, 12) = 0
+                        AirTemperature(12) = 0
                         For t = 0 To 11
                             AirTemperature(t) = rows(0)(2 + t)
+                            AirTemperature(12) += AirTemperature(t)
                             GlobalHorizontal(t) = rows(0)(2 + t + 13)
                             MonthlyGkValues(0, t) = rows(0)(2 + t + 13)
                             MonthlyGkValues(1, t) = rows(0)(2 + t + 26)
@@ -132,15 +145,20 @@ Partial Module OutPut3
                         MonthlyGkValues(2, 12) /= 12
                         MonthlyGkValues(3, 12) /= 12
                         MonthlyGkValues(4, 12) /= 12
+                        AirTemperature(12) /= 12
+                        GlobalHorizontal(12) = MonthlyGkValues(0, 12)
 
                         taminsia = rows(0)("ttmink")
 
                     End If
                     conn.Close()
+                    End Using
 
 
                 Catch ex As Exception
-
+                    Array.Copy(savedTa, AirTemperature, savedTa.Length)
+                    Array.Copy(savedGh, GlobalHorizontal, savedGh.Length)
+                    Array.Copy(savedGk, MonthlyGkValues, savedGk.Length)
                 End Try
             End If
 
