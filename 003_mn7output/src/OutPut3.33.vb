@@ -150,8 +150,8 @@ Partial Module OutPut3
                         PrintLine(datei, monname(MN) & trennz & UniGX(GlobalHorizontal(MN), MN, stramonindex, DaysPM(MN)) & trennz & UniTX(AirTemperature(MN), tempindex))
                     End If
                 End If
-                ' Rows 0 and 1 are followed by an extra blank line before the remaining rows.
-                If MN = 1 Then PrintLine(datei, "")
+                ' Rows 0 to 11 are followed by an extra blank line before row 12.
+                If MN = 11 Then PrintLine(datei, "")
             Next MN
 
             PrintLine(datei, "")
