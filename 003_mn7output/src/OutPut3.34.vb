@@ -245,6 +245,8 @@ Partial Module OutPut3
             ESPFile.Flush()
             ESPFile.Close()
         Catch ex As Exception
+            ESPFile.Close()
+            Throw
         End Try
 
     End Sub
