@@ -192,7 +192,7 @@ Partial Module OutPut3
             If shf Then
                 ' TAB(12) starts every legend text at column 12, so labels longer than 11
                 ' characters push their text further right.
-                PrintLine(monsave, TAB(0), HeaderPrefix + "Bn" + HorizontalSuffixDh + ":", TAB(12), ghstringHor)
+                PrintLine(monsave, TAB(0), HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", TAB(12), ghstringHor)
                 PrintLine(monsave, TAB(0), HeaderPrefix + "DirX,Y,Z" + HorizontalSuffix + ":", TAB(12), dirxyzstringHor)
             Else
                 PrintLine(monsave, TAB(0), HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", TAB(12), ghstring)
@@ -234,11 +234,13 @@ Partial Module OutPut3
     ''' </summary>
     Public Sub solar_ripp_output(ByVal hoursavename As String, ByVal shf As Boolean, ByVal formattyp As Short, _
                                  ByVal sname As String, ByVal flneigdeg As Single, ByVal flazideg As Single, ByVal useranz As Short, ByVal paramx As ParameterSet, ByVal strahlindex As Short)
+        Dim filestream As System.IO.FileStream = Nothing
+        Dim streamwriter As System.IO.StreamWriter = Nothing
         Try
             ' FileMode.Create overwrites an existing file of this name and creates one if none
             ' exists. Closing the writer at the end also closes this stream.
-            Dim filestream As New System.IO.FileStream(hoursavename, System.IO.FileMode.Create, IO.FileAccess.Write, System.IO.FileShare.Write)
-            Dim streamwriter As New System.IO.StreamWriter(filestream)
+            filestream = New System.IO.FileStream(hoursavename, System.IO.FileMode.Create, IO.FileAccess.Write, System.IO.FileShare.Write)
+            streamwriter = New System.IO.StreamWriter(filestream)
             Dim j, m As Short
             Dim i, d As Integer
             Dim st As String
@@ -278,6 +280,12 @@ Partial Module OutPut3
 
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            If streamwriter IsNot Nothing Then
+                streamwriter.Close()
+            ElseIf filestream IsNot Nothing Then
+                filestream.Close()
+            End If
         End Try
     End Sub
 
