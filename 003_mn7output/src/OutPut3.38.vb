@@ -153,11 +153,13 @@ Partial Module OutPut3
         Dim k, l As Single
         Dim DC As Single
         Dim m As Single = 0.63103426
+        Dim fs As IO.FileStream = Nothing
+        Dim fw As IO.StreamWriter = Nothing
 
         Try
             ' FileMode.Create truncates an existing file of this name.
-            Dim fs As New IO.FileStream(hoursavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
-            Dim fw As New IO.StreamWriter(fs)
+            fs = New IO.FileStream(hoursavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
+            fw = New IO.StreamWriter(fs)
             ' HourIndex is a module field, so it must be reset here. Without the reset, a second
             ' call would continue counting from the previous run and shift the phase of the Temp
             ' curve.
@@ -218,6 +220,14 @@ Partial Module OutPut3
             fw.Close()
 
         Catch ex As Exception
+            Try
+                If fw IsNot Nothing Then
+                    fw.Close()
+                ElseIf fs IsNot Nothing Then
+                    fs.Close()
+                End If
+            Catch
+            End Try
             ' Callers receive a plain Exception that carries only the message, without the
             ' original type or stack trace.
             Throw New Exception(ex.Message)
