@@ -100,6 +100,8 @@ End Sub
 ''' description", followed by 1230 data rows.
 ''' </summary>
 Public Sub GalneLio_Output(ByVal hoursavename As String, ByVal stramonindex As Short, ByVal hsdata As ModelData.mnd_class1.HourlyDataSet)
+    Dim fs As System.IO.FileStream = Nothing
+    Dim sw As System.IO.StreamWriter = Nothing
     Try
         Dim i As Short
 
@@ -107,8 +109,8 @@ Public Sub GalneLio_Output(ByVal hoursavename As String, ByVal stramonindex As S
         Dim helps As String
 
         ' FileMode.Create replaces any existing file of this name.
-        Dim fs As System.IO.FileStream = New System.IO.FileStream(hoursavename, System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.Write)
-        Dim sw As System.IO.StreamWriter = New System.IO.StreamWriter(fs)
+        fs = New System.IO.FileStream(hoursavename, System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.Write)
+        sw = New System.IO.StreamWriter(fs)
 
 
         ' Schreiben des Dateiheaders
@@ -162,6 +164,11 @@ Public Sub GalneLio_Output(ByVal hoursavename As String, ByVal stramonindex As S
 
     Catch ex As Exception
         Dim ErrorMessage As String = ex.Message
+        Try
+            If sw IsNot Nothing Then sw.Close()
+            If fs IsNot Nothing Then fs.Close()
+        Catch
+        End Try
         Throw New Exception(ErrorMessage)
     End Try
 
