@@ -281,8 +281,8 @@ Partial Module OutPut3
                 mnames = mnames + text_neigb
             End If
             ' The Gh text built above is written here, before the Ta line.
+            If taimp = 0 Or imp_gh = 0 Then PrintLine(ip, mnames)
             If taimp = 0 Then
-                PrintLine(ip, mnames)
                 mnames = translate("lbl_tl_nearest") + ": " + "Ta: "
                 i = 0
                 If NStatTaFlag <> 99 Then
