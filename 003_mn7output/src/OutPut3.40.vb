@@ -334,7 +334,6 @@ Partial Module OutPut3
 
             PrintLine(pf, XLine)
 
-            PrintLine(pf, TAB(0), "Ta:", TAB(10), Talable, TAB(44), "RH:", TAB(54), RHlable)
             PrintLine(pf, TAB(0), "Ta:", TAB(10), Talable)
 
 
