@@ -268,6 +268,8 @@ Partial Module OutPut3
             srm.Flush()
             srm.Close()
         Catch ex As Exception
+            srm.Close()
+            Throw
         End Try
 
     End Sub
