@@ -96,7 +96,7 @@ Partial Module OutPut3
             ' This writes indices 0 to 12, so monname, DaysPM and every monthly array need at
             ' least 13 entries. monname(13) is used as the first header cell.
             For dd = 0 To 12
-                If dd = 12 Then s1 = ""
+                If dd = 12 Then PrintLine(pcamon, "")
                 ' shf switches the Gh, Dh and Bn sources between the ghhmonth/dhhmonth/BmhMonth
                 ' arrays and the GlobalHorizontal/DhMonth/BmMonth arrays. The other columns are
                 ' the same in both branches.
@@ -306,9 +306,10 @@ Partial Module OutPut3
 
         Dim m As Short
         Dim dat As String
+        Dim fs As System.IO.FileStream = Nothing
         Try
             ' FileMode.Create truncates an existing file of this name.
-            Dim fs As New System.IO.FileStream(minusavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
+            fs = New System.IO.FileStream(minusavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
             Dim sr As New System.IO.StreamWriter(fs)
 
             ' This sets a shared separator that other code can see after the call. The header is
@@ -389,7 +390,7 @@ Partial Module OutPut3
                         Else
                             ' At the year's edges the missing neighbour is replaced by the current
                             ' hour. The curve is then flat over that half hour.
-                            If dofy < 365 Then
+                            If dofy < tnr(12, sy(12)) + DaysPM(11) - 1 Then
                                 tb = td(dofy + 1, 0)
                                 ffb = ff(dofy + 1, 0)
                             Else
@@ -518,6 +519,7 @@ Partial Module OutPut3
             sr.Close()
 
         Catch ex As Exception
+            If fs IsNot Nothing Then fs.Close()
             Throw New Exception(ex.Message)
         End Try
 
