@@ -22,8 +22,8 @@ Partial Module OutPut3
         Try
             Dim td1, td2, tm, ff2, ff1, ffx, vPV, vTa, vGh, vDh, vGk, vDk, vGcs As Single
             ' FileMode.Create replaces any existing file of that name.
-            Dim MStr_stream As New IO.FileStream(minusavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
-            Dim FFAK As New IO.StreamWriter(MStr_stream)
+            Using MStr_stream As New IO.FileStream(minusavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
+            Using FFAK As New IO.StreamWriter(MStr_stream)
             ' Rows are joined with Chr(9) directly, so header and rows line up only while Trennz
             ' is a tab.
             Trennz = Chr(9)
@@ -61,9 +61,9 @@ Partial Module OutPut3
                             td2 = td(dofy, h + 1)
                             ff2 = ff(dofy, h + 1)
                         Else
-                            ' When dofy is 365, the current hour stands in for the missing next
-                            ' hour, so interpolation stays flat there.
-                            If dofy < 365 Then
+                            ' On the last day of the year, the current hour stands in for the
+                            ' missing next hour, so interpolation stays flat there.
+                            If d < 11 Or d0 < dpm - 1 Then
                                 td2 = td(dofy + 1, 0)
                                 ff2 = ff(dofy + 1, 0)
                             Else
@@ -236,6 +236,8 @@ Partial Module OutPut3
 
             FFAK.Flush()
             FFAK.Close()
+            End Using
+            End Using
         Catch ex As Exception
             ' Callers get a plain Exception holding only the message; the original type and stack
             ' trace are not kept.
@@ -254,8 +256,8 @@ Partial Module OutPut3
         Dim g0x, gdn, gD, sWG, sWV, sT, gdx, sGE_hr, sChill, sBt As Single
         Try
             Dim td1, td2, tm, ff2, ff1, ffx, vPV, vTa, vGh, vDh, vGk, vDk, vGcs As Single
-            Dim MStr_stream As New IO.FileStream(minusavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
-            Dim FFAK As New IO.StreamWriter(MStr_stream)
+            Using MStr_stream As New IO.FileStream(minusavename, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Write)
+            Using FFAK As New IO.StreamWriter(MStr_stream)
             Trennz = Chr(9)
             s = sname
             FFAK.WriteLine(s)
@@ -288,7 +290,7 @@ Partial Module OutPut3
                             td2 = td(dofy, h + 1)
                             ff2 = ff(dofy, h + 1)
                         Else
-                            If dofy < 365 Then
+                            If d < 11 Or d0 < dpm - 1 Then
                                 td2 = td(dofy + 1, 0)
                                 ff2 = ff(dofy + 1, 0)
                             Else
@@ -433,6 +435,8 @@ Partial Module OutPut3
             Next
             FFAK.Flush()
             FFAK.Close()
+            End Using
+            End Using
         Catch ex As Exception
             Throw New System.Exception(ex.Message)
         End Try
