@@ -18,6 +18,8 @@ Partial Module OutPut3
         ' This label is kept only when yearx is at least 2020 and scenX is above 3, since every
         ' other path overwrites it.
         Dim year As String = "1991-2010"
+        Dim monfs As FileStream = Nothing
+        Dim monstr As StreamWriter = Nothing
 
         Try
 
@@ -44,8 +46,6 @@ Partial Module OutPut3
             End If
 
 
-            Dim monfs As FileStream
-            Dim monstr As StreamWriter
             Dim monCharLoc As Short = 0
             ' FileMode.Create replaces an existing file of the same name.
             monfs = New FileStream(savename, FileMode.Create, FileAccess.Write, FileShare.Write)
@@ -126,6 +126,11 @@ Partial Module OutPut3
 
 
         Catch ex As Exception
+            If monstr IsNot Nothing Then
+                monstr.Close()
+            ElseIf monfs IsNot Nothing Then
+                monfs.Close()
+            End If
             ' Callers get a new Exception that carries only the message; the original type and
             ' stack trace are not passed on.
             Throw New Exception(ex.Message)
@@ -259,7 +264,7 @@ Partial Module OutPut3
 
             '***** Data
             If shf = True Then
-                PrintLine(n, monname(13), ";", "Ta", ";", "Rh", ";", "FF", ";", HeaderPrefix & "Gh" & _horizontalSuffixAlt, ";", "DD") 'Monname 13 ersetzt die Zeile
+                PrintLine(n, monname(13), ";", "Ta", ";", "Rh", ";", "FF", ";", HeaderPrefix & "Gh" & HorizontalSuffix, ";", "DD") 'Monname 13 ersetzt die Zeile
                 ' The units row follows the same column order as the header and the data lines.
                 PrintLine(n, "", ";", "[C]", ";", "[%]", ";", "[m/s]", ";", "[kWh/m2]", ";", "[Grad]")
             Else
