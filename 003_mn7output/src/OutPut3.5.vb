@@ -36,10 +36,12 @@ Partial Module OutPut3
         Dim bog As Single
         Dim dist As Single
         Dim myStationname As String = ""
+        Dim myConn As SQLiteConnection = Nothing
+        Dim myConBenutzer As SQLiteConnection = Nothing
 
         Try
             'Meteonorm-Datenbank öffnen
-            Dim myConn As SQLiteConnection = Meteonorm7Connection(datadir)
+            myConn = Meteonorm7Connection(datadir)
             myConn.Open()
             sqlselect = "SELECT * FROM mn70_stations WHERE wmonr = @wmonr"
             Dim commandD As SQLiteCommand = New SQLiteCommand(sqlselect, myConn)
@@ -87,7 +89,7 @@ Partial Module OutPut3
 
                 'Benutzerstationen 2014
                 'Datenbank öffnen
-                Dim myConBenutzer As SQLiteConnection = GenericConnection(userdir, "stnuser2013.sqlite")
+                myConBenutzer = GenericConnection(userdir, "stnuser2013.sqlite")
                 myConBenutzer.Open()
                 sqlselect = "SELECT * FROM KS_USER WHERE guid = @guid"
                 Dim commandBenutzer As SQLiteCommand = New SQLiteCommand(sqlselect, myConBenutzer)
@@ -127,6 +129,8 @@ Partial Module OutPut3
 
         Catch ex As Exception
             ' Any exception in either lookup gives an empty label instead of reaching the caller.
+            If myConn IsNot Nothing Then myConn.Close()
+            If myConBenutzer IsNot Nothing Then myConBenutzer.Close()
             myDistStationname = ""
         End Try
 
@@ -154,10 +158,11 @@ Partial Module OutPut3
         Dim myStationname As String
         Dim dist As Single
         Dim current_point_dist As Single
+        Dim myConn As SQLiteConnection = Nothing
 
         Try
             'Meteonorm-Datenbank öffnen
-            Dim myConn As SQLiteConnection = Meteonorm7Connection(datadir)
+            myConn = Meteonorm7Connection(datadir)
             myConn.Open()
             sqlselect = "SELECT * FROM mn70_stations WHERE wmonr = @wmonr"
             Dim commandD As SQLiteCommand = New SQLiteCommand(sqlselect, myConn)
@@ -194,6 +199,7 @@ Partial Module OutPut3
 
             ' -999 can be told apart from a real distance, which is never negative because of the
             ' absolute value above.
+            If myConn IsNot Nothing Then myConn.Close()
             Return -999
 
         End Try
