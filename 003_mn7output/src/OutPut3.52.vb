@@ -82,9 +82,9 @@ Partial Module OutPut3
                 sw = ""
             End If
 
-            ' Outside the US, the two-character suffix goes into the Country field and State stays
+            ' Outside the box, the two-character suffix goes into the Country field and State stays
             ' empty.
-            If us <> "US" Then
+            If us = "" Then
                 us = sw
                 sw = ""
             End If
@@ -176,7 +176,9 @@ Partial Module OutPut3
             ss7.Flush()
             ss7.Close()
         Catch ex As Exception
-
+            Throw
+        Finally
+            ss7.Close()
         End Try
 
     End Sub
