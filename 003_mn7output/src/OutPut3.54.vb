@@ -73,8 +73,8 @@ Partial Module OutPut3
                 PrintLine(fileno, "G_Bh:", ";", BhMonat)
                 PrintLine(fileno, "G_Dh:", ";", DhMonat)
             End If
-            PrintLine(fileno, "Lup:", ";", LinMonat)
-            PrintLine(fileno, "Lin:", ";", LupMonat)
+            PrintLine(fileno, "Lup:", ";", LupMonat)
+            PrintLine(fileno, "Lin:", ";", LinMonat)
             FileClose(fileno)
         Catch exc As Exception
             FileClose(fileno)
@@ -165,8 +165,8 @@ Partial Module OutPut3
                 PrintLine(fileno, TAB(0), "G_Bh:", TAB(12), BhMonat)
                 PrintLine(fileno, TAB(0), "G_Dh:", TAB(12), DhMonat)
             End If
-            PrintLine(fileno, TAB(0), "Lup:", TAB(12), LinMonat)
-            PrintLine(fileno, TAB(0), "Lin:", TAB(12), LupMonat)
+            PrintLine(fileno, TAB(0), "Lup:", TAB(12), LupMonat)
+            PrintLine(fileno, TAB(0), "Lin:", TAB(12), LinMonat)
 
             PrintLine(fileno, "")
             unitLabel = "Strahlungin"
