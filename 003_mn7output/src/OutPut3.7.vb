@@ -18,12 +18,13 @@ Partial Module OutPut3
     Public Sub output_test(ByVal hoursavename As String, ByVal shf As Boolean, ByVal formattyp As Short, ByVal sname As String, _
                            ByVal flneigdeg As Single, ByVal flazideg As Single, ByVal useranz As Short, _
                            ByVal paramx As ModelData.mnd_class1.ParameterSet, ByVal strahlindex As Short)
+        Dim fs1 As FileStream = Nothing
         Try
 
             Dim monat As Short
             Dim zw As String
             ' FileMode.Create replaces any existing file at hoursavename.
-            Dim fs1 As FileStream = New FileStream(hoursavename, FileMode.Create, FileAccess.Write, FileShare.Write)
+            fs1 = New FileStream(hoursavename, FileMode.Create, FileAccess.Write, FileShare.Write)
 
             Dim outstream As StreamWriter = New StreamWriter(fs1)
             If shf Then
@@ -91,7 +92,10 @@ Partial Module OutPut3
             outstream.Flush()
             outstream.Close()
 
-        Catch ex As Exception : End Try
+        Catch ex As Exception
+            If fs1 IsNot Nothing Then fs1.Close()
+            Throw
+        End Try
 
     End Sub
 
