@@ -127,11 +127,11 @@ Partial Module OutPut3
             Else
                 If shf = True Then
                     PrintLine(outid, HeaderPrefix + "Gk" + HorizontalSuffix + ":", ";", buff8)
-                    PrintLine(outid, HeaderPrefix + "Dk" + HorizontalSuffix + ":", ";", buff9)
+                    PrintLine(outid, HeaderPrefix + "Dk" + HorizontalSuffixDh + ":", ";", buff9)
                     PrintLine(outid, HeaderPrefix + "Bn" + HorizontalSuffix + ":", ";", buff6)
                 Else
                     PrintLine(outid, HeaderPrefix + "Gk" + HorizontalSuffix + ":", ";", buffa)
-                    PrintLine(outid, HeaderPrefix + "Dk" + HorizontalSuffix + ":", ";", buffb)
+                    PrintLine(outid, HeaderPrefix + "Dk" + HorizontalSuffixDh + ":", ";", buffb)
                     PrintLine(outid, HeaderPrefix + "Bn" + HorizontalSuffix + ":", ";", buff7)
                 End If
             End If
