@@ -9,11 +9,11 @@ Partial Module OutPut3
 
     Public Sub DYNBILOutput(ByVal savename As String, ByVal shf As Boolean, ByVal tzone As Single)
 
+        Dim outfile As FileStream = Nothing
+        Dim streamout As StreamWriter = Nothing
         Try
 
             Dim FileStr As String
-            Dim outfile As FileStream
-            Dim streamout As StreamWriter
 
             ' FileMode.Create replaces any existing file at savename.
             outfile = New FileStream(savename, FileMode.Create, FileAccess.Write, FileShare.Write)
@@ -179,6 +179,14 @@ Partial Module OutPut3
             streamout.Flush()
             streamout.Close()
         Catch e As Exception
+            Try
+                If streamout IsNot Nothing Then
+                    streamout.Close()
+                ElseIf outfile IsNot Nothing Then
+                    outfile.Close()
+                End If
+            Catch
+            End Try
             ' Callers get a plain Exception that carries only the message text, not the original
             ' type.
             Throw New Exception(e.Message)
