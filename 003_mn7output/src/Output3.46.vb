@@ -32,10 +32,12 @@ Partial Module OutPut3
         BrillFak_s = 0.0F
         G_ex_S = 0.0F
 
+        Dim minusave As FileStream = Nothing
+        Dim minusaveW As StreamWriter = Nothing
         Try
             ' FileMode.Create truncates an existing file of the same name.
-            Dim minusave As New FileStream(minusavename, FileMode.Create, FileAccess.Write, FileShare.Write)
-            Dim minusaveW As New StreamWriter(minusave)
+            minusave = New FileStream(minusavename, FileMode.Create, FileAccess.Write, FileShare.Write)
+            minusaveW = New StreamWriter(minusave)
 
             Trennz = vbTab
             minustr = sname
@@ -90,7 +92,7 @@ Partial Module OutPut3
                         Else
                             ' On the last day there is no following day, so the hour's own value
                             ' is reused. The slope toward the end of the year is then flat.
-                            If dofy < 365 Then
+                            If Not (mon = 11 And day = dpm - 1) Then
                                 TD_N = TD(dofy + 1, 0)
                                 FF_N = FF(dofy + 1, 0)
                             Else
@@ -296,6 +298,11 @@ Partial Module OutPut3
             minusaveW.Close()
 
         Catch ex As Exception
+            If minusaveW IsNot Nothing Then
+                minusaveW.Close()
+            ElseIf minusave IsNot Nothing Then
+                minusave.Close()
+            End If
             ' Only the message is passed on. Callers receive a plain Exception, not the original
             ' type or stack trace.
             Throw New Exception(ex.Message)
@@ -336,7 +343,7 @@ period_adaption, period_adaptionR)
                 ' selects which monthly arrays supply them.
                 If shf Then
                     PrintLine(monsavenum, monname(mon) + trennzm + KoTrm(AirTemperature(mon), 1) + trennzm + KoTrm(RelativeHumidity(mon), 1) + trennzm + _
-                    Format(ghhmonth(mon) - dhhmonth(mon), "0") + trennzm + Format(DhMonth(mon), "0") + trennzm + Format(irdmon(mon), "0") + trennzm + Format(irumon(mon), "0"))
+                    Format(ghhmonth(mon) - dhhmonth(mon), "0") + trennzm + Format(dhhmonth(mon), "0") + trennzm + Format(irdmon(mon), "0") + trennzm + Format(irumon(mon), "0"))
 
                 Else
                     PrintLine(monsavenum, monname(mon) + trennzm + KoTrm(AirTemperature(mon), 1) + trennzm + KoTrm(RelativeHumidity(mon), 1) + trennzm + _
@@ -393,8 +400,8 @@ period_adaption, period_adaptionR)
                 PrintLine(monsavenum, TAB(0), "G_Dh:", TAB(12), Eg_Dh)
 
             End If
-            PrintLine(monsavenum, TAB(0), "Lup:", TAB(12), Eg_Lin)
-            PrintLine(monsavenum, TAB(0), "Lin:", TAB(12), Eg_Lup)
+            PrintLine(monsavenum, TAB(0), "Lin:", TAB(12), Eg_Lin)
+            PrintLine(monsavenum, TAB(0), "Lup:", TAB(12), Eg_Lup)
 
             PrintLine(monsavenum, "")
             monstr = "Strahlungin"
