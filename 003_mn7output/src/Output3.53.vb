@@ -135,6 +135,7 @@ Partial Module OutPut3
             PrintLine(FileNr, "")
             ' The TRY type comes from the last character of SKuerzel: N gives mean year, s extreme
             ' summer, w extreme winter.
+            hoehe = "Art des TRY    : "
             If Right(SKuerzel, 1) = "N" Then hoehe = "Art des TRY    : mittleres Jahr"
             If Right(SKuerzel, 1) = "s" Then hoehe = "Art des TRY    : extremer Sommer"
             If Right(SKuerzel, 1) = "w" Then hoehe = "Art des TRY    : extremer Winter"
