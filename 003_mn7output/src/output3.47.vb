@@ -130,9 +130,9 @@ Partial Module OutPut3
             Dim tmz As XElement = xml.Descendants("Timezone").First
             ' A tzone of exactly 0 takes the Else branch and gets a "-" sign.
             If tzone > 0 Then
-                tmz.Value = "+" & Format(Fix(tzone), "00") & ":" & Format((tzone - Fix(tzone)) * 0.6, "00")
+                tmz.Value = "+" & Format(Fix(tzone), "00") & ":" & Format((tzone - Fix(tzone)) * 60, "00")
             Else
-                tmz.Value = "-" & Format(Fix(-tzone), "00") & ":" & Format((-tzone - Fix(-tzone)) * 0.6, "00")
+                tmz.Value = "-" & Format(Fix(-tzone), "00") & ":" & Format((-tzone - Fix(-tzone)) * 60, "00")
             End If
             '
             Dim wxl As XElement = xml.Descendants("Lon").First
@@ -294,10 +294,12 @@ Partial Module OutPut3
             Dim dummy2 As String
             If diffuse_model = 0 Then dummy2 = "Perez" Else dummy2 = "BRL"
             ' Notes are matched by document position. Zero-based positions 2 and 3, and 10 onward,
-            ' get the radiation model. The rest get only the version text.
+            ' get the radiation model. Position 0 keeps the temperature model; the rest get only
+            ' the version text.
             For Each ntx As XElement In xml.Descendants("Notes")
                 Select Case n0
-                    Case 0, 1, 4, 5, 6, 7, 8, 9
+                    Case 0
+                    Case 1, 4, 5, 6, 7, 8, 9
                         ntx.Value = "Meteonorm " & datadir_city
                     Case Else
                         ntx.Value = "Radiation model: " & dummy2 & "; " & "Meteonorm " & datadir_city
@@ -341,8 +343,8 @@ Partial Module OutPut3
                         PrintLine(fRh, dofy, hn, "0", "0", KoTrm(rh(dofy, hn), 1))
                         If shf Then
                             ' The first file gets the beam part as global minus diffuse. With shf
-                            ' set, global comes from the Gkh array.
-                            PrintLine(fGh, dofy, hn, "0", "0", KoTrm(Gkh(dofy, hn) - dh(dofy, hn), 0))
+                            ' set, global and diffuse come from the Gkh and Dkh arrays.
+                            PrintLine(fGh, dofy, hn, "0", "0", KoTrm(Gkh(dofy, hn) - Dkh(dofy, hn), 0))
                             PrintLine(fdh, dofy, hn, "0", "0", KoTrm(Dkh(dofy, hn), 0))
                         Else
                             PrintLine(fGh, dofy, hn, "0", "0", KoTrm(Gh(dofy, hn) - dh(dofy, hn), 0))
@@ -400,7 +402,7 @@ Partial Module OutPut3
                 If shf Then
                     ' With shf set, the radiation columns come from ghhmonth and dhhmonth instead
                     ' of GlobalHorizontal.
-                    PrintLine(iFileNr, monname(i), ";", KoTrm(AirTemperature(i), 1), ";", KoTrm(RelativeHumidity(i), 1), ";", Format(ghhmonth(i) - dhhmonth(i), "0"), ";", Format(DhMonth(i), "0"), ";", Format(irdmon(i), "0"), ";", Format(irumon(i), "0"), ";", KoTrm(BeamIrradiance(i), 1), ";", Format(DegreeDays(i), "0"), ";", KoTrm(WindSpeed(i), 1), ";", Format(Precipitation(i), "0"))
+                    PrintLine(iFileNr, monname(i), ";", KoTrm(AirTemperature(i), 1), ";", KoTrm(RelativeHumidity(i), 1), ";", Format(ghhmonth(i) - dhhmonth(i), "0"), ";", Format(dhhmonth(i), "0"), ";", Format(irdmon(i), "0"), ";", Format(irumon(i), "0"), ";", KoTrm(BeamIrradiance(i), 1), ";", Format(DegreeDays(i), "0"), ";", KoTrm(WindSpeed(i), 1), ";", Format(Precipitation(i), "0"))
                 Else
                     PrintLine(iFileNr, monname(i), ";", KoTrm(AirTemperature(i), 1), ";", KoTrm(RelativeHumidity(i), 1), ";", Format(GlobalHorizontal(i) - DhMonth(i), "0"), ";", Format(DhMonth(i), "0"), ";", Format(irdmon(i), "0"), ";", Format(irumon(i), "0"), ";", KoTrm(BeamIrradiance(i), 1), ";", Format(DegreeDays(i), "0"), ";", KoTrm(WindSpeed(i), 1), ";", Format(Precipitation(i), "0"))
                 End If
@@ -433,8 +435,8 @@ Partial Module OutPut3
                 PrintLine(iFileNr, "G_Bh:", ";", leg3)
                 PrintLine(iFileNr, "G_Dh:", ";", leg1)
             End If
-            PrintLine(iFileNr, "Lup:", ";", Linw)
-            PrintLine(iFileNr, "Lin:", ";", Liym)
+            PrintLine(iFileNr, "Lin:", ";", Linw)
+            PrintLine(iFileNr, "Lup:", ";", Liym)
             FileClose(iFileNr)
         Catch ex As Exception
             Dim msg As String = ex.Message
