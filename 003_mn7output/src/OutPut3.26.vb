@@ -345,8 +345,8 @@ Partial Module OutPut3
                 PrintLine(fn, "G_Dh:", ";", sdhk)
             End If
             PrintLine(fn, "Lg:", ";", sghlk)
-            PrintLine(fn, "Lup:", ";", siug)
-            PrintLine(fn, "Lin:", ";", siud)
+            PrintLine(fn, "Lup:", ";", siud)
+            PrintLine(fn, "Lin:", ";", siug)
             FileClose(fn)
 
         Catch ex As Exception
