@@ -193,7 +193,7 @@ Partial Module OutPut3
             PrintLine(stream, translateX("Leg_Legende"))
             tTa = translateX("chk_Lufttemp") : tRR = translateX("param_RR") : tSd = translateX("param_Sd") : tFF = translateX("chk_Windg")
             tRH = translateX("chk_RH") : tRD = translateX("chk_RD") : tTaLowEx = translateX("chk_lowEx") : tTaHighEx = translateX("chk_highEx")
-            tTamin = translateX("param_MinTa") : tTamax = translate("param_MaxTa")
+            tTamin = translateX("param_MinTa") : tTamax = translateX("param_MaxTa")
             tSda = translateX("Astronom") : tDD = translateX("chk_WindR")
             PrintLine(stream, "Ta:", ";", tTa)
             PrintLine(stream, "RH:", ";", tRH)

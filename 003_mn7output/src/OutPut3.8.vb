@@ -139,7 +139,7 @@ Partial Module OutPut3
             Dim feu7 As String = translateX("chk_lowEx")
             Dim feu8 As String = translateX("chk_highEx")
             Dim feu9 As String = translateX("param_MinTa")
-            Dim feu10 As String = translate("param_MaxTa")
+            Dim feu10 As String = translateX("param_MaxTa")
             Dim feu11 As String = translateX("Astronom")
 
             Dim feu12 As String = translateX("chk_WindR")
