@@ -243,10 +243,12 @@ Partial Module OutPut3
             ' Reference values are loaded only when all three conditions hold. Otherwise the table
             ' is written from the arrays as they stand.
             If styp = 1 And Right(skuerzel, 2) = "DN" And fix_albedo = -999 Then
-                ' Any failure while loading is swallowed and the file is still written from
-                ' whatever the arrays hold at that point, including rows partly overwritten before
-                ' the error.
+                ' A failure while loading puts the arrays back as they were, and the file is
+                ' written from them.
                 Dim MNConn As SQLiteConnection = Nothing
+                Dim savedTa As Array = CType(AirTemperature.Clone(), Array)
+                Dim savedGh As Array = CType(GlobalHorizontal.Clone(), Array)
+                Dim savedGk As Array = CType(MonthlyGkValues.Clone(), Array)
                 Try
                     MNConn = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
                     MNConn.Open()
@@ -268,13 +270,14 @@ Partial Module OutPut3
                         MonthlyGkValues(2, 12) = 0
                         MonthlyGkValues(3, 12) = 0
                         MonthlyGkValues(4, 12) = 0
+                        AirTemperature(12) = 0
                         For i% = 0 To 11
                             ' The row holds blocks of 13 columns starting at column 2, and only
                             ' the first 12 of each block are read. For month i = 3 this reads
                             ' temperature from column 5, Gh from 18, and indices 1 to 4 from 31,
-                            ' 44, 57 and 70. Entry 12 of AirTemperature and GlobalHorizontal is
-                            ' not touched here.
+                            ' 44, 57 and 70.
                             AirTemperature(i%) = datarowP(0)(2 + i%)
+                            AirTemperature(12) += AirTemperature(i%)
                             GlobalHorizontal(i%) = datarowP(0)(2 + i% + 13)
                             MonthlyGkValues(0, i%) = datarowP(0)(2 + i% + 13)
                             MonthlyGkValues(1, i%) = datarowP(0)(2 + i% + 13 + 13)
@@ -294,12 +297,17 @@ Partial Module OutPut3
                         MonthlyGkValues(2, 12) /= 12
                         MonthlyGkValues(3, 12) /= 12
                         MonthlyGkValues(4, 12) /= 12
+                        AirTemperature(12) /= 12
+                        GlobalHorizontal(12) = MonthlyGkValues(0, 12)
                         ' taminsia is passed ByVal, so this value only reaches the "Ta Min" line
                         ' written at the end of this method.
                         taminsia = datarowP(0)("ttmink")
                     End If
                     MNConn.Close()
                 Catch ex As Exception
+                    Array.Copy(savedTa, AirTemperature, savedTa.Length)
+                    Array.Copy(savedGh, GlobalHorizontal, savedGh.Length)
+                    Array.Copy(savedGk, MonthlyGkValues, savedGk.Length)
                 Finally
                     If MNConn IsNot Nothing Then MNConn.Close()
                 End Try
