@@ -318,9 +318,14 @@ Partial Module OutPut
 
 
             ' For STyp 1 with a code ending in "DN" and no fixed albedo, tabulated values from
-            ' sia_dry overwrite the computed temperatures and radiation. An exception is
-            ' swallowed, leaving any values already written, and the run continues.
+            ' sia_dry overwrite the computed temperatures and radiation. An exception puts the
+            ' arrays back as they were, and the run continues.
             If STyp = 1 And Right(SKuerzel, 2) = "DN" And Fix_Albedo = -999 Then
+                Dim savedTi As Array = CType(tti.Clone(), Array)
+                Dim savedGhi As Array = CType(ghi.Clone(), Array)
+                Dim savedGk As Array = CType(MonGkHel.Clone(), Array)
+                Dim savedTab As Array = CType(TabGk_phpp_sum.Clone(), Array)
+                Dim savedTaminS As Single = taminsiaS, savedTaminT As Single = taminsiaT
                 Try
                     connection = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
                     connection.Open()
@@ -367,7 +372,11 @@ Partial Module OutPut
                     End If ' dr
                     connection.Close()
                 Catch ex As Exception
-
+                    Array.Copy(savedTi, tti, savedTi.Length)
+                    Array.Copy(savedGhi, ghi, savedGhi.Length)
+                    Array.Copy(savedGk, MonGkHel, savedGk.Length)
+                    Array.Copy(savedTab, TabGk_phpp_sum, savedTab.Length)
+                    taminsiaS = savedTaminS : taminsiaT = savedTaminT
                 Finally
                     If connection IsNot Nothing Then connection.Close()
                 End Try
