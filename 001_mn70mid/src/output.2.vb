@@ -820,7 +820,11 @@ FinishOutput:
             ' Only database stations of type 1 with a "DN" code and no fixed albedo take tabulated
             ' reference values. Every other station keeps the generated figures.
             If STyp = 1 And Right(SKuerzel, 2) = "DN" And Fix_Albedo = -999 Then
-
+                Dim savedTi As Array = CType(tti.Clone(), Array)
+                Dim savedGhi As Array = CType(ghi.Clone(), Array)
+                Dim savedGk As Array = CType(MonGkHel.Clone(), Array)
+                Dim savedKline As Array = CType(kline.Clone(), Array)
+                Dim savedTaminS As Single = taminsiaS, savedTaminT As Single = taminsiaT
                 Try
                     conn = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
                     conn.Open()
@@ -871,6 +875,13 @@ FinishOutput:
                     conn.Close()
 
                 Catch ex As Exception
+                    Array.Copy(savedTi, tti, savedTi.Length)
+                    Array.Copy(savedGhi, ghi, savedGhi.Length)
+                    Array.Copy(savedGk, MonGkHel, savedGk.Length)
+                    Array.Copy(savedKline, kline, savedKline.Length)
+                    taminsiaS = savedTaminS : taminsiaT = savedTaminT
+                Finally
+                    If conn IsNot Nothing Then conn.Close()
                 End Try
 
             End If
