@@ -110,10 +110,14 @@ Partial Module OutPut3
             ' code has no matching row, or any step fails, the computed values stay and the report
             ' is still written.
             If styp = 1 And Right(skuerzel, 2) = "DN" And fix_albedo = -999 Then
+                Dim sqlconnect As Data.SQLite.SQLiteConnection = Nothing
+                Dim savedTa As Array = CType(AirTemperature.Clone(), Array)
+                Dim savedGh As Array = CType(GlobalHorizontal.Clone(), Array)
+                Dim savedGk As Array = CType(MonthlyGkValues.Clone(), Array)
                 Try
                     Dim selquerystring As String
                     Dim selquery As String
-                    Dim sqlconnect As Data.SQLite.SQLiteConnection = mn7_dataconnection.SQLiteMNConnectionFactory.Meteonorm7Connection(globaldefinitions.datadir)
+                    sqlconnect = mn7_dataconnection.SQLiteMNConnectionFactory.Meteonorm7Connection(globaldefinitions.datadir)
                     sqlconnect.Open()
                     ' The whole table is loaded and then filtered in memory with DataTable.Select.
                     selquerystring = "SELECT * FROM sia_dry"
@@ -129,8 +133,9 @@ Partial Module OutPut3
                     row = dt.Select(selquery, "Kuerzel DESC", Data.DataViewRowState.CurrentRows)
 
                     ' Only the twelve monthly temperatures and the five irradiation rows are
-                    ' replaced here. AirTemperature(12), tij10/12/14, GkvJ10/12/14 and the
-                    ' heating-day and degree-day arrays keep their computed values.
+                    ' replaced here, and AirTemperature(12) becomes their mean. tij10/12/14,
+                    ' GkvJ10/12/14 and the heating-day and degree-day arrays keep their computed
+                    ' values.
                     If row.Length > 0 Then
 
                         ' Index 12 holds the annual value. It is zeroed here so the loop below can
@@ -140,6 +145,7 @@ Partial Module OutPut3
                         MonthlyGkValues(2, 12) = 0
                         MonthlyGkValues(3, 12) = 0
                         MonthlyGkValues(4, 12) = 0
+                        AirTemperature(12) = 0
 
                         ' Row layout is 13 columns per quantity, starting at column 2, so the 13th
                         ' column of each block is skipped. For m = 0 the reads are temperature
@@ -147,6 +153,7 @@ Partial Module OutPut3
                         ' MonthlyGkValues(0, m) come from the same column.
                         For m = 0 To 11
                             AirTemperature(m) = CSng(row(0)(2 + m))
+                            AirTemperature(12) += AirTemperature(m)
                             GlobalHorizontal(m) = CSng(row(0)(2 + m + 13))
                             MonthlyGkValues(0, m) = CSng(row(0)(2 + m + 13))
                             MonthlyGkValues(1, m) = CSng(row(0)(2 + m + 26))
@@ -169,6 +176,8 @@ Partial Module OutPut3
                         MonthlyGkValues(2, 12) = MonthlyGkValues(2, 12) / 12
                         MonthlyGkValues(3, 12) = MonthlyGkValues(3, 12) / 12
                         MonthlyGkValues(4, 12) = MonthlyGkValues(4, 12) / 12
+                        AirTemperature(12) /= 12
+                        GlobalHorizontal(12) = MonthlyGkValues(0, 12)
                         ' This replaces the Ta Min shown in the header. Because taminsia is ByVal,
                         ' the caller's value is unchanged.
                         taminsia = CSng(row(0)("ttmink"))
@@ -176,7 +185,11 @@ Partial Module OutPut3
 
                     sqlconnect.Close()
                 Catch ex As Exception
-
+                    Array.Copy(savedTa, AirTemperature, savedTa.Length)
+                    Array.Copy(savedGh, GlobalHorizontal, savedGh.Length)
+                    Array.Copy(savedGk, MonthlyGkValues, savedGk.Length)
+                Finally
+                    If sqlconnect IsNot Nothing Then sqlconnect.Close()
                 End Try
             End If
             Dim snowlasta As Single
