@@ -176,6 +176,34 @@ namespace DllAccess.Tests
         }
 
         [Fact]
+        public void Format6RecordsTakeTheCloudCoverOfTheirOwnDay()
+        {
+            using (var site = Site.Bern())
+            {
+                var result = Calculate(site, 6);
+
+                var lines = File.ReadAllLines(Output(result, OutputDataTimeFormatCodes.Hour, Path.Combine(site.Dir, "bern.dat")));
+
+                // six records a day: day code and record digit, then 19 characters for each of four
+                // hours, the 17th of them the cloud cover; February, which must not repeat January
+                for (int day = 31; day < 59; day++)
+                    for (int hour = 0; hour < 24; hour++)
+                        Assert.Equal(result.NHourly[day, hour].ToString("0", CultureInfo.InvariantCulture), lines[day * 6 + hour / 4].Substring(4 + hour % 4 * 19 + 16, 1));
+            }
+        }
+
+        [Fact]
+        public void Format34StationFileGivesTheMinutesOfAHalfHourTimeZone()
+        {
+            using (var site = new Site("New Delhi", 28.61f, 77.21f, 216, 5.5f))
+            {
+                var file = Output(Calculate(site, 34), OutputDataTimeFormatCodes.Hour, Path.Combine(site.Dir, "delhi.dat"));
+
+                Assert.Contains("<Timezone>+05:30</Timezone>", File.ReadAllText(Path.ChangeExtension(file, ".xml")));
+            }
+        }
+
+        [Fact]
         public void EveryFormatWritesItsFilesInEveryResolutionItHas()
         {
             // the codes of output_m; those that output_h has too write hours, code 1 also days
