@@ -45,9 +45,9 @@ Partial Module OutPut3
       PrintLine(fileNum, monname(13), ";", "Ta", ";", "H_GvN", ";", "H_GvE", ";", "H_GvS", ";", "H_GvW", ";", "H_Gh", ";", "Td", ";", "Tsky", ";", "FF")
       PrintLine(fileNum, "", ";", "[C]", ";", "[kWh/m2]", ";", "[kWh/m2]", ";", "[kWh/m2]", ";", "[kWh/m2]", ";", "[kWh/m2]", ";", "[C]", ";", "[C]", ";", "[m/s]")
 
-      Dim Ta_mon_y, GvE_mon_y, GvS_mon_y, GvW_mon_y, GvN_mon_y, Gh_mon_y, Td_mon_y, Tsky_mon_y As Single
+      Dim Ta_mon_y, GvN_mon_y, GvE_mon_y, GvS_mon_y, GvW_mon_y, Gh_mon_y, Td_mon_y, Tsky_mon_y As Single
 
-      Ta_mon_y = 0.0 : GvE_mon_y = 0.0 : GvS_mon_y = 0.0 : GvW_mon_y = 0.0 : GvN_mon_y = 0.0 : Gh_mon_y = 0.0 : Td_mon_y = 0.0 : Tsky_mon_y = 0.0
+      Ta_mon_y = 0.0 : GvN_mon_y = 0.0 : GvE_mon_y = 0.0 : GvS_mon_y = 0.0 : GvW_mon_y = 0.0 : Gh_mon_y = 0.0 : Td_mon_y = 0.0 : Tsky_mon_y = 0.0
 
       For mon = 0 To 11
         ' Columns take phpp_array indices 1 to 8 in order, with the last index fixed at 1,
@@ -55,10 +55,10 @@ Partial Module OutPut3
         ' to whole kWh/m2.
         PrintLine(fileNum, monname(mon), ";", KoTrm(phpp_array(1, mon, 1), 1), ";", Format(MathHelpers.UnitkWh(phpp_array(2, mon, 1), mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(phpp_array(3, mon, 1), mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(phpp_array(4, mon, 1), mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(phpp_array(5, mon, 1), mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(phpp_array(6, mon, 1), mon, DaysPM(mon)), "0"), ";", KoTrm(phpp_array(7, mon, 1), 1), ";", KoTrm(phpp_array(8, mon, 1), 1), ";", KoTrm(WindSpeed(mon), 1))
         Ta_mon_y += phpp_array(1, mon, 1)
-        GvE_mon_y += phpp_array(2, mon, 1)
-        GvS_mon_y += phpp_array(3, mon, 1)
-        GvW_mon_y += phpp_array(4, mon, 1)
-        GvN_mon_y += phpp_array(5, mon, 1)
+        GvN_mon_y += phpp_array(2, mon, 1)
+        GvE_mon_y += phpp_array(3, mon, 1)
+        GvS_mon_y += phpp_array(4, mon, 1)
+        GvW_mon_y += phpp_array(5, mon, 1)
         Gh_mon_y += phpp_array(6, mon, 1)
         Td_mon_y += phpp_array(7, mon, 1)
         Tsky_mon_y += phpp_array(8, mon, 1)
@@ -70,10 +70,10 @@ Partial Module OutPut3
       ' of 0 for six months and 20 for six gives 10, whatever the month lengths. Radiation sums
       ' stay in the raw units of phpp_array until UnitkWh converts them in the annual row.
       Ta_mon_y /= 12
+      GvN_mon_y /= 12
       GvE_mon_y /= 12
       GvS_mon_y /= 12
       GvW_mon_y /= 12
-      GvN_mon_y /= 12
       Gh_mon_y /= 12
       Td_mon_y /= 12
       Tsky_mon_y /= 12
@@ -81,7 +81,7 @@ Partial Module OutPut3
       ' The annual row converts the mean with mon 12 and DaysPM(12), so DaysPM must have an
       ' entry at index 12. Wind is not averaged here: WindSpeed(12) must already hold the annual
       ' value.
-      PrintLine(fileNum, monname(mon), ";", KoTrm(Ta_mon_y, 1), ";", Format(MathHelpers.UnitkWh(GvE_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(GvS_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(GvW_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(GvN_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(Gh_mon_y, mon, DaysPM(mon)), "0"), ";", KoTrm(Td_mon_y, 1), ";", KoTrm(Tsky_mon_y, 1), ";", KoTrm(WindSpeed(mon), 1))
+      PrintLine(fileNum, monname(mon), ";", KoTrm(Ta_mon_y, 1), ";", Format(MathHelpers.UnitkWh(GvN_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(GvE_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(GvS_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(GvW_mon_y, mon, DaysPM(mon)), "0"), ";", Format(MathHelpers.UnitkWh(Gh_mon_y, mon, DaysPM(mon)), "0"), ";", KoTrm(Td_mon_y, 1), ";", KoTrm(Tsky_mon_y, 1), ";", KoTrm(WindSpeed(mon), 1))
 
 
       PrintLine(fileNum, "")
