@@ -76,7 +76,7 @@ Partial Module OutPut3
 			' failure inside this block is caught here, so the file is still written with the
 			' values already in memory.
 			If styp = 1 And Right(skuerzel, 2) = "DN" And fix_albedo = -999 Then
-				Dim oldTa, oldGh, oldGk As Array
+				Dim savedTa, savedGh, savedGk As Array
 				Try
 					Using dataConnection As SQLiteConnection = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
 					dataConnection.Open()
@@ -95,9 +95,9 @@ Partial Module OutPut3
 					' When no row matches, nothing is overwritten. When several rows match, only
 					' the first is used.
 					If foundRows.Length > 0 Then
-						oldTa = CType(AirTemperature.Clone(), Array)
-						oldGh = CType(GlobalHorizontal.Clone(), Array)
-						oldGk = CType(MonthlyGkValues.Clone(), Array)
+						savedTa = CType(AirTemperature.Clone(), Array)
+						savedGh = CType(GlobalHorizontal.Clone(), Array)
+						savedGk = CType(MonthlyGkValues.Clone(), Array)
 						' Index 12 of each series holds the yearly mean. It is reset here because
 						' the loop below adds each month onto it.
 						MonthlyGkValues(0, 12) = 0.0
@@ -139,10 +139,10 @@ Partial Module OutPut3
 					End Using
 					End Using
 				Catch ex As Exception
-					If oldGk IsNot Nothing Then
-						Array.Copy(oldTa, AirTemperature, oldTa.Length)
-						Array.Copy(oldGh, GlobalHorizontal, oldGh.Length)
-						Array.Copy(oldGk, MonthlyGkValues, oldGk.Length)
+					If savedGk IsNot Nothing Then
+						Array.Copy(savedTa, AirTemperature, savedTa.Length)
+						Array.Copy(savedGh, GlobalHorizontal, savedGh.Length)
+						Array.Copy(savedGk, MonthlyGkValues, savedGk.Length)
 					End If
 				End Try
 			End If
