@@ -74,9 +74,9 @@ namespace meteonorm7DllAccess
         }
 
         public static DoublePoint GetReflection(double azimuth, double inclination, DoublePoint sunPosition) {
-            mnd_class1.pa2 temp = Sonne.reflex(Helpers.DegreesToRadians(sunPosition.X), Helpers.DegreesToRadians(sunPosition.Y), Helpers.DegreesToRadians(azimuth), Helpers.DegreesToRadians(inclination));
-            if (!(temp.fd[2] > 0) || !(sunPosition.Y > 0)) return null;
-            return new DoublePoint(temp.fd[0], temp.fd[1]);
+            mnd_class1.pa2 reflection = Sonne.reflex(Helpers.DegreesToRadians(sunPosition.X), Helpers.DegreesToRadians(sunPosition.Y), Helpers.DegreesToRadians(azimuth), Helpers.DegreesToRadians(inclination));
+            if (!(reflection.fd[2] > 0) || !(sunPosition.Y > 0)) return null;
+            return new DoublePoint(reflection.fd[0], reflection.fd[1]);
         }
     }
 }

@@ -684,7 +684,7 @@ namespace meteonorm7DllAccess
             globaldefinitions.gcsi = JoinMonthlyAndYearlyValueInArray(result.GcMonthly, result.GcYearly);
             globaldefinitions.tli = JoinMonthlyAndYearlyValueInArray(result.TlMonthly, result.TlYearly);
             globaldefinitions.rho = JoinMonthlyAndYearlyValueInArray(result.RhoMonthly, result.RhoYearly);
-            globaldefinitions.rdi = Array.ConvertAll(JoinMonthlyAndYearlyValueInArray(result.RdMonthly, result.RdYearly), element => element);
+            globaldefinitions.rdi = JoinMonthlyAndYearlyValueInArray(result.RdMonthly, result.RdYearly);
             globaldefinitions.snowmon = JoinMonthlyAndYearlyValueInArray(result.SnowMonthly, result.SnowYearly);
             globaldefinitions.ghex = JoinMonthlyAndYearlyValueInArray(result.G0hMonthly, result.G0hYearly);
             globaldefinitions.pvm = JoinMonthlyAndYearlyValueInArray(result.PVMonthly, result.PVYearly);
@@ -770,7 +770,7 @@ namespace meteonorm7DllAccess
         {
             if (values == null || values.Count <= index)
             {
-                return -999;
+                return (short)LegacyValueExtensions.NullValue;
             }
             return values[index];
         }

@@ -98,11 +98,11 @@ namespace meteonorm7DllAccess
         /// <param name="acknowledgeTimeReference"></param>
         public static DoublePoint[] Get15MinSunPosition(double latitude, double longitude, double? altitude, int year, double timezone, double timereference, bool acknowledgeTimeReference)
         {
-            int minutesInYear = ((DateTime.IsLeapYear(year)) ? 366 : 365) * 24 * 4;
-            DoublePoint[] results = new DoublePoint[minutesInYear];
+            int quarterHoursInYear = ((DateTime.IsLeapYear(year)) ? 366 : 365) * 24 * 4;
+            DoublePoint[] results = new DoublePoint[quarterHoursInYear];
             ModelData.mnd_class1.get_sp_data15 values = ModelData.mnd_module2.get_solar_position_15min(latitude, longitude, altitude.AsNonNullable(), timezone, timereference, year, acknowledgeTimeReference);
  
-            for (int i = 0; i < minutesInYear; i++)
+            for (int i = 0; i < quarterHoursInYear; i++)
             {
                 results[i] = new DoublePoint(Helpers.RadiansToDegrees(values.fd[0, i]), Helpers.RadiansToDegrees(values.fd[1, i]));
             }
@@ -121,13 +121,13 @@ namespace meteonorm7DllAccess
         /// <param name="acknowledgeTimeReference"></param>
         public static Dictionary<DateTime, DoublePoint> GetHourlySunPositionWithDates(double latitude, double longitude, double? altitude, int year, double timezone, double timereference, bool acknowledgeTimeReference)
         {
-            DoublePoint[] x = GetHourlySunPosition(latitude, longitude, altitude, year, timezone, timereference, acknowledgeTimeReference);
-            Dictionary<DateTime, DoublePoint> result = new Dictionary<DateTime, DoublePoint>(x.Length);
+            DoublePoint[] sunPositions = GetHourlySunPosition(latitude, longitude, altitude, year, timezone, timereference, acknowledgeTimeReference);
+            Dictionary<DateTime, DoublePoint> result = new Dictionary<DateTime, DoublePoint>(sunPositions.Length);
             DateTime begin = new DateTime(year,1,1);
  
-            for (int i = 0; i < x.Length; i++)
+            for (int i = 0; i < sunPositions.Length; i++)
             {
-                result.Add(begin.AddHours(i), x[i]);
+                result.Add(begin.AddHours(i), sunPositions[i]);
             }
  
             return result;

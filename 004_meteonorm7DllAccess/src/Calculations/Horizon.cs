@@ -24,11 +24,11 @@ namespace meteonorm7DllAccess.Calculations
             }
 
             int gridWidth = (int)Math.Truncate(3601 * Math.Cos((lat + 1) / 57.296));
-            int x0 = Math.Max(0, (int)((longitude - lon) * (gridWidth / 3d)) - 300);
+            int gridStartWidth = Math.Max(0, (int)((longitude - lon) * (gridWidth / 3d)) - 300);
             int gridEndWidth = Math.Min(gridWidth, (int)((longitude - lon) * (gridWidth / 3d)) + 300);
             int gridStartHeight = Math.Max(0, (int)((latitude - lat) * 1200.3) - 300);
             int gridEndHeight = Math.Min(3600, (int)((latitude - lat) * 1200.3) + 300);
-            int gridWidthInZzz = gridEndWidth - x0;
+            int gridWidthInZzz = gridEndWidth - gridStartWidth;
             int gridHeightInZzz = gridEndHeight - gridStartHeight;
 
             var zzz = new short[gridWidthInZzz, gridHeightInZzz];
@@ -36,10 +36,10 @@ namespace meteonorm7DllAccess.Calculations
             // Read horizon from DTM file
             using (var bReader = new BinaryReader(File.OpenRead(dtmFilePath)))
             {
-                int temp1 = (gridStartHeight * gridWidth + x0) * 2;
+                int firstRowByteOffset = (gridStartHeight * gridWidth + gridStartWidth) * 2;
                 for (var yIndex = 0; yIndex < gridHeightInZzz; yIndex++)
                 {
-                    bReader.BaseStream.Seek(temp1 + (yIndex * gridWidth * 2), SeekOrigin.Begin);
+                    bReader.BaseStream.Seek(firstRowByteOffset + (yIndex * gridWidth * 2), SeekOrigin.Begin);
 
                     for (var xIndex = 0; xIndex < gridWidthInZzz; xIndex++)
                     {
@@ -120,14 +120,14 @@ namespace meteonorm7DllAccess.Calculations
                     dx = Math.Min(dx, gridWidth - 1);
                     dy = Math.Min(dy, gridHeight - 1);
 
-                    double tempInDegree = (180 * Math.Atan((zzz[dx, dy] - ph) / distance)) / Math.PI;
+                    double elevationInDegrees = (180 * Math.Atan((zzz[dx, dy] - ph) / distance)) / Math.PI;
 
-                    if (tempInDegree <= horizon[i])
+                    if (elevationInDegrees <= horizon[i])
                     {
                         continue;
                     }
 
-                    horizon[i] = (short)Math.Round(tempInDegree);
+                    horizon[i] = (short)Math.Round(elevationInDegrees);
                     horizonDistance[i] = radius;
                 }
             }
@@ -151,33 +151,33 @@ namespace meteonorm7DllAccess.Calculations
             return;
         }
 
-        private static void FilterSpike1(ref short[] horizonTmp)
+        private static void FilterSpike1(ref short[] horizon)
         {
             for (int i=1; i<359; i++)
             {
-                if ((horizonTmp[i] - horizonTmp[i - 1] > 2) && (horizonTmp[i] - horizonTmp[i + 1] > 2))
+                if ((horizon[i] - horizon[i - 1] > 2) && (horizon[i] - horizon[i + 1] > 2))
                 {
-                    horizonTmp[i] = (short)(0.5 * (horizonTmp[i - 1] + horizonTmp[i + 1]));
+                    horizon[i] = (short)(0.5 * (horizon[i - 1] + horizon[i + 1]));
                 }
             }
 
             return;
         }
 
-        private static void FilterSpike234(ref short[] horizonTmp, int maxDeg, int n) // 1,2-Spike mit Länge 2)
+        private static void FilterSpike234(ref short[] horizon, int maxDeg, int n) // 1,2-Spike mit Länge 2)
         {
             for (int i = 1; i < maxDeg; i++)
             {
-                bool status = (
-                        ((horizonTmp[i] - horizonTmp[i - 1]) > (n + 1))
-                    &&  ((horizonTmp[i + 1] - horizonTmp[i - 1]) > (n + 1))
-                    &&  ((horizonTmp[i + (n - 2)] - horizonTmp[i + n]) > (n + 1))
-                    &&  ((horizonTmp[i + (n - 1)] - horizonTmp[i + n]) > (n + 1))
+                bool isSpike = (
+                        ((horizon[i] - horizon[i - 1]) > (n + 1))
+                    &&  ((horizon[i + 1] - horizon[i - 1]) > (n + 1))
+                    &&  ((horizon[i + (n - 2)] - horizon[i + n]) > (n + 1))
+                    &&  ((horizon[i + (n - 1)] - horizon[i + n]) > (n + 1))
                 );
 
-                if (status)
+                if (isSpike)
                 {
-                    AdjustHorizon(ref horizonTmp, i, n);
+                    AdjustHorizon(ref horizon, i, n);
                     i += n - 1;
                 }
             }
@@ -185,22 +185,22 @@ namespace meteonorm7DllAccess.Calculations
             return;
         }
 
-        private static void FilterSpike5(ref short[] horizonTmp)
+        private static void FilterSpike5(ref short[] horizon)
         {
             for (int i = 1; i < 355; i++)
             {
-                bool status = (
-                        ((horizonTmp[i] - horizonTmp[i - 1]) > 6) 
-                    &&  ((horizonTmp[i + 1] - horizonTmp[i - 1]) > 6) 
-                    &&  ((horizonTmp[i + 2] - horizonTmp[i - 1]) > 6)
-                    &&  ((horizonTmp[i + 2] - horizonTmp[i + 5]) > 6) 
-                    &&  ((horizonTmp[i + 3] - horizonTmp[i + 5]) > 6) 
-                    &&  ((horizonTmp[i + 4] - horizonTmp[i + 5]) > 6)
+                bool isSpike = (
+                        ((horizon[i] - horizon[i - 1]) > 6) 
+                    &&  ((horizon[i + 1] - horizon[i - 1]) > 6) 
+                    &&  ((horizon[i + 2] - horizon[i - 1]) > 6)
+                    &&  ((horizon[i + 2] - horizon[i + 5]) > 6) 
+                    &&  ((horizon[i + 3] - horizon[i + 5]) > 6) 
+                    &&  ((horizon[i + 4] - horizon[i + 5]) > 6)
                 );
 
-                if (status)
+                if (isSpike)
                 {
-                    AdjustHorizon(ref horizonTmp, i, 5);
+                    AdjustHorizon(ref horizon, i, 5);
                     //add + (n-1) because in adjust we adjust i+1
                     i += 4;
                 }
@@ -210,12 +210,12 @@ namespace meteonorm7DllAccess.Calculations
         }
 
         // avoid use of start index which contains "high space" 
-        private static void AdjustHorizon(ref short[] horizonTmp, int deg, int n)
+        private static void AdjustHorizon(ref short[] horizon, int deg, int n)
         {
-            horizonTmp[deg] = (short)(0.5 * (horizonTmp[deg - 1] + horizonTmp[deg + 2]));
+            horizon[deg] = (short)(0.5 * (horizon[deg - 1] + horizon[deg + 2]));
             for (int i = 1; i < n; i++)
             {
-                horizonTmp[deg + i] = horizonTmp[deg];
+                horizon[deg + i] = horizon[deg];
             }
 
             return;
