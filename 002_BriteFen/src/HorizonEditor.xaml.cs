@@ -973,7 +973,7 @@ namespace BriteFen
         /// <returns></returns>
         private Ellipse GetCircleAtPoint(HorizonPoint point, int width, Brush color, Effect effect = null)
         {
-            Ellipse el = new Ellipse
+            return new Ellipse
                          {
                              Width = width,
                              Height = width,
@@ -983,7 +983,6 @@ namespace BriteFen
                              Effect = effect,
                              Margin = new Thickness(GetX(point) - width/2.0,GetY(point) - width/2.0,0,0),
                          };
-            return el;
         }
 
         /// <summary>
