@@ -15,8 +15,8 @@ Partial Public Module Chain_algorithms
             Dim meteoss_de As f26282_17s
             Dim meteoss_1y As f8762_17s
             Dim meteosm_de As f39_16s
-            Dim Tamax As Single
             Dim TaMin As Single
+            Dim Tamax As Single
             Dim fnr As Int16
 
 
@@ -87,12 +87,12 @@ Partial Public Module Chain_algorithms
                             dofy = dofm + tnr(mth + 1, sy(mth + 1))
                             taday(dofy) = 0
                             ghdm(dofy) = 0
-                            ' These are sentinels. Any hour below 50 replaces Tamax and any hour
-                            ' above -40 replaces TaMin, so Tamax ends as the daily minimum and
-                            ' TaMin as the daily maximum. A day whose hours all stay at or above
+                            ' These are sentinels. Any hour below 50 replaces TaMin and any hour
+                            ' above -40 replaces Tamax, so TaMin ends as the daily minimum and
+                            ' Tamax as the daily maximum. A day whose hours all stay at or above
                             ' 50 keeps 50.
-                            Tamax = 50
-                            TaMin = -40
+                            TaMin = 50
+                            Tamax = -40
                             hi = 0
                             Do While (hi <= 23)
                                 ' Records are read through one running index in strict year,
@@ -129,21 +129,20 @@ Partial Public Module Chain_algorithms
                                 ghdm(dofy) += Gh(dofy, hi)
 
 
-                                If ta(dofy, hi) < Tamax Then
-                                    Tamax = ta(dofy, hi)
-                                End If
-                                If ta(dofy, hi) > TaMin Then
+                                If ta(dofy, hi) < TaMin Then
                                     TaMin = ta(dofy, hi)
+                                End If
+                                If ta(dofy, hi) > Tamax Then
+                                    Tamax = ta(dofy, hi)
                                 End If
                                 ' One listing line per hour gives the year, month, day of year and
                                 ' hour, all counted from 1.
                                 PrintLine(fnr, yrind + 1, mth + 1, dofy + 1, hi + 1, Format(Gh(dofy, hi), "0"), Format(ta(dofy, hi), "0.0"), Format(rh(dofy, hi), "0.0"), Format(snta(dofy, hi), "0.0"))
                                 hi += 1
                             Loop
-                            ' Tamax holds the lowest hour of the day and TaMin the highest, hence
-                            ' the crossed assignment.
-                            taminday(dofy) = Tamax
-                            tamaxday(dofy) = TaMin
+                            ' TaMin holds the lowest hour of the day and Tamax the highest.
+                            taminday(dofy) = TaMin
+                            tamaxday(dofy) = Tamax
                             ' The daily means assume exactly 24 hourly values per day.
                             taday(dofy) /= 24
                             ghdm(dofy) = ghdm(dofy) / 24
@@ -173,22 +172,22 @@ Partial Public Module Chain_algorithms
                         irumon(12) += irumon(mth)
                         irdmon(12) += irdmon(mth)
 
-                        ' The same sentinels work at month level. Tamax becomes the lowest daily
-                        ' minimum and TaMin the highest daily maximum, and these go to minti and
+                        ' The same sentinels work at month level. TaMin becomes the lowest daily
+                        ' minimum and Tamax the highest daily maximum, and these go to minti and
                         ' maxti.
-                        Tamax = 50
-                        TaMin = -40
+                        TaMin = 50
+                        Tamax = -40
                         tamindm(mth) = 0
                         tamaxdm(mth) = 0
                         f = dpm - 1
                         dofm = 0
                         Do While dofm <= f
                             dofy = dofm + tnr(mth + 1, sy(mth + 1))
-                            If taminday(dofy) < Tamax Then
-                                Tamax = taminday(dofy)
+                            If taminday(dofy) < TaMin Then
+                                TaMin = taminday(dofy)
                             End If
-                            If tamaxday(dofy) > TaMin Then
-                                TaMin = tamaxday(dofy)
+                            If tamaxday(dofy) > Tamax Then
+                                Tamax = tamaxday(dofy)
                             End If
 
                             tamindm(mth) += taminday(dofy)
@@ -202,8 +201,8 @@ Partial Public Module Chain_algorithms
                         tamindm(mth) /= dpm
                         tamaxdm(mth) /= dpm
 
-                        minti(mth) = Tamax
-                        maxti(mth) = TaMin
+                        minti(mth) = TaMin
+                        maxti(mth) = Tamax
 
 
                         mth += 1
@@ -346,8 +345,8 @@ Partial Public Module Chain_algorithms
                         dofy = dofm + tnr(mth + 1, sy(mth + 1))
                         taday(dofy) = 0
                         ghdm(dofy) = 0
-                        Tamax = 50
-                        TaMin = -40
+                        TaMin = 50
+                        Tamax = -40
                         hi = 0
                         Do While (hi <= 23)
                             bew(dofy, hi) = meteoss_1y.fd(0, counter)
@@ -382,16 +381,16 @@ Partial Public Module Chain_algorithms
                             ghdm(dofy) += Gh(dofy, hi)
 
 
-                            If ta(dofy, hi) < Tamax Then
-                                Tamax = ta(dofy, hi)
-                            End If
-                            If ta(dofy, hi) > TaMin Then
+                            If ta(dofy, hi) < TaMin Then
                                 TaMin = ta(dofy, hi)
+                            End If
+                            If ta(dofy, hi) > Tamax Then
+                                Tamax = ta(dofy, hi)
                             End If
                             hi += 1
                         Loop
-                        taminday(dofy) = Tamax
-                        tamaxday(dofy) = TaMin
+                        taminday(dofy) = TaMin
+                        tamaxday(dofy) = Tamax
                         taday(dofy) /= 24
                         ghdm(dofy) = ghdm(dofy) / 24
                         dofm += 1
@@ -417,19 +416,19 @@ Partial Public Module Chain_algorithms
                     irumon(12) += irumon(mth)
                     irdmon(12) += irdmon(mth)
 
-                    Tamax = 50
-                    TaMin = -40
+                    TaMin = 50
+                    Tamax = -40
                     tamindm(mth) = 0
                     tamaxdm(mth) = 0
                     f = dpm - 1
                     dofm = 0
                     Do While dofm <= f
                         dofy = dofm + tnr(mth + 1, sy(mth + 1))
-                        If taminday(dofy) < Tamax Then
-                            Tamax = taminday(dofy)
+                        If taminday(dofy) < TaMin Then
+                            TaMin = taminday(dofy)
                         End If
-                        If tamaxday(dofy) > TaMin Then
-                            TaMin = tamaxday(dofy)
+                        If tamaxday(dofy) > Tamax Then
+                            Tamax = tamaxday(dofy)
                         End If
 
                         tamindm(mth) += taminday(dofy)
@@ -441,8 +440,8 @@ Partial Public Module Chain_algorithms
                     tamindm(mth) /= dpm
                     tamaxdm(mth) /= dpm
 
-                    minti(mth) = Tamax
-                    maxti(mth) = TaMin
+                    minti(mth) = TaMin
+                    maxti(mth) = Tamax
 
                     mth += 1
                 Loop
