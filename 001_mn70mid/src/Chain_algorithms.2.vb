@@ -25,11 +25,11 @@ Partial Public Module Chain_algorithms
         Dim a As Single
         Dim b As Single
 
-        Dim anzeigetemp As String
+        Dim h_locname As String
         If horiname.Length > 0 Then
-            anzeigetemp = horiname
+            h_locname = horiname
         Else
-            anzeigetemp = "-999"
+            h_locname = "-999"
         End If
 
         Dim ScenXchain As Short = scenX
@@ -38,7 +38,7 @@ Partial Public Module Chain_algorithms
             ScenXchain = 0
         End If
 
-        spectrale_monatswerte = mnd_module2.get_meteo_spectral(CStr(SIndex), SName, latitude, longitude, altitude, IZZone, lokal, imp2, datadir, outputdir, timesys, SHHIF, CShort(FlNeigDeg), CShort(FlAziDeg), Fix_Albedo, STyp, Formattyp, TL_varied, tli, anzeigetemp, ScenXchain, Period_Adaption, Period_AdaptionR, Tilt_model, diffuse_model, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, importfilename, yearx, CSng(IZRM), "d7febd49-f742-4912-990b-055a7180f4e5")
+        spectrale_monatswerte = mnd_module2.get_meteo_spectral(CStr(SIndex), SName, latitude, longitude, altitude, IZZone, lokal, imp2, datadir, outputdir, timesys, SHHIF, CShort(FlNeigDeg), CShort(FlAziDeg), Fix_Albedo, STyp, Formattyp, TL_varied, tli, h_locname, ScenXchain, Period_Adaption, Period_AdaptionR, Tilt_model, diffuse_model, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, importfilename, yearx, CSng(IZRM), "d7febd49-f742-4912-990b-055a7180f4e5")
         ' Row 20 of fd does not hold an hourly series; it carries the error code at column 0 and
         ' the summary figures at fixed columns read below.
         errorcode = CShort(spectrale_monatswerte.fd(20, 0))

@@ -10,12 +10,12 @@ Partial Public Module Chain_algorithms
     Public Sub calculate_h_pvd()
         Try
 
-            Dim IM As String
+            Dim h_locname As String
 
             Dim is_usa As Boolean
 
             If horiname.Length > 0 Then
-                IM = horiname
+                h_locname = horiname
 
             End If
 
@@ -163,11 +163,11 @@ Partial Public Module Chain_algorithms
     Public Sub calculate_h_standard()
 
         Try
-            Dim IM As String
+            Dim h_locname As String
             If horiname.Length > 0 Then
-                IM = horiname
+                h_locname = horiname
             Else
-                IM = "-999"
+                h_locname = "-999"
             End If
 
 
@@ -179,7 +179,7 @@ Partial Public Module Chain_algorithms
                 scena = 0
             End If
 
-            errorcode = get_meteo_h(SIndex, SName, latitude, longitude, altitude, IZZone, lokal, imp2, datadir, outputdir, timesys, SHHIF, FlNeigDeg, FlAziDeg, Fix_Albedo, STyp, Formattyp, TL_varied, tli, IM, scena, Period_Adaption, Period_AdaptionR, Tilt_model, diffuse_model, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, importfilename, yearx, IZRM, "STANDARD-ACCESS-KEY-PLACEHOLDER")
+            errorcode = get_meteo_h(SIndex, SName, latitude, longitude, altitude, IZZone, lokal, imp2, datadir, outputdir, timesys, SHHIF, FlNeigDeg, FlAziDeg, Fix_Albedo, STyp, Formattyp, TL_varied, tli, h_locname, scena, Period_Adaption, Period_AdaptionR, Tilt_model, diffuse_model, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, importfilename, yearx, IZRM, "STANDARD-ACCESS-KEY-PLACEHOLDER")
 
 
             Dim m As Short

@@ -14,16 +14,16 @@ Partial Public Module Chain_algorithms
     Public Sub calculate_min()
         Dim hmi As f527043_11s = New f527043_11s
 
-        Dim dat As String
+        Dim h_locname As String
         Dim i, mi As Int16
         Dim hd As Int64
 
         ' assign default value for horizon in case it is not defined
         If horiname.Length > 0 Then
-            dat = horiname
+            h_locname = horiname
         Else
             ' "-999" marks that no horizon is defined.
-            dat = "-999"
+            h_locname = "-999"
         End If
 
         Dim scenesX As Int16 = scenX
@@ -32,7 +32,7 @@ Partial Public Module Chain_algorithms
             scenesX = 0
         End If
 
-        hmi = get_meteo_min(SIndex, SName, latitude, longitude, altitude, IZZone, lokal, imp2, datadir, outputdir, timesys, SHHIF, FlNeigDeg, FlAziDeg, Fix_Albedo, STyp, Formattyp, TL_varied, tli, dat, scenesX, Period_Adaption, Period_AdaptionR, Tilt_model, diffuse_model, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, importfilename, yearx, IZRM, "YOUR_PV_ID")
+        hmi = get_meteo_min(SIndex, SName, latitude, longitude, altitude, IZZone, lokal, imp2, datadir, outputdir, timesys, SHHIF, FlNeigDeg, FlAziDeg, Fix_Albedo, STyp, Formattyp, TL_varied, tli, h_locname, scenesX, Period_Adaption, Period_AdaptionR, Tilt_model, diffuse_model, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, importfilename, yearx, IZRM, "YOUR_PV_ID")
         errorcode = hmi.fd(0, 527041)
 
         ' Cumulative by month

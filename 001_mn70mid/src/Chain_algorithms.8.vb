@@ -29,9 +29,9 @@ Partial Public Module Chain_algorithms
                 Next
             Next
 
-            Dim timesys_mnd As String
-            timesys_mnd = "-999"
-            Dim interpoltion_error As Short
+            Dim h_locname As String
+            h_locname = "-999"
+            Dim scenXshort As Short
 
             Period_Adaption = 1
             Period_AdaptionR = 1
@@ -79,7 +79,7 @@ Partial Public Module Chain_algorithms
 
             Fix_Albedo = -End0
 
-            meteo_short = get_meteo_short("999", "ivtsite", latitude, longitude, altitude, IZZone, lokal, impo, datadir, outputdir, timesys, SHHIF, FlNeigDeg, FlAziDeg, Fix_Albedo, STyp, Formattyp, TL_varied, tli, timesys_mnd, interpoltion_error, Period_Adaption, Period_AdaptionR, Tilt_model, 0, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, "", yearx, IZRM, "00000000-0000-0000-0000-000000000000")
+            meteo_short = get_meteo_short("999", "ivtsite", latitude, longitude, altitude, IZZone, lokal, impo, datadir, outputdir, timesys, SHHIF, FlNeigDeg, FlAziDeg, Fix_Albedo, STyp, Formattyp, TL_varied, tli, h_locname, scenXshort, Period_Adaption, Period_AdaptionR, Tilt_model, 0, gen_variante, tempvariante, Ta_WiMo, Ta_SoMo, Gh_WiMo, Gh_SoMo, Ta_extr, gh_extr, Ta_year, Gh_year, RandomSeed, "", yearx, IZRM, "00000000-0000-0000-0000-000000000000")
 
             ' Row 3 of the returned table carries the status code in its first slot.
             errorcode = meteo_short.fd(3, 0)
