@@ -18,9 +18,9 @@ Partial Module OutPut
         Dim TabGk_k, TabGk_p, TabGk_hp As Boolean
         Dim Ageb As Short
         Dim snowdaysM As Single
-        Dim x1d, x2d As Short
-        Dim Tmittel_r, spaceheatday, snowdayssum, TTDayPer_c_sum, TTDayPer_k_sum As Single
-        Dim dofymiddle As Short
+        Dim SGHold, SGHold2 As Short
+        Dim Tmittel_r, spaceheatday, heatdayssum, TTDayPer_c_sum, TTDayPer_k_sum As Single
+        Dim monthPhase As Short
         Dim MittelT(12) As Single
         Dim fx As ModelData.mnd_class1.ParameterSet
         Dim MFT6westAbw, SDMaxM, SDMaxMH As Single
@@ -55,15 +55,15 @@ Partial Module OutPut
         For ii = 1 To phpp_runs
 
             If phpp_runs = 5 Then RandomSeed = ii
-            Tmittel_r = 0.0# : spaceheatday = 0.0# : snowdayssum = 0.0# : TTDayPer_c_sum = 0.0# : TTDayPer_k_sum = 0.0#
+            Tmittel_r = 0.0# : spaceheatday = 0.0# : heatdayssum = 0.0# : TTDayPer_c_sum = 0.0# : TTDayPer_k_sum = 0.0#
             SGF = False
             ' Period_Adaption and Period_AdaptionR are put back after each Calculate2 call. This
             ' way every run, and the final output, sees the values from before the first run.
-            x1d = Period_Adaption : x2d = Period_AdaptionR ' Temporary Store helpers
+            SGHold = Period_Adaption : SGHold2 = Period_AdaptionR ' Temporary Store helpers
 
             Call Calculate2(snamex)
 
-            Period_Adaption = x1d : Period_AdaptionR = x2d ' restore values
+            Period_Adaption = SGHold : Period_AdaptionR = SGHold2 ' restore values
 
             ' Variables for the whole year
             For k = 0 To 4
@@ -80,11 +80,11 @@ Partial Module OutPut
                 ' Month index 0..4 maps to 7..11 and 5..11 maps to 0..6. The sine is therefore 0
                 ' for month 5, +1 for month 8 and -1 for month 2.
                 If i < 5 Then
-                    dofymiddle = i + 7
-                Else : dofymiddle = i - 5
+                    monthPhase = i + 7
+                Else : monthPhase = i - 5
                 End If
                 ' Rule for Mittel temperature
-                MittelT(i) = tti(12) + (tti(7) - tti(1)) / 2 * 0.6# * Math.Sin(Math.PI * dofymiddle / 6)
+                MittelT(i) = tti(12) + (tti(7) - tti(1)) / 2 * 0.6# * Math.Sin(Math.PI * monthPhase / 6)
 
                 ' MittelT(i) example: tti(12)=10, tti(7)=20, tti(1)=0 gives an amplitude of
                 ' 10*0.6=6, so month 8 gets 16 and month 2 gets 4.
@@ -194,7 +194,7 @@ Partial Module OutPut
                         hi = hi + 1
                     Loop While hi <= 23
                     ' Counts days whose taday is below 20, for the whole year of this run.
-                    If taday(dofy) < 20 Then snowdayssum = snowdayssum + 1
+                    If taday(dofy) < 20 Then heatdayssum = heatdayssum + 1
                 Next dofm
 
                 ' Monthly sums become mean hourly values. A 31-day month is divided by 744.
@@ -494,7 +494,7 @@ Partial Module OutPut
             snowdaysM = snowdaysM + snowdaysMorning
             phpp_array(0, 0, 0) = phpp_array(0, 0, 0) + Tmittel_r
             phpp_array(1, 0, 0) = phpp_array(1, 0, 0) + spaceheatday
-            phpp_array(2, 0, 0) = phpp_array(2, 0, 0) + snowdayssum
+            phpp_array(2, 0, 0) = phpp_array(2, 0, 0) + heatdayssum
             phpp_array(3, 0, 0) = phpp_array(3, 0, 0) + TTDayPer_c_sum
             phpp_array(4, 0, 0) = phpp_array(4, 0, 0) + TTDayPer_k_sum
             phpp_array(10, 14, 0) = phpp_array(10, 14, 0) + tt_din

@@ -21,14 +21,14 @@ Partial Module OutPut
         Try
             Dim latS As Single
             Dim longS As Single
-            Dim sin_dx_rad As Single
-            Dim cos_dx_rad As Single
-            Dim sin_dy_rad As Single
-            Dim cos_dy_rad As Single
-            Dim sin_breite_rad As Single
-            Dim cos_breite_rad As Single
             Dim sin_laenge_rad As Single
             Dim cos_laenge_rad As Single
+            Dim sin_laenge_site_rad As Single
+            Dim cos_laenge_site_rad As Single
+            Dim sin_breite_rad As Single
+            Dim cos_breite_rad As Single
+            Dim sin_breite_site_rad As Single
+            Dim cos_breite_site_rad As Single
             Dim Bestimmungsstring As String
             Dim conMS As Object
 
@@ -51,18 +51,18 @@ Partial Module OutPut
             End While
 
             ' The products below build unit vectors on the sphere for station and site.
-            sin_dx_rad = Math.Sin(longS * 0.01745329)
-            cos_dx_rad = Math.Cos(longS * 0.01745329)
-            sin_dy_rad = Math.Sin(lonrad)
-            cos_dy_rad = Math.Cos(lonrad)
+            sin_laenge_rad = Math.Sin(longS * 0.01745329)
+            cos_laenge_rad = Math.Cos(longS * 0.01745329)
+            sin_laenge_site_rad = Math.Sin(lonrad)
+            cos_laenge_site_rad = Math.Cos(lonrad)
 
             sin_breite_rad = Math.Sin(latS * 0.01745329)
             cos_breite_rad = Math.Cos(latS * 0.01745329)
-            sin_laenge_rad = Math.Sin(latrad)
-            cos_laenge_rad = Math.Cos(latrad)
+            sin_breite_site_rad = Math.Sin(latrad)
+            cos_breite_site_rad = Math.Cos(latrad)
 
             'Argument unter Wurzel des Seitenkosinussatzes
-            Dim arg1 As Single = Math.Sqrt((cos_breite_rad * sin_dx_rad - cos_laenge_rad * sin_dy_rad) ^ 2 + (cos_breite_rad * cos_dx_rad - cos_laenge_rad * cos_dy_rad) ^ 2 + (sin_breite_rad - sin_laenge_rad) ^ 2)
+            Dim arg1 As Single = Math.Sqrt((cos_breite_rad * sin_laenge_rad - cos_breite_site_rad * sin_laenge_site_rad) ^ 2 + (cos_breite_rad * cos_laenge_rad - cos_breite_site_rad * cos_laenge_site_rad) ^ 2 + (sin_breite_rad - sin_breite_site_rad) ^ 2)
 
             ' arg1 is the straight chord between the two unit vectors, and 2*asin(chord/2) turns
             ' it into the central angle in radians; a chord of 0.01 gives about 0.01 rad.

@@ -828,8 +828,8 @@ FinishOutput:
                 Try
                     conn = SQLiteMNConnectionFactory.Meteonorm7Connection(datadir)
                     conn.Open()
-                    Dim myx As String = "SELECT * FROM sia_dry"
-                    da = New SQLite.SQLiteDataAdapter(myx, conn)
+                    Dim selectSQL As String = "SELECT * FROM sia_dry"
+                    da = New SQLite.SQLiteDataAdapter(selectSQL, conn)
                     dt = New DataTable("data")
                     da.Fill(dt)
                     ' Single quotes are doubled because the code is embedded in a DataTable.Select

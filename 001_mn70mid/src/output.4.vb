@@ -40,7 +40,7 @@ Partial Module OutPut
         Dim tam8(364) As Single
         Dim tam9(364) As Single
 
-        Dim gha(375) As Single
+        Dim tada(375) As Single
         Dim tama(375) As Single
 
         Dim ghamd(371) As Single
@@ -77,13 +77,13 @@ Partial Module OutPut
         Loop Until dofy = 7
         dofy = 0
         Do
-            gha(dofy) = taday(dofy)
+            tada(dofy) = taday(dofy)
             dofy = dofy + 1
         Loop Until dofy = 365
         ' Ten extra days cover the longest window of 10 days. Index 373 is the highest one read.
         dofy = 0
         Do
-            gha(365 + dofy) = taday(dofy)
+            tada(365 + dofy) = taday(dofy)
             dofy = dofy + 1
         Loop Until dofy = 10
         dofy = 0
@@ -140,8 +140,8 @@ Partial Module OutPut
 
             '#####################################################################################
             '1.Tag 2.Tag
-            tad(dofy) = (gha(dofy) + gha(dofy + 1)) / 2
-            ' gha equals taday for the first 365 days, so using gha(dofy) or taday(dofy) as the
+            tad(dofy) = (tada(dofy) + tada(dofy + 1)) / 2
+            ' tada equals taday for the first 365 days, so using tada(dofy) or taday(dofy) as the
             ' first term gives the same sum.
             tam1(dofy) = (tama(dofy) + tama(dofy + 1)) / 2
             ghdm1(dofy) = (ghamd(dofy) + ghamd(dofy + 1)) / 2
@@ -160,7 +160,7 @@ Partial Module OutPut
 
             '#####################################################################################
             '1.Tag 2.Tag 3.Tag
-            tad2(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2)) / 3
+            tad2(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2)) / 3
             tam2(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2)) / 3
             ghdm2(dofy) = (ghamd(dofy) + ghamd(dofy + 1) + ghamd(dofy + 2)) / 3
             ddm2 = (ghdmd3(dofy) + ghdmd3(dofy + 1) + ghdmd3(dofy + 2)) / 3
@@ -175,7 +175,7 @@ Partial Module OutPut
 
             '#####################################################################################
             '1.Tag 2.Tag 3.Tag 4.Tag
-            tad3(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2) + gha(dofy + 3)) / 4
+            tad3(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2) + tada(dofy + 3)) / 4
             tam3(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2) + tama(dofy + 3)) / 4
             ghdm3(dofy) = (ghamd(dofy) + ghamd(dofy + 1) + ghamd(dofy + 2) + ghamd(dofy + 3)) / 4
             ddm3 = (ghdmd3(dofy) + ghdmd3(dofy + 1) + ghdmd3(dofy + 2) + ghdmd3(dofy + 3)) / 4
@@ -190,7 +190,7 @@ Partial Module OutPut
 
             '#####################################################################################
             '1.Tag 2.Tag 3.Tag 4.Tag 5. Tag
-            tad4(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2) + gha(dofy + 3) + gha(dofy + 4)) / 5
+            tad4(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2) + tada(dofy + 3) + tada(dofy + 4)) / 5
             tam4(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2) + tama(dofy + 3) + tama(dofy + 4)) / 5
             ghdm4(dofy) = (ghamd(dofy) + ghamd(dofy + 1) + ghamd(dofy + 2) + ghamd(dofy + 3) + ghamd(dofy + 4)) / 5
             ddm4 = (ghdmd3(dofy) + ghdmd3(dofy + 1) + ghdmd3(dofy + 2) + ghdmd3(dofy + 3) + ghdmd3(dofy + 4)) / 5
@@ -205,7 +205,7 @@ Partial Module OutPut
 
             '#####################################################################################
             '1.Tag 2.Tag 3.Tag 4.Tag 5.Tag 6.Tag
-            tad5(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2) + gha(dofy + 3) + gha(dofy + 4) + gha(dofy + 5)) / 6
+            tad5(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2) + tada(dofy + 3) + tada(dofy + 4) + tada(dofy + 5)) / 6
             tam5(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2) + tama(dofy + 3) + tama(dofy + 4) + tama(dofy + 5)) / 6
             ghdm5(dofy) = (ghamd(dofy) + ghamd(dofy + 1) + ghamd(dofy + 2) + ghamd(dofy + 3) + ghamd(dofy + 4) + ghamd(dofy + 5)) / 6
             ddm5 = (ghdmd3(dofy) + ghdmd3(dofy + 1) + ghdmd3(dofy + 2) + ghdmd3(dofy + 3) + ghdmd3(dofy + 4) + ghdmd3(dofy + 5)) / 6
@@ -220,7 +220,7 @@ Partial Module OutPut
 
             '#####################################################################################
             '1.Tag 2.Tag 3.Tag 4.Tag 5.Tag 6.Tag 7.Tag
-            tad6(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2) + gha(dofy + 3) + gha(dofy + 4) + gha(dofy + 5) + gha(dofy + 6)) / 7
+            tad6(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2) + tada(dofy + 3) + tada(dofy + 4) + tada(dofy + 5) + tada(dofy + 6)) / 7
             tam6(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2) + tama(dofy + 3) + tama(dofy + 4) + tama(dofy + 5) + tama(dofy + 6)) / 7
             ghdm6(dofy) = (ghamd(dofy) + ghamd(dofy + 1) + ghamd(dofy + 2) + ghamd(dofy + 3) + ghamd(dofy + 4) + ghamd(dofy + 5) + ghamd(dofy + 6)) / 7
             ddm6 = (ghdmd3(dofy) + ghdmd3(dofy + 1) + ghdmd3(dofy + 2) + ghdmd3(dofy + 3) + ghdmd3(dofy + 4) + ghdmd3(dofy + 5) + ghdmd3(dofy + 6)) / 7
@@ -235,11 +235,11 @@ Partial Module OutPut
 
             '#####################################################################################
             '1.Tag 2.Tag 3.Tag 4.Tag 5.Tag 6.Tag 7.Tag 8.Tag 9.Tag 10.Tag
-            tad7(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2) + gha(dofy + 3) + gha(dofy + 4) + gha(dofy + 5) + gha(dofy + 6) + gha(dofy + 7)) / 8
+            tad7(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2) + tada(dofy + 3) + tada(dofy + 4) + tada(dofy + 5) + tada(dofy + 6) + tada(dofy + 7)) / 8
             ' The 8, 9 and 10 day means are used only for the hot period and have no radiation
             ' filter.
-            tad8(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2) + gha(dofy + 3) + gha(dofy + 4) + gha(dofy + 5) + gha(dofy + 6) + gha(dofy + 7) + gha(dofy + 8)) / 9
-            tad9(dofy) = (taday(dofy) + gha(dofy + 1) + gha(dofy + 2) + gha(dofy + 3) + gha(dofy + 4) + gha(dofy + 5) + gha(dofy + 6) + gha(dofy + 7) + gha(dofy + 8) + gha(dofy + 9)) / 10
+            tad8(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2) + tada(dofy + 3) + tada(dofy + 4) + tada(dofy + 5) + tada(dofy + 6) + tada(dofy + 7) + tada(dofy + 8)) / 9
+            tad9(dofy) = (taday(dofy) + tada(dofy + 1) + tada(dofy + 2) + tada(dofy + 3) + tada(dofy + 4) + tada(dofy + 5) + tada(dofy + 6) + tada(dofy + 7) + tada(dofy + 8) + tada(dofy + 9)) / 10
             tam7(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2) + tama(dofy + 3) + tama(dofy + 4) + tama(dofy + 5) + tama(dofy + 6) + tama(dofy + 7)) / 8
             tam8(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2) + tama(dofy + 3) + tama(dofy + 4) + tama(dofy + 5) + tama(dofy + 6) + tama(dofy + 7) + tama(dofy + 8)) / 9
             tam9(dofy) = (tama(dofy) + tama(dofy + 1) + tama(dofy + 2) + tama(dofy + 3) + tama(dofy + 4) + tama(dofy + 5) + tama(dofy + 6) + tama(dofy + 7) + tama(dofy + 8) + tama(dofy + 9)) / 10
