@@ -91,7 +91,7 @@ Partial Public Module Chain_algorithms
             duvam(j) = 0
             ghparm(j) = 0
 
-            dpm = DaysPM(CObj(j))
+            dpm = DaysPM(j)
             For dofm = 0 To dpm - 1
                 dofy = CShort(dofm + tnr(j + 1, sy(j + 1)))
                 taday(dofy) = 0

@@ -259,11 +259,10 @@ Partial Public Module Chain_algorithms
             End If
 
         Catch ex As Exception
-            Dim exceptionstring As String = ex.Message
             ' Only the message is passed on; NotPossFlag is reset before rethrowing.
             NotPossFlag = 0
 
-            Throw New Exception(exceptionstring)
+            Throw New Exception(ex.Message)
         End Try
 
     End Sub

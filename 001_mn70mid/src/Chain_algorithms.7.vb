@@ -85,9 +85,8 @@ Partial Public Module Chain_algorithms
         Catch e As Exception
             ' Callers get a plain Exception with the message only; the original type and stack
             ' trace are not kept.
-            Dim txt As String = e.Message
             ModelData.globaldefinitions.NotPossFlag = 0
-            Throw New Exception(txt)
+            Throw New Exception(e.Message)
         End Try
     End Sub
 
@@ -156,22 +155,21 @@ Partial Public Module Chain_algorithms
                 If ModelData.globaldefinitions.gh_extr > 0 Or ModelData.globaldefinitions.Ta_extr > 0 Then ModelData.globaldefinitions.SIF = 0
             End If
         Catch e As Exception
-            Dim txt As String = e.Message
             ModelData.globaldefinitions.NotPossFlag = 0
-            Throw New Exception(txt)
+            Throw New Exception(e.Message)
         End Try
     End Sub
 
     Public Sub reset_params()
 
         'Wetterdaten auf -999 setzen und Hilfsarrays fuer Berechnungen loeschen
-        For dofm = 0 To 11
-            ' The loop variable here is the month; the global dofm below is reused as the day
+        For mth = 0 To 11
+            ' The loop variable here is the month; the global dofm below is the day
             ' within that month.
-            ModelData.globaldefinitions.dpm = DaysPM(dofm)
+            ModelData.globaldefinitions.dpm = DaysPM(mth)
             For ModelData.globaldefinitions.dofm = 0 To ModelData.globaldefinitions.dpm - 1
                 ' tnr and sy are indexed by month + 1, so they are 1-based by month.
-                ModelData.globaldefinitions.dofy = ModelData.globaldefinitions.dofm + ModelData.globaldefinitions.tnr(dofm + 1, ModelData.globaldefinitions.sy(dofm + 1))
+                ModelData.globaldefinitions.dofy = ModelData.globaldefinitions.dofm + ModelData.globaldefinitions.tnr(mth + 1, ModelData.globaldefinitions.sy(mth + 1))
                 For ModelData.globaldefinitions.hi = 0 To 23
                     ' -999 marks a missing value; wet is reset to 0 instead.
                     ModelData.globaldefinitions.ta(ModelData.globaldefinitions.dofy, ModelData.globaldefinitions.hi) = -999
@@ -196,8 +194,8 @@ Partial Public Module Chain_algorithms
                 Next ModelData.globaldefinitions.hi
                 ModelData.globaldefinitions.taday(ModelData.globaldefinitions.dofy) = -999
             Next ModelData.globaldefinitions.dofm
-            ModelData.globaldefinitions.ydry(dofm) = ModelData.globaldefinitions.yearx
-        Next dofm
+            ModelData.globaldefinitions.ydry(mth) = ModelData.globaldefinitions.yearx
+        Next mth
 
         ModelData.globaldefinitions.SGF = False
 
@@ -227,7 +225,7 @@ Partial Public Module Chain_algorithms
         Dim i1 As Short
         Dim fivalue As Short
         Dim alb(0 To 1079, 0 To 371) As Single
-        Dim gf, gnord1, gnord As Short
+        Dim gf, latIndex, lonIndex As Short
         ' Station distance is used only for STyp above 3. Otherwise dist stays 0 and the best
         ' class, 1, applies.
         If ModelData.globaldefinitions.STyp > 3 Then dist = dist_wmo_site(ModelData.globaldefinitions.NearestStationGh(0)) Else dist = 0
@@ -281,19 +279,19 @@ Partial Public Module Chain_algorithms
                 ' Grid column is longitude rounded to a third of a degree from -180, e.g. 8.5
                 ' gives Fix(188.5 * 3 + 0.5) = 566. The file holds 1080 columns for 360 degrees
                 ' and 372 rows for latitudes -62 to 62.
-                gnord = Fix((ModelData.globaldefinitions.longitude + 180) * 3 + 0.5)
-                gnord1 = Fix((ModelData.globaldefinitions.latitude + 62.0#) * 3 + 0.5)
+                lonIndex = Fix((ModelData.globaldefinitions.longitude + 180) * 3 + 0.5)
+                latIndex = Fix((ModelData.globaldefinitions.latitude + 62.0#) * 3 + 0.5)
 
                 ' Out-of-range columns wrap by 1079, not 1080, so longitude 180 gives 1080 and
                 ' becomes column 1.
-                If gnord < 0 Then gnord = gnord + 1079
-                If gnord > 1079 Then gnord = gnord - 1079
+                If lonIndex < 0 Then lonIndex = lonIndex + 1079
+                If lonIndex > 1079 Then lonIndex = lonIndex - 1079
                 ' Latitude is clamped rather than wrapped. Latitude 61.9 gives 372 and is held at
                 ' row 371.
-                If gnord1 < 0 Then gnord1 = 0
-                If gnord1 > 371 Then gnord1 = 371
+                If latIndex < 0 Then latIndex = 0
+                If latIndex > 371 Then latIndex = 371
 
-                alb_quality = alb(gnord, gnord1)
+                alb_quality = alb(lonIndex, latIndex)
                 Dim avgalb, latweight, albvariability, albquali_latlong As Single
                 ' Outside |30| degrees latitude the base term rises by 0.00078125 per degree.
                 ' Latitude 50 gives 20 * 0.00078125 + 0.035 = 0.050625.

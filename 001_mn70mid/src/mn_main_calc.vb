@@ -49,9 +49,7 @@ Module mn_main_calc
             Next m
 
         Catch ex As Exception
-            Dim exstr As String = ex.Message
-
-            Throw New Exception(exstr, ex)
+            Throw New Exception(ex.Message, ex)
         End Try
 
     End Sub

@@ -457,7 +457,7 @@ Partial Module OutPut
                 End If
 
                 For monat = 0 To 11
-                    phpp_array(8, monat, 0) += CSng(tmonref(monat))
+                    phpp_array(8, monat, 0) += tmonref(monat)
                 Next
                 If (latitude > 0) Then
                     ' Northern winter minima can fall on either side of the new year, so late
@@ -981,7 +981,7 @@ FinishOutput:
             End If
 
             For monat = 0 To 11
-                phpp_array(8, monat, 1) += CSng(tmonref(monat))
+                phpp_array(8, monat, 1) += tmonref(monat)
             Next
 
             If (latitude > 0) Then
