@@ -374,7 +374,7 @@ Partial Module OutPut3
 
             ' This pass reads the next day's hour 0 and the previous day's hour 23. That is why
             ' Gh, td and ff must be filled for the whole year first.
-            Dim ta, tb, ffa, ffb, teff, Gh_filter, Feucht_ThetaE As Single
+            Dim td1, td2, ff1, ff2, tm, gBn, ffx As Single
             For monat = 0 To 11
                 ' month loop
                 dpm = DaysPM(monat)
@@ -385,49 +385,49 @@ Partial Module OutPut3
                     For stunde = 0 To 23
                         ' hour loop
                         If stunde < 23 Then
-                            tb = td(dofy, stunde + 1)
-                            ffb = ff(dofy, stunde + 1)
+                            td2 = td(dofy, stunde + 1)
+                            ff2 = ff(dofy, stunde + 1)
                         Else
                             ' At the year's edges the missing neighbour is replaced by the current
                             ' hour. The curve is then flat over that half hour.
                             If dofy < tnr(12, sy(12)) + DaysPM(11) - 1 Then
-                                tb = td(dofy + 1, 0)
-                                ffb = ff(dofy + 1, 0)
+                                td2 = td(dofy + 1, 0)
+                                ff2 = ff(dofy + 1, 0)
                             Else
-                                tb = td(dofy, stunde)
-                                ffb = ff(dofy, stunde)
+                                td2 = td(dofy, stunde)
+                                ff2 = ff(dofy, stunde)
                             End If
                         End If
                         If stunde > 0 Then
-                            ta = td(dofy, stunde - 1)
-                            ffa = ff(dofy, stunde - 1)
+                            td1 = td(dofy, stunde - 1)
+                            ff1 = ff(dofy, stunde - 1)
                         Else
                             If dofy > 0 Then
-                                ta = td(dofy - 1, 23)
-                                ffa = ff(dofy - 1, 23)
+                                td1 = td(dofy - 1, 23)
+                                ff1 = ff(dofy - 1, 23)
                             Else
-                                ta = td(dofy, stunde)
-                                ffa = ff(dofy, stunde)
+                                td1 = td(dofy, stunde)
+                                ff1 = ff(dofy, stunde)
                             End If
                         End If
 
                         For m = 0 To 59
-                            Dim Gh_Gex, Ghsum, Dhsum, hstd, Dh_Gh, Gex, Gh_filt As Single
+                            Dim vGh, vDh, vGk, vDk, vGcs, vPV, vTa As Single
 
                             ' Minute channels are indexed (dofy*24+hour)*60+minute. Example: dofy
                             ' 1, hour 2, minute 3 gives 1563.
-                            Gh_Gex = minudat.fd(0, (dofy * 24 + stunde) * 60 + m)
-                            Ghsum = minudat.fd(1, (dofy * 24 + stunde) * 60 + m)
-                            Dhsum = minudat.fd(2, (dofy * 24 + stunde) * 60 + m)
-                            hstd = minudat.fd(3, (dofy * 24 + stunde) * 60 + m)
-                            Dh_Gh = minudat.fd(4, (dofy * 24 + stunde) * 60 + m)
-                            Gex = minudat.fd(5, (dofy * 24 + stunde) * 60 + m)
-                            Gh_filt = minudat.fd(6, (dofy * 24 + stunde) * 60 + m)
+                            vGh = minudat.fd(0, (dofy * 24 + stunde) * 60 + m)
+                            vDh = minudat.fd(1, (dofy * 24 + stunde) * 60 + m)
+                            vGk = minudat.fd(2, (dofy * 24 + stunde) * 60 + m)
+                            vDk = minudat.fd(3, (dofy * 24 + stunde) * 60 + m)
+                            vGcs = minudat.fd(4, (dofy * 24 + stunde) * 60 + m)
+                            vPV = minudat.fd(5, (dofy * 24 + stunde) * 60 + m)
+                            vTa = minudat.fd(6, (dofy * 24 + stunde) * 60 + m)
 
                             ' The time is passed as a fractional hour; minute 30 of hour 5 is 5.5.
                             hs = get_hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, stunde + m / 60.0, False)
                             ' A negative sun height forces sinhs to 0. That makes the
-                            ' extraterrestrial column and Gh_filter 0.
+                            ' extraterrestrial column and gBn 0.
                             If hs < 0 Then
                                 sinhs = 0
                             Else
@@ -435,10 +435,10 @@ Partial Module OutPut3
                             End If
 
                             ' The sinhs > 0 test keeps the division from dividing by zero.
-                            If Gh_Gex > 0 And sinhs > 0 Then
-                                Gh_filter = (Gh_Gex - Ghsum) / sinhs
+                            If vGh > 0 And sinhs > 0 Then
+                                gBn = (vGh - vDh) / sinhs
                             Else
-                                Gh_filter = 0
+                                gBn = 0
                             End If
 
                             ' This interpolates linearly around the half hour, where the hourly
@@ -446,18 +446,16 @@ Partial Module OutPut3
                             ' hour, otherwise toward the next. Example: td 10, next hour 12, m 45
                             ' gives 15/60*2+10 = 10.5.
                             If m >= 30 Then
-                                teff = CSng((m - 30) / 60.0 * (tb - td(dofy, stunde)) + td(dofy, stunde))
-                                Feucht_ThetaE = CSng((m - 30) / 60.0 * (ffb - ff(dofy, stunde)) + ff(dofy, stunde))
+                                tm = CSng((m - 30) / 60.0 * (td2 - td(dofy, stunde)) + td(dofy, stunde))
+                                ffx = CSng((m - 30) / 60.0 * (ff2 - ff(dofy, stunde)) + ff(dofy, stunde))
                             Else
-                                teff = CSng((m - 30) / 60.0 * (td(dofy, stunde) - ta) + td(dofy, stunde))
-                                Feucht_ThetaE = CSng((m - 30) / 60.0 * (ff(dofy, stunde) - ffa) + ff(dofy, stunde))
+                                tm = CSng((m - 30) / 60.0 * (td(dofy, stunde) - td1) + td(dofy, stunde))
+                                ffx = CSng((m - 30) / 60.0 * (ff(dofy, stunde) - ff1) + ff(dofy, stunde))
                             End If
-                            ' This caps the value written under the Td header (teff) at the value
-                            ' written under Ta (Gh_filt, minute channel 6). The columns follow the
-                            ' header order, not the variable names: Gh_filt goes out as Ta,
-                            ' Feucht_ThetaE as FF, teff as Td and Gex as PVprod.
-                            If teff > Gh_filt Then
-                                teff = Gh_filt
+                            ' This caps the interpolated dew point (tm, the Td column) at the air
+                            ' temperature (vTa, minute channel 6, the Ta column).
+                            If tm > vTa Then
+                                tm = vTa
                             End If
 
                             Dim tagp1, moop1, dofp1, hourp1, minp1 As Short ' incrementierte Werte Variablenendung p1 für plus eins
@@ -494,19 +492,19 @@ Partial Module OutPut3
                             & vbTab & Format(dofp1, "0") _
                             & vbTab & Format(hourp1, "0") _
                             & vbTab & Format(minp1, "0") _
-                            & vbTab & Format(Gh_Gex, "0") _
+                            & vbTab & Format(vGh, "0") _
                             & vbTab & KoTrm(CSng(hs * 57.29577951), 1) _
                             & vbTab & Format(hkw * sinhs, "0") _
                             & vbTab & Format(Gh(dofy, stunde), "0") _
-                            & vbTab & Format(Ghsum, "0") _
-                            & vbTab & Format(Dhsum, "0") _
-                            & vbTab & Format(hstd, "0") _
-                            & vbTab & Format(Gh_filter, "0") _
-                            & vbTab & KoTrm(Gh_filt, 1) _
-                            & vbTab & KoTrm(Feucht_ThetaE, 1) _
-                            & vbTab & Format(Dh_Gh, "0") _
-                            & vbTab & KoTrm(teff, 1) _
-                            & vbTab & Format(Gex, "0")
+                            & vbTab & Format(vDh, "0") _
+                            & vbTab & Format(vGk, "0") _
+                            & vbTab & Format(vDk, "0") _
+                            & vbTab & Format(gBn, "0") _
+                            & vbTab & KoTrm(vTa, 1) _
+                            & vbTab & KoTrm(ffx, 1) _
+                            & vbTab & Format(vGcs, "0") _
+                            & vbTab & KoTrm(tm, 1) _
+                            & vbTab & Format(vPV, "0")
 
                             sr.WriteLine(dat)
                         Next m

@@ -18,18 +18,18 @@ Partial Module OutPut3
         Dim minustr As String
         Dim tim As Double
         Dim mi, hr, dm, tr, mon_t As Short
-        Dim Dh, G_M, I0Q, TD_1, TD_2, FF_1, FF_2, BrillFak As Single
-        Dim DH_S, G_M_S, TD_1_S, TD_2_S, FF_1_S, FF_2_S, rair_S, hs_S, BrillFak_s, G_ex_S As Single
+        Dim vGh, vDh, vGk, vDk, vGcs, vPV, vTa, gBn As Single
+        Dim vGh_S, vDh_S, vDk_S, vGcs_S, vPV_S, vTa_S, vGk_S, hs_S, gBn_S, G_ex_S As Single
 
-        DH_S = 0.0F
-        G_M_S = 0.0F
-        TD_1_S = 0.0F
-        TD_2_S = 0.0F
-        FF_1_S = 0.0F
-        FF_2_S = 0.0F
-        rair_S = 0.0F
+        vGh_S = 0.0F
+        vDh_S = 0.0F
+        vDk_S = 0.0F
+        vGcs_S = 0.0F
+        vPV_S = 0.0F
+        vTa_S = 0.0F
+        vGk_S = 0.0F
         hs_S = 0.0F
-        BrillFak_s = 0.0F
+        gBn_S = 0.0F
         G_ex_S = 0.0F
 
         Dim minusave As FileStream = Nothing
@@ -79,7 +79,7 @@ Partial Module OutPut3
 
                 For day As Integer = 0 To dpm - 1
                     dofy = CShort(day + tnr(mon + 1, sy(mon + 1)))
-                    Dim TD_A, TD_N, FF_A, FF_N, TD_I, FF_I As Single
+                    Dim TD_A, TD_N, FF_A, FF_N, tm, ffx As Single
                     I0m = I0(dofy)
 
                     For h As Integer = 0 To 23
@@ -123,18 +123,18 @@ Partial Module OutPut3
                             tim = h + minu / 60
                             ' The minute arrays are indexed in order day, hour, minute. Example:
                             ' dofy=1, h=2, minu=5 gives (24+2)*60+5 = 1565.
-                            Dh = minudat.fd(0, (dofy * 24 + h) * 60 + minu)
-                            G_M = minudat.fd(1, (dofy * 24 + h) * 60 + minu)
-                            I0Q = minudat.fd(2, (dofy * 24 + h) * 60 + minu)
-                            TD_1 = minudat.fd(3, (dofy * 24 + h) * 60 + minu)
-                            TD_2 = minudat.fd(4, (dofy * 24 + h) * 60 + minu)
-                            FF_1 = minudat.fd(5, (dofy * 24 + h) * 60 + minu)
-                            FF_2 = minudat.fd(6, (dofy * 24 + h) * 60 + minu)
+                            vGh = minudat.fd(0, (dofy * 24 + h) * 60 + minu)
+                            vDh = minudat.fd(1, (dofy * 24 + h) * 60 + minu)
+                            vGk = minudat.fd(2, (dofy * 24 + h) * 60 + minu)
+                            vDk = minudat.fd(3, (dofy * 24 + h) * 60 + minu)
+                            vGcs = minudat.fd(4, (dofy * 24 + h) * 60 + minu)
+                            vPV = minudat.fd(5, (dofy * 24 + h) * 60 + minu)
+                            vTa = minudat.fd(6, (dofy * 24 + h) * 60 + minu)
 
                             ModelData.globaldefinitions.hs = ModelData.Sonne.hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, tim, False)
 
                             ' Below the horizon sinhs is forced to 0. This keeps night-time
-                            ' extraterrestrial input at zero and prevents division in BrillFak.
+                            ' extraterrestrial input at zero and prevents division in gBn.
                             If ModelData.globaldefinitions.hs < 0 Then
                                 sinhs = 0.0F
                             Else
@@ -143,20 +143,20 @@ Partial Module OutPut3
 
                             ' The division is done only when both values are positive, which
                             ' avoids dividing by zero sun height.
-                            If Dh > 0 And sinhs > 0 Then
-                                BrillFak = (Dh - G_M) / sinhs
+                            If vGh > 0 And sinhs > 0 Then
+                                gBn = (vGh - vDh) / sinhs
                             Else
-                                BrillFak = 0.0F
+                                gBn = 0.0F
                             End If
 
-                            DH_S = DH_S + Dh
-                            G_M_S = G_M_S + G_M
-                            rair_S = rair_S + I0Q
-                            TD_1_S = TD_1_S + TD_1
-                            FF_1_S = FF_1_S + FF_1
-                            TD_2_S = TD_2_S + TD_2
-                            FF_2_S = FF_2_S + FF_2
-                            BrillFak_s = BrillFak_s + BrillFak
+                            vGh_S = vGh_S + vGh
+                            vDh_S = vDh_S + vDh
+                            vGk_S = vGk_S + vGk
+                            vDk_S = vDk_S + vDk
+                            vPV_S = vPV_S + vPV
+                            vGcs_S = vGcs_S + vGcs
+                            vTa_S = vTa_S + vTa
+                            gBn_S = gBn_S + gBn
                             ' I0m is one value per day. The horizontal extraterrestrial input
                             ' follows the sun height minute by minute.
                             G_ex_S = G_ex_S + I0m * sinhs
@@ -166,17 +166,17 @@ Partial Module OutPut3
 
                             ' (minu + 1) Mod 60 = 0 holds only at minu = 59. Each sum therefore
                             ' covers exactly the 60 minutes of hour h. Example: 60 minutes of
-                            ' Dh=300 sum to 18000, and 18000/60 = 300.
+                            ' vGh=300 sum to 18000, and 18000/60 = 300.
                             If (minu + 1) Mod 60 = 0 Then
-                                DH_S = DH_S / 60
-                                G_M_S = G_M_S / 60
-                                rair_S = rair_S / 60
-                                TD_1_S = TD_1_S / 60
-                                FF_1_S = FF_1_S / 60
-                                TD_2_S = TD_2_S / 60
-                                FF_2_S = FF_2_S / 60
+                                vGh_S = vGh_S / 60
+                                vDh_S = vDh_S / 60
+                                vGk_S = vGk_S / 60
+                                vDk_S = vDk_S / 60
+                                vPV_S = vPV_S / 60
+                                vGcs_S = vGcs_S / 60
+                                vTa_S = vTa_S / 60
                                 hs_S = hs_S / 60
-                                BrillFak_s = BrillFak_s / 60
+                                gBn_S = gBn_S / 60
                                 G_ex_S = G_ex_S / 60
 
                                 ' The row is stamped at the end of the hour, so it rolls over into
@@ -207,82 +207,82 @@ Partial Module OutPut3
                                         ' value and interpolated linearly toward the next hour.
                                         ' Example: TD(dofy,h)=10 and TD_N=12 at minu=59 give 10 +
                                         ' 29/60*2 ≈ 10.97.
-                                        TD_I = ((minu - 30) / 60) * (TD_N - TD(dofy, h)) + TD(dofy, h)
-                                        FF_I = ((minu - 30) / 60) * (FF_N - FF(dofy, h)) + FF(dofy, h)
+                                        tm = ((minu - 30) / 60) * (TD_N - TD(dofy, h)) + TD(dofy, h)
+                                        ffx = ((minu - 30) / 60) * (FF_N - FF(dofy, h)) + FF(dofy, h)
                                     Else
                                         ' Before minute 30 the slope is taken from the previous
                                         ' hour. At minu=0 the value is TD - 0.5*(TD - TD_A).
-                                        TD_I = ((minu - 30) / 60) * (TD(dofy, h) - TD_A) + TD(dofy, h)
-                                        FF_I = ((minu - 30) / 60) * (FF(dofy, h) - FF_A) + FF(dofy, h)
+                                        tm = ((minu - 30) / 60) * (TD(dofy, h) - TD_A) + TD(dofy, h)
+                                        ffx = ((minu - 30) / 60) * (FF(dofy, h) - FF_A) + FF(dofy, h)
                                     End If
 
-                                    ' FF_2_S is written under the "Ta" column and TD_I under "Td".
+                                    ' vTa_S is written under the "Ta" column and tm under "Td".
                                     ' This caps the interpolated value at the hour mean of that
                                     ' column.
-                                    If TD_I > FF_2_S Then TD_I = FF_2_S
+                                    If tm > vTa_S Then tm = vTa_S
 
                                     minustr = Format(mon_t + 1, "0") & vbTab & _
                                     Format(dm + 1, "0") & vbTab & _
                                     Format(tr + 1, "0") & vbTab & _
                                     Format(hr, "0") & vbTab & _
                                     Format(mi, "0") & vbTab & _
-                                    Format(DH_S, "0") & vbTab & _
+                                    Format(vGh_S, "0") & vbTab & _
                                     KoTrm(hs_S, 1) & vbTab & _
                                     Format(G_ex_S, "0") & vbTab & _
                                     Format(Gh(dofy, h), "0") & vbTab & _
-                                    Format(G_M_S, "0") & vbTab & _
-                                    Format(rair_S, "0") & vbTab & _
-                                    Format(TD_1_S, "0") & vbTab & _
-                                    Format(BrillFak_s, "0") & vbTab & _
-                                    KoTrm(FF_2_S, 1) & vbTab & _
-                                    KoTrm(FF_I, 1) & vbTab & _
-                                    Format(TD_2_S, "0") & vbTab & _
-                                    KoTrm(TD_I, 1) & vbTab & _
-                                    Format(FF_1_S, "0")
+                                    Format(vDh_S, "0") & vbTab & _
+                                    Format(vGk_S, "0") & vbTab & _
+                                    Format(vDk_S, "0") & vbTab & _
+                                    Format(gBn_S, "0") & vbTab & _
+                                    KoTrm(vTa_S, 1) & vbTab & _
+                                    KoTrm(ffx, 1) & vbTab & _
+                                    Format(vGcs_S, "0") & vbTab & _
+                                    KoTrm(tm, 1) & vbTab & _
+                                    Format(vPV_S, "0")
 
                                 Else
                                     If minu >= 30 Then
-                                        TD_I = ((minu - 30) / 60) * (TD_N - TD(dofy, h)) + TD(dofy, h)
-                                        FF_I = ((minu - 30) / 60) * (FF_N - FF(dofy, h)) + FF(dofy, h)
+                                        tm = ((minu - 30) / 60) * (TD_N - TD(dofy, h)) + TD(dofy, h)
+                                        ffx = ((minu - 30) / 60) * (FF_N - FF(dofy, h)) + FF(dofy, h)
                                     Else
-                                        TD_I = ((minu - 30) / 60) * (TD(dofy, h) - TD_A) + TD(dofy, h)
-                                        FF_I = ((minu - 30) / 60) * (FF(dofy, h) - FF_A) + FF(dofy, h)
+                                        tm = ((minu - 30) / 60) * (TD(dofy, h) - TD_A) + TD(dofy, h)
+                                        ffx = ((minu - 30) / 60) * (FF(dofy, h) - FF_A) + FF(dofy, h)
                                     End If
 
-                                    If TD_I > FF_2_S Then TD_I = FF_2_S
+                                    If tm > vTa_S Then tm = vTa_S
 
                                     minustr = Format(mon + 1, "0") & vbTab & _
                                     Format(day + 1, "0") & vbTab & _
                                     Format(dofy + 1, "0") & vbTab & _
                                     Format(h, "0") & vbTab & _
                                     Format(minu + 1, "0") & vbTab & _
-                                    Format(DH_S, "0") & vbTab & _
+                                    Format(vGh_S, "0") & vbTab & _
                                     KoTrm(hs_S, 1) & vbTab & _
                                     Format(G_ex_S, "0") & vbTab & _
                                     Format(Gh(dofy, h), "0") & vbTab & _
-                                    Format(G_M_S, "0") & vbTab & _
-                                    Format(rair_S, "0") & vbTab & _
-                                    Format(TD_1_S, "0") & vbTab & _
-                                    Format(BrillFak_s, "0") & vbTab & _
-                                    KoTrm(FF_2_S, 1) & vbTab & _
-                                    KoTrm(FF_I, 1) & vbTab & _
-                                    Format(TD_2_S, "0") & vbTab & _
-                                    KoTrm(TD_I, 1) & vbTab & _
-                                    Format(FF_1_S, "0")
+                                    Format(vDh_S, "0") & vbTab & _
+                                    Format(vGk_S, "0") & vbTab & _
+                                    Format(vDk_S, "0") & vbTab & _
+                                    Format(gBn_S, "0") & vbTab & _
+                                    KoTrm(vTa_S, 1) & vbTab & _
+                                    KoTrm(ffx, 1) & vbTab & _
+                                    Format(vGcs_S, "0") & vbTab & _
+                                    KoTrm(tm, 1) & vbTab & _
+                                    Format(vPV_S, "0")
                                 End If
 
                                 minusaveW.WriteLine(minustr)
 
                                 ' The sums are cleared after each written row. Otherwise the next
                                 ' hour would carry over the previous hour's totals.
-                                DH_S = 0
-                                G_M_S = 0
-                                rair_S = 0
-                                TD_1_S = 0
-                                FF_1_S = 0
-                                TD_2_S = 0
-                                FF_2_S = 0
-                                BrillFak_s = 0.0F
+                                vGh_S = 0
+                                vDh_S = 0
+                                vGk_S = 0
+                                vDk_S = 0
+                                vPV_S = 0
+                                vGcs_S = 0
+                                vTa_S = 0
+                                gBn_S = 0.0F
                                 G_ex_S = 0.0F
                                 hs_S = 0
 
