@@ -58,12 +58,12 @@ Partial Module OutPut3
             snlast = -999
             windlast = -999
 
-            Dim itemp As Int16 = 0
-            itemp = MathHelpers.nation_europe(latitude, longitude, datadir)
+            Dim nation As Int16 = 0
+            nation = MathHelpers.nation_europe(latitude, longitude, datadir)
 
             ' Codes 41 and 423 go straight to the CH tables. The other codes are only tested when
             ' the point is outside CH.
-            If itemp = 41 Or itemp = 423 Then
+            If nation = 41 Or nation = 423 Then
                 snlast = InterPolation.snowlast_ch(datadir, latitude, longitude, altitude)
                 windlast = InterPolation.windlast_ch(datadir, latitude, longitude, altitude)
 
@@ -77,11 +77,11 @@ Partial Module OutPut3
                     snlast = InterPolation.snowlast_ch(datadir, latitude, longitude, altitude)
                     windlast = InterPolation.windlast_ch(datadir, latitude, longitude, altitude)
                 Else
-                    If itemp = 43 Then
+                    If nation = 43 Then
                         snlast = InterPolation.snowlast_at(datadir, latitude, longitude, altitude)
-                    ElseIf itemp = 33 Then
+                    ElseIf nation = 33 Then
                         snlast = InterPolation.snowlast_fr(datadir, latitude, longitude, altitude)
-                    ElseIf itemp = 49 Then
+                    ElseIf nation = 49 Then
                         snlast = InterPolation.snowlast_de(datadir, latitude, longitude, altitude)
                         windlast = InterPolation.windlast_de(datadir, latitude, longitude, altitude, lokal)
                     End If
@@ -89,11 +89,11 @@ Partial Module OutPut3
 
                 ' Außerhalb der CH
             Else
-                If itemp = 43 Then
+                If nation = 43 Then
                     snlast = InterPolation.snowlast_at(datadir, latitude, longitude, altitude)
-                ElseIf itemp = 33 Then
+                ElseIf nation = 33 Then
                     snlast = InterPolation.snowlast_fr(datadir, latitude, longitude, altitude)
-                ElseIf itemp = 49 Then
+                ElseIf nation = 49 Then
                     snlast = InterPolation.snowlast_de(datadir, latitude, longitude, altitude)
                     windlast = InterPolation.windlast_de(datadir, latitude, longitude, altitude, lokal)
                 End If
@@ -185,11 +185,11 @@ Partial Module OutPut3
             PrintLine(handle)
 
             Dim tabb As String = Sprache_output.translateX("chk_Lufttemp")
-            Dim strahlg As String = Sprache_output.translateX("chk_RH")
+            Dim rhText As String = Sprache_output.translateX("chk_RH")
             Dim sversch As String = Sprache_output.translateX("param_RR")
             Dim sonnensc As String = Sprache_output.translateX("param_Sd")
             Dim wind As String = Sprache_output.translateX("chk_Windg")
-            Dim diffstrahl As String = Sprache_output.translateX("chk_RD")
+            Dim rdText As String = Sprache_output.translateX("chk_RD")
             Dim uversch As String = Sprache_output.translateX("chk_lowEx")
             Dim oversch As String = Sprache_output.translateX("chk_highEx")
             Dim mintemp As String = Sprache_output.translateX("param_MinTa")
@@ -198,11 +198,11 @@ Partial Module OutPut3
             Dim windric As String = Sprache_output.translateX("chk_WindR")
 
             ' Legend in two columns, labels at 0 and 44, texts at 10 and 54.
-            PrintLine(handle, TAB(0), "Ta:", TAB(10), tabb, TAB(44), "RH:", TAB(54), strahlg)
+            PrintLine(handle, TAB(0), "Ta:", TAB(10), tabb, TAB(44), "RH:", TAB(54), rhText)
             PrintLine(handle, TAB(0), "Ta min:", TAB(10), uversch + " (approx.)", TAB(44), "Ta max:", TAB(54), oversch + " (approx.)")
             PrintLine(handle, TAB(0), "Ta dmin:", TAB(10), mintemp, TAB(44), "Ta dmax:", TAB(54), maxtemp)
             PrintLine(handle, TAB(0), "SD:", TAB(10), sonnensc, TAB(44), "RR:", TAB(54), sversch)
-            PrintLine(handle, TAB(0), "RD:", TAB(10), diffstrahl, TAB(44), "FF:", TAB(54), wind)
+            PrintLine(handle, TAB(0), "RD:", TAB(10), rdText, TAB(44), "FF:", TAB(54), wind)
             PrintLine(handle, TAB(0), "SD astr.:", TAB(10), sonnensc + ", " + astro, TAB(44), "DD:", TAB(54), windric)
 
             Dim gh As String = Sprache_output.translateX("Leg_H_Gh")

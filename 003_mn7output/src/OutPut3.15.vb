@@ -13,7 +13,7 @@ Partial Module OutPut3
         Dim Monat, fnr As Short
 
         Dim tx, gx, dx, bx As String
-        Dim gvx, ghhx, irhx, ehx, rhx, windx, westx As String
+        Dim gvx, linx, lvx, ehx, rhx, windx, westx As String
         Dim tdx, tfx, mxx, rrx, ppx, nx As String
 
         ' All table columns are tab-separated. Only the legend uses fixed print positions.
@@ -66,8 +66,8 @@ Partial Module OutPut3
 
             gx = translateX("Leg_G_Gh")
             gvx = translateX("Leg_G_Gv")
-            ghhx = translateX("Leg_G_Lin")
-            irhx = translateX("Leg_G_Lv")
+            linx = translateX("Leg_G_Lin")
+            lvx = translateX("Leg_G_Lv")
             ehx = translateX("chk_EH")
 
             rhx = translateX("chk_RH")
@@ -95,8 +95,8 @@ Partial Module OutPut3
             PrintLine(fnr, ("GvS:"), TAB(10), gvx & " S")
             PrintLine(fnr, ("GvW:"), TAB(10), gvx & westx)
             PrintLine(fnr, ("GvN:"), TAB(10), gvx & " N")
-            PrintLine(fnr, ("G_Lin:"), TAB(10), ghhx)
-            PrintLine(fnr, ("G_Lv:"), TAB(10), irhx)
+            PrintLine(fnr, ("G_Lin:"), TAB(10), linx)
+            PrintLine(fnr, ("G_Lv:"), TAB(10), lvx)
             PrintLine(fnr, ("eh:"), TAB(10), ehx)
 
             ' Closing here flushes every row before the file name is handed to onlyXstationSv.

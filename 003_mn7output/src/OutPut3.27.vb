@@ -144,22 +144,22 @@ Partial Module OutPut3
             Dim Bh As String = Sprache_output.translateX("Leg_G_Bh")   'Bh  'Dichte direkte Strahlung   horizont. akk. [W/m²]"
             Dim Bhhor As String = Sprache_output.translateX("Leg_G_Bhhor") 'Bhhor 'Dichte direkte Strahlung   horizont.  [W/m²]"
 
-            Dim FF As String = Sprache_output.translateX("chk_WindR")
-            Dim Ffn As String = Sprache_output.translateX("chk_Windg")
+            Dim ddText As String = Sprache_output.translateX("chk_WindR")
+            Dim ffText As String = Sprache_output.translateX("chk_Windg")
             Dim Tp As String = Sprache_output.translateX("chk_TaupTemp")   ' "Taupunktstemperatur [°C]"
             Dim Rh As String = Sprache_output.translateX("chk_RH")   ' "Rel.Feuchte [%]"
             Dim Bew As String = Sprache_output.translateX("chk_BEW")   ' "Bewoelkung [INS]"
             Dim P As String = Sprache_output.translateX("chk_LuftDr")   ' "Luftdruk [hPa]"
             Dim Ta As String = Sprache_output.translateX("chk_Lufttemp")
-            Dim Dd As String
-            Dd = Sprache_output.translateX("chk_GHlum")   ' "DichteLuxlum [Lux]"  'Dichte lux
+            Dim lgText As String
+            lgText = Sprache_output.translateX("chk_GHlum")   ' "DichteLuxlum [Lux]"  'Dichte lux
             Dim Lin As String = Sprache_output.translateX("Leg_G_Lin")
             Dim Lup As String = Sprache_output.translateX("Leg_G_Lup")
             Dim rr As String = Sprache_output.translateX("param_RR")
             ' TAB places the legend in fixed columns 0, 12, 40 and 48. Longer translated text
             ' pushes the next item along or onto a new line.
-            PrintLine(FileNummer, TAB(0), "N:", TAB(12), Bew, TAB(40), "DD:", TAB(48), FF)
-            PrintLine(FileNummer, TAB(0), "FF:", TAB(12), Ffn & " ( ,v: vector)")
+            PrintLine(FileNummer, TAB(0), "N:", TAB(12), Bew, TAB(40), "DD:", TAB(48), ddText)
+            PrintLine(FileNummer, TAB(0), "FF:", TAB(12), ffText & " ( ,v: vector)")
             PrintLine(FileNummer, TAB(0), "RR:", TAB(12), rr, TAB(40), "p:", TAB(48), P)
             PrintLine(FileNummer, "")
             PrintLine(FileNummer, TAB(0), "Ta:", TAB(12), Ta, TAB(40), "Rh:", TAB(48), Rh)
@@ -174,7 +174,7 @@ Partial Module OutPut3
                 PrintLine(FileNummer, TAB(0), "G_Dh:", _
                           TAB(12), Dh)
             End If
-            PrintLine(FileNummer, TAB(0), "Lg:", TAB(12), Dd)
+            PrintLine(FileNummer, TAB(0), "Lg:", TAB(12), lgText)
             PrintLine(FileNummer, TAB(0), "Lup:", TAB(12), Lup)
             PrintLine(FileNummer, TAB(0), "Lin:", TAB(12), Lin)
             PrintLine(FileNummer, "")

@@ -17,7 +17,7 @@ Partial Module OutPut3
 
         Dim i As Short
         Dim t As Short
-        Dim tz1 As Single
+        Dim snowl As Single
         Dim windl As Single
         Dim naty As Short
 
@@ -165,12 +165,12 @@ Partial Module OutPut3
 
             ' -999 stays in place and is printed for countries without a load routine, and for the
             ' wind load outside Germany and Switzerland.
-            tz1 = -999
+            snowl = -999
             windl = -999
             naty = 0
             naty = nation_europe(latitude, longitude, datadir)
             If ((naty = 41) Or (naty = 423)) Then
-                tz1 = snowlast_ch(datadir, latitude, longitude, altitude)
+                snowl = snowlast_ch(datadir, latitude, longitude, altitude)
                 windl = windlast_ch(datadir, latitude, longitude, altitude)
             Else
 
@@ -180,7 +180,7 @@ Partial Module OutPut3
                     GeoKoord2()
                     If (InOutCH(LaKoX, LaKoY, datadir) <> 0) Then
                         ' point close to switzerland is really in SZ
-                        tz1 = snowlast_ch(datadir, latitude, longitude, altitude)
+                        snowl = snowlast_ch(datadir, latitude, longitude, altitude)
                         windl = windlast_ch(datadir, latitude, longitude, altitude)
                     Else
                         ' point close to switzerland is really not in SZ
@@ -188,11 +188,11 @@ Partial Module OutPut3
                             ' For Austria and France only the snow load is computed, and windl
                             ' stays at -999.
                             Case 43 'Austria
-                                tz1 = snowlast_at(datadir, latitude, longitude, altitude)
+                                snowl = snowlast_at(datadir, latitude, longitude, altitude)
                             Case 33 'France
-                                tz1 = snowlast_fr(datadir, latitude, longitude, altitude)
+                                snowl = snowlast_fr(datadir, latitude, longitude, altitude)
                             Case 49 'Germany
-                                tz1 = snowlast_de(datadir, latitude, longitude, altitude)
+                                snowl = snowlast_de(datadir, latitude, longitude, altitude)
                                 windl = windlast_de(datadir, latitude, longitude, altitude, lokal)
                         End Select
                     End If
@@ -200,11 +200,11 @@ Partial Module OutPut3
                     ' point not close to switzerland
                     Select Case naty
                         Case 43 'Austria
-                            tz1 = snowlast_at(datadir, latitude, longitude, altitude)
+                            snowl = snowlast_at(datadir, latitude, longitude, altitude)
                         Case 33 'France
-                            tz1 = snowlast_fr(datadir, latitude, longitude, altitude)
+                            snowl = snowlast_fr(datadir, latitude, longitude, altitude)
                         Case 49 'Germany
-                            tz1 = snowlast_de(datadir, latitude, longitude, altitude)
+                            snowl = snowlast_de(datadir, latitude, longitude, altitude)
                             windl = windlast_de(datadir, latitude, longitude, altitude, lokal)
                     End Select
 
@@ -247,7 +247,7 @@ Partial Module OutPut3
 
             PrintLine(i, "")
             ' Snow days are rounded to whole days for display.
-            PrintLine(i, translate("Snow load") & " (DE/AT/CH/FR): " & KoTrm(tz1, 2) & " [kN/m2], " & translate("days with snow") & ": " & Format(snowdaysmorning, "0") & " [" & translate("days") & "]")
+            PrintLine(i, translate("Snow load") & " (DE/AT/CH/FR): " & KoTrm(snowl, 2) & " [kN/m2], " & translate("days with snow") & ": " & Format(snowdaysmorning, "0") & " [" & translate("days") & "]")
             PrintLine(i, translate("Wind load") & " (DE/CH): " & KoTrm(windl, 2) & " [kN/m2]")
             PrintLine(i, translate("Approximate data of snow and wind loads data based on national legislation"))
             ' tt_din is a module-level value and is not computed in this routine.

@@ -304,7 +304,7 @@ Partial Module OutPut3
             PrintLine(x, Sprache_output.translateX("Leg_Legende"))
 
             Dim Gst_txt, Gsthor_txt, Dst_txt, Dsthor_txt, Bst_txt, Bsthor_txt, ddstr, ffstr, tdtemp, rhst As String
-            Dim Nstr, lumstr, taust, tlufttemp As String
+            Dim Nstr, lumstr, pstr, tlufttemp As String
             Gst_txt = Sprache_output.translateX("Leg_G_Gh")
             Gsthor_txt = Sprache_output.translateX("Leg_G_Ghhor")
             Dst_txt = Sprache_output.translateX("Leg_G_Dh")
@@ -316,7 +316,7 @@ Partial Module OutPut3
             tdtemp = Sprache_output.translateX("chk_TaupTemp")
             rhst = Sprache_output.translateX("chk_RH")
             Nstr = Sprache_output.translateX("chk_BEW")
-            taust = Sprache_output.translateX("chk_LuftDr")
+            pstr = Sprache_output.translateX("chk_LuftDr")
             tlufttemp = Sprache_output.translateX("chk_Lufttemp")
             lumstr = Sprache_output.translateX("chk_GHlum")
 
@@ -338,7 +338,7 @@ Partial Module OutPut3
             PrintLine(x, "Td:", ";", tdtemp)
             PrintLine(x, "DD:", ";", ddstr)
             PrintLine(x, "FF:", ";", ffstr)
-            PrintLine(x, "p:", ";", taust)
+            PrintLine(x, "p:", ";", pstr)
             FileClose(x)
         Catch ex As Exception
             Dim s As String = ex.Message

@@ -14,8 +14,8 @@ Partial Module OutPut3
     Public Sub ESPMonSave(ByVal monsavename As String, ByVal drynr As Long, ByVal stramonindex As Short, ByVal tempindex As Short, ByVal sname As String, ByVal NStatghFlag As Short, ByVal NStatTaFlag As Short, ByVal NStatTdFlag As Short, ByVal NStatRRFlag As Short, ByVal NStatFFFlag As Short, ByVal NStatSdFlag As Short, ByVal NStatRdFlag As Short, ByVal flneigdeg As Short, ByVal flazideg As Short, ByVal nr_cold_days As Short, ByVal nr_hot_days As Short, ByVal phpp_means_hot As Short, ByVal phpp_means_cold As Short, ByVal Prn_Strahlungsregion As String, ByVal ta_extra As Short, ByVal gh_extra As Short, ByVal randomseed As Short, ByVal phpp_runs As Short, ByVal imp_gh As Short, ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal gh_quality_Ip As Single, ByVal gh_qualityM As Single, ByVal gh_variability As Single, ByVal gk_quality As Single, ByVal tt_quality_Ip As Single, ByVal gh_trendM As Single, ByVal shf As Boolean, ByVal shhf As Boolean, ByVal shhif As Boolean, ByVal ghmaxf As Boolean, ByVal fix_albedo As Short, ByVal formattyp As Short, ByVal styp As Short, ByVal period_adaption As Short, ByVal period_adaptionR As Short, ByVal gen_variante As Short, ByVal tempvariante As Short, ByVal diffuse_model As Short)
         Dim e As Short, i As Short
         Dim ausgabeZeile As String, txt As String
-        Dim B As String = ""
-        Dim WLD As String = ""
+        Dim Legende_Ld As String = ""
+        Dim Legende_Lg As String = ""
         Dim TabChar As String = vbTab
         Dim s1 As String
 
@@ -149,8 +149,8 @@ Partial Module OutPut3
             Legende_P = translateX("chk_LuftDr")
 
             Legende_Temp = translateX("chk_Lufttemp")
-            WLD = translateX("chk_GHlum")
-            B = translateX("chk_DHlum")
+            Legende_Lg = translateX("chk_GHlum")
+            Legende_Ld = translateX("chk_DHlum")
 
 
             If shf = True Then
@@ -167,7 +167,7 @@ Partial Module OutPut3
 
 
             PrintLine(e, TAB(1), "N:", TAB(12), Legende_N)
-            PrintLine(e, TAB(1), "Lg:", TAB(12), WLD, TAB(40), "Ld:", TAB(48), B)
+            PrintLine(e, TAB(1), "Lg:", TAB(12), Legende_Lg, TAB(40), "Ld:", TAB(48), Legende_Ld)
             PrintLine(e, "")
 
             PrintLine(e, TAB(1), "Ta:", TAB(12), Legende_Temp, TAB(40), "RH:", TAB(48), Legende_RH)

@@ -55,9 +55,9 @@ Partial Module OutPut3
             PrintLine(monsave, "")
             PrintLine(monsave, translateX("Leg_Legende"))
 
-            Dim ghstring, ghstringHor, textat, textws, textra, textrh, textts, textlr, dirxyzstring, dirxyzstringHor As String
-            ghstring = translateX("Leg_G_Dh")
-            ghstringHor = translateX("Leg_G_Dhhor")
+            Dim dhstring, dhstringHor, textat, textws, textra, textrh, textts, textlr, dirxyzstring, dirxyzstringHor As String
+            dhstring = translateX("Leg_G_Dh")
+            dhstringHor = translateX("Leg_G_Dhhor")
             dirxyzstring = translateX("dirxyz")
             dirxyzstringHor = translateX("dirxyz")
             textat = translateX("chk_Lufttemp")
@@ -73,10 +73,10 @@ Partial Module OutPut3
             PrintLine(monsave, "Ts:", ";", textts)
             PrintLine(monsave, "IRd:", ";", textlr)
             If shf Then
-                PrintLine(monsave, HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", ";", ghstringHor)
+                PrintLine(monsave, HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", ";", dhstringHor)
                 PrintLine(monsave, HeaderPrefix + "Dirxyz" + HorizontalSuffixDh + ":", ";", dirxyzstringHor)
             Else
-                PrintLine(monsave, HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", ";", ghstring)
+                PrintLine(monsave, HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", ";", dhstring)
                 PrintLine(monsave, HeaderPrefix + "Dirxyz" + HorizontalSuffixDh + ":", ";", dirxyzstring)
             End If
             PrintLine(monsave, "")
@@ -170,9 +170,9 @@ Partial Module OutPut3
             PrintLine(monsave, "")
             PrintLine(monsave, translateX("Leg_Legende"))
 
-            Dim ghstring, ghstringHor, textat, textws, textra, textrh, textts, textlr, dirxyzstring, dirxyzstringHor As String
-            ghstring = translateX("Leg_G_Dh")
-            ghstringHor = translateX("Leg_G_Dhhor")
+            Dim dhstring, dhstringHor, textat, textws, textra, textrh, textts, textlr, dirxyzstring, dirxyzstringHor As String
+            dhstring = translateX("Leg_G_Dh")
+            dhstringHor = translateX("Leg_G_Dhhor")
             dirxyzstring = translateX("dirxyz")
             dirxyzstringHor = translateX("dirxyz")
             textat = translateX("chk_Lufttemp")
@@ -192,10 +192,10 @@ Partial Module OutPut3
             If shf Then
                 ' TAB(12) starts every legend text at column 12, so labels longer than 11
                 ' characters push their text further right.
-                PrintLine(monsave, TAB(0), HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", TAB(12), ghstringHor)
+                PrintLine(monsave, TAB(0), HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", TAB(12), dhstringHor)
                 PrintLine(monsave, TAB(0), HeaderPrefix + "DirX,Y,Z" + HorizontalSuffix + ":", TAB(12), dirxyzstringHor)
             Else
-                PrintLine(monsave, TAB(0), HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", TAB(12), ghstring)
+                PrintLine(monsave, TAB(0), HeaderPrefix + "Dh" + HorizontalSuffixDh + ":", TAB(12), dhstring)
                 PrintLine(monsave, TAB(0), HeaderPrefix + "DirX,Y,Z" + HorizontalSuffix + ":", TAB(12), dirxyzstring)
             End If
             PrintLine(monsave, "")

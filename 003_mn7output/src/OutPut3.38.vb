@@ -44,16 +44,16 @@ Partial Module OutPut3
 
             PrintLine(datei, translateX("Leg_Legende"))
             PrintLine(datei, "")
-            Dim Ta, Whgh, Gkhor, Vwhor, Rh, IRd As String
-            Ta = translateX("chk_Lufttemp") : Whgh = translateX("Leg_H_Ghhor") : Gkhor = translateX("Leg_H_Gh") : Vwhor = translateX("chk_Windg") : Rh = translateX("chk_RH") : IRd = translateX("chk_IRh")
+            Dim Ta, ghhorText, ghText, ffText, Rh, IRd As String
+            Ta = translateX("chk_Lufttemp") : ghhorText = translateX("Leg_H_Ghhor") : ghText = translateX("Leg_H_Gh") : ffText = translateX("chk_Windg") : Rh = translateX("chk_RH") : IRd = translateX("chk_IRh")
             If shf Then
-                PrintLine(datei, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", Whgh)
+                PrintLine(datei, HeaderPrefix & "Gh" & HorizontalSuffix & ":", ";", ghhorText)
             Else
-                PrintLine(datei, HeaderPrefix & "Gh" & _horizontalSuffixAlt & ":", ";", Gkhor)
+                PrintLine(datei, HeaderPrefix & "Gh" & _horizontalSuffixAlt & ":", ";", ghText)
             End If
 
             PrintLine(datei, "Ta:", ";", Ta)
-            PrintLine(datei, "FF:", ";", Vwhor)
+            PrintLine(datei, "FF:", ";", ffText)
             PrintLine(datei, "Rh:", ";", Rh)
             PrintLine(datei, "IRd:", ";", IRd)
             FileClose(datei)
@@ -76,7 +76,7 @@ Partial Module OutPut3
       , ByVal randomseed As Short, ByVal phpp_runs As Short, ByVal imp_gh As Short, ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal gh_quality_Ip As Single, ByVal gh_qualityM As Single, ByVal gh_variability As Single, ByVal gk_quality As Single, ByVal tt_quality_Ip As Single, ByVal gh_trendM As Single _
       , ByVal shf As Boolean, ByVal shhf As Boolean, ByVal shhif As Boolean, ByVal ghmaxf As Boolean, ByVal fix_albedo As Short, ByVal formattyp As Short, ByVal styp As Short, ByVal period_adaption As Short, ByVal period_adaptionR As Short, ByVal gen_variante As Short, ByVal tempvariante As Short, ByVal diffuse_model As Short)
         'Speicherung Monatswerte
-        Dim Ta, Whgh, Gkhor, Vwhor, Rh, IRd As String
+        Dim Ta, ghhorText, ghText, ffText, Rh, IRd As String
 
         Dim i As Short
         Dim datei As Short
@@ -114,16 +114,16 @@ Partial Module OutPut3
 
             PrintLine(datei, translate("Leg_Legende"))
             PrintLine(datei, "")
-            Ta = translateX("chk_Lufttemp") : Whgh = translateX("Leg_H_Ghhor") : Gkhor = translateX("Leg_H_Gh") : Vwhor = translateX("chk_Windg") : Rh = translateX("chk_RH") : IRd = translateX("chk_IRh")
+            Ta = translateX("chk_Lufttemp") : ghhorText = translateX("Leg_H_Ghhor") : ghText = translateX("Leg_H_Gh") : ffText = translateX("chk_Windg") : Rh = translateX("chk_RH") : IRd = translateX("chk_IRh")
             If shf Then
                 ' Print TAB moves to the given column. If the text already reaches past that
                 ' column, output continues on the next line. A translated description longer than
                 ' about 30 characters therefore pushes the FF or IRd pair onto its own line.
-                PrintLine(datei, TAB(0), HeaderPrefix & "Gh" & HorizontalSuffix & ":", TAB(10), Whgh)
+                PrintLine(datei, TAB(0), HeaderPrefix & "Gh" & HorizontalSuffix & ":", TAB(10), ghhorText)
             Else
-                PrintLine(datei, TAB(0), HeaderPrefix & "Gh" & _horizontalSuffixAlt & ":", TAB(10), Gkhor)
+                PrintLine(datei, TAB(0), HeaderPrefix & "Gh" & _horizontalSuffixAlt & ":", TAB(10), ghText)
             End If
-            PrintLine(datei, TAB(0), "Ta:", TAB(10), Ta, TAB(40), "FF:", TAB(48), Vwhor)
+            PrintLine(datei, TAB(0), "Ta:", TAB(10), Ta, TAB(40), "FF:", TAB(48), ffText)
             PrintLine(datei, TAB(0), "Rh:", TAB(10), Rh, TAB(40), "IRd:", TAB(48), IRd)
 
             ' The file is closed, and so fully written, before onlyXstationSv is called with the

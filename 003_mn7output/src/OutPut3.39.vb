@@ -182,7 +182,7 @@ End Sub
 Public Sub GalneLio_MonSave(ByVal monsavename As String, ByVal drynr As Long, ByVal stramonindex As Short, ByVal tempindex As Short, ByVal sname As String, ByVal NStatghFlag As Short, ByVal NStatTaFlag As Short, ByVal NStatTdFlag As Short, ByVal NStatRRFlag As Short, ByVal NStatFFFlag As Short, ByVal NStatSdFlag As Short, ByVal NStatRdFlag As Short, ByVal flneigdeg As Short, ByVal flazideg As Short, ByVal nr_cold_days As Short, ByVal nr_hot_days As Short, ByVal phpp_means_hot As Short, ByVal phpp_means_cold As Short, ByVal Prn_Strahlungsregion As String, ByVal ta_extra As Short, ByVal gh_extra As Short, ByVal randomseed As Short, ByVal phpp_runs As Short, ByVal imp_gh As Short, ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal gh_quality_Ip As Single, ByVal gh_qualityM As Single, ByVal gh_variability As Single, ByVal gk_quality As Single, ByVal tt_quality_Ip As Single, ByVal gh_trendM As Single, ByVal shf As Boolean, ByVal shhf As Boolean, ByVal shhif As Boolean, ByVal ghmaxf As Boolean, ByVal fix_albedo As Short, ByVal formattyp As Short, ByVal styp As Short, ByVal period_adaption As Short, ByVal period_adaptionR As Short, ByVal gen_variante As Short, ByVal tempvariante As Short, ByVal diffuse_model As Short)
 
     Dim spTrenn As String = ";"
-    Dim spTrennS As String
+    Dim titleText As String
     Dim i As Short
     Dim h1 As String
     Dim j As Short
@@ -201,12 +201,12 @@ Public Sub GalneLio_MonSave(ByVal monsavename As String, ByVal drynr As Long, By
         j = FreeFile()
         FileOpen(j, monsavename, OpenMode.Output)
 
-        ' The title printed is whatever spTrennS holds after Menue_Bezeichnung.
-        spTrennS = "prn_Auswertungstd"
-        Sprache_output.Menue_Bezeichnung(spTrennS)
+        ' The title printed is whatever titleText holds after Menue_Bezeichnung.
+        titleText = "prn_Auswertungstd"
+        Sprache_output.Menue_Bezeichnung(titleText)
         h1 = ""
         PrintLine(j, h1)
-        PrintLine(j, spTrennS)
+        PrintLine(j, titleText)
         PrintLine(j, h1)
         SetHorMaxComm(j, sname, NStatghFlag, NStatTaFlag, NStatTdFlag, NStatRRFlag, NStatFFFlag, NStatSdFlag, NStatRdFlag, flneigdeg, flazideg, nr_cold_days, nr_hot_days, phpp_means_hot, Prn_Strahlungsregion, ta_extra, gh_extra, randomseed, phpp_runs, imp_gh, CShort(UseImportedTemperature), shf, shhf, shhif, ghmaxf, fix_albedo, formattyp, gen_variante, tempvariante, diffuse_model, styp, period_adaption, period_adaptionR)
         SetBeginEndSign(stramonindex, shf, shhf, shhif, ghmaxf)
@@ -233,7 +233,7 @@ Public Sub GalneLio_MonSave(ByVal monsavename As String, ByVal drynr As Long, By
                 ' dpm and dofy are not local, so this loop overwrites them.
                 dpm = DaysPM(i)
                 V2mean(i) = 0
-                Dim Ibn As Single = 0
+                Dim sunHours As Single = 0
                 V5mean(i) = 0
                 V1mean(i) = 0
                 V0mean(i) = 0
@@ -250,9 +250,9 @@ Public Sub GalneLio_MonSave(ByVal monsavename As String, ByVal drynr As Long, By
                         ' degrees.
                         If hs_spez(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, h2, True) > 0 Then
                             V2mean(i) += hs_spez(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, h2, True) * 57.29577951
-                            ' Ibn counts daylight hours, so the elevation mean covers daylight
+                            ' sunHours counts daylight hours, so the elevation mean covers daylight
                             ' only.
-                            Ibn += 1
+                            sunHours += 1
                             ' Diffuse is summed over daylight hours only but divided by all hours
                             ' below. Night counts as zero, e.g. a 31-day month divides by 744.
                             V1mean(i) += gdif(dofy, h2)
@@ -269,8 +269,8 @@ Public Sub GalneLio_MonSave(ByVal monsavename As String, ByVal drynr As Long, By
 
                 ' With no daylight hours in the month, the mean elevation is set to 0 instead of
                 ' dividing by zero.
-                If Ibn > 0 Then
-                    V2mean(i) = V2mean(i) / Ibn
+                If sunHours > 0 Then
+                    V2mean(i) = V2mean(i) / sunHours
                 Else
                     V2mean(i) = 0
                 End If

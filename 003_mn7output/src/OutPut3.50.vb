@@ -21,9 +21,9 @@ Partial Module OutPut3
         'saves monthly values of PHPP input field
 
         Dim j As Int16
-        ' tb1 is the field separator for every row. tb2 is reused as the text of each legend line.
+        ' tb1 is the field separator for every row. legendLine is reused as the text of each legend line.
         Dim tb1 As String = vbTab
-        Dim tb2 As String = ""
+        Dim legendLine As String = ""
         Dim MSArr(12) As Single
 
         'monthly extra data
@@ -430,18 +430,18 @@ Partial Module OutPut3
 
                 PrintLine(j, "")
 
-                ' A phpp_type outside 1 to 3 leaves tb2 at its empty starting value, so a blank
+                ' A phpp_type outside 1 to 3 leaves legendLine at its empty starting value, so a blank
                 ' line is written in place of the heating legend.
                 Select Case phpp_type
                     Case 1
-                        tb2 = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_sia")
+                        legendLine = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_sia")
                     Case 2
-                        tb2 = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_extr")
+                        legendLine = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_extr")
                     Case 3
-                        tb2 = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_mean")
+                        legendLine = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_mean")
                 End Select
 
-                PrintLine(j, tb2)
+                PrintLine(j, legendLine)
 
 
                 ' Format 36 writes no cooling-days legend line; every other format writes one.
@@ -451,12 +451,12 @@ Partial Module OutPut3
                     ' phpp_means_hot matches neither case.
                     Select Case phpp_means_hot
                         Case -1
-                            tb2 = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_meanval")
+                            legendLine = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_meanval")
                         Case 0
-                            tb2 = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("chk_Extrem")
+                            legendLine = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("chk_Extrem")
                     End Select
 
-                    PrintLine(j, tb2)
+                    PrintLine(j, legendLine)
 
                 End If
 
@@ -795,25 +795,25 @@ Partial Module OutPut3
                     ' same values as above.
                     Select Case phpp_type
                         Case 1
-                            tb2 = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_sia")
+                            legendLine = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_sia")
                         Case 2
-                            tb2 = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_extr")
+                            legendLine = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_extr")
                         Case 3
-                            tb2 = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_mean")
+                            legendLine = translate("lbl_heating_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_phpp_mean")
                     End Select
 
-                    PrintLine(j, tb2)
+                    PrintLine(j, legendLine)
 
                     If formattyp <> 36 Then
 
                         Select Case phpp_means_hot
                             Case -1
-                                tb2 = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_meanval")
+                                legendLine = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("lbl_meanval")
                             Case 0
-                                tb2 = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("chk_Extrem")
+                                legendLine = translate("lbl_cooling_days") & ": " & translate("lbl_means_extremes") & ": " & translate("chk_Extrem")
                         End Select
 
-                        PrintLine(j, tb2)
+                        PrintLine(j, legendLine)
 
                     End If 'If formattyp <> 36 Then
 

@@ -19,12 +19,12 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
         Dim tdhhor As String
         Dim tbn As String
         Dim tbnhor As String
-        Dim tpra As String
-        Dim tta As String
-        Dim tda As String
+        Dim tff As String
         Dim tdd As String
-        Dim tfa As String
-        Dim tga As String
+        Dim tta As String
+        Dim ttp As String
+        Dim tpr As String
+        Dim ttd As String
         Dim tna As String
 
         Dim bem_sep As String
@@ -73,18 +73,18 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
             tbn = translateX("Leg_G_Bn")
             tbnhor = translateX("Leg_G_Bnhor")
 
-            tta = translateX("chk_WindR")
-            tpra = translateX("chk_Windg")
-            tga = translateX("chk_TaupTemp")
-            tdd = translateX("chk_FeuchtTemp")
+            tdd = translateX("chk_WindR")
+            tff = translateX("chk_Windg")
+            ttd = translateX("chk_TaupTemp")
+            ttp = translateX("chk_FeuchtTemp")
             tna = translateX("chk_BEW")
-            tfa = translateX("chk_LuftDr")
-            tda = translateX("chk_Lufttemp")
+            tpr = translateX("chk_LuftDr")
+            tta = translateX("chk_Lufttemp")
 
             PrintLine(x, "")
-            PrintLine(x, TAB(0), "Ta:", TAB(12), tda, TAB(40), "Tp:", TAB(48), tdd)
-            PrintLine(x, TAB(0), "Td:", TAB(12), tga, TAB(40), "DD:", TAB(48), tta)
-            PrintLine(x, TAB(0), "FF:", TAB(12), tpra, TAB(40), "p:", TAB(48), tfa)
+            PrintLine(x, TAB(0), "Ta:", TAB(12), tta, TAB(40), "Tp:", TAB(48), ttp)
+            PrintLine(x, TAB(0), "Td:", TAB(12), ttd, TAB(40), "DD:", TAB(48), tdd)
+            PrintLine(x, TAB(0), "FF:", TAB(12), tff, TAB(40), "p:", TAB(48), tpr)
             PrintLine(x, TAB(0), "N:", TAB(12), tna)
 
             ' The legend labels follow the same shf switch as the columns above. Change both
@@ -144,10 +144,10 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
         Dim x As Short
         Static CachedLabels(3) As String
 
-        Dim qua As String
+        Dim dateStamp As String
 
         Dim monthz As Short
-        Dim qualstr As String
+        Dim monthNumber As String
         Dim jstr As String
         Dim kstr As String
         Dim tastr As String
@@ -228,9 +228,9 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
                         ' Month, day and hour are written 1-based and right-aligned in two
                         ' characters each. For example, month index 2, day index 6 and hour index
                         ' 13 give " 3 714" after yearx.
-                        qualstr = CStr(monthz + 1)
-                        If Len(Trim(qualstr)) < 2 Then
-                            qualstr = " " & qualstr
+                        monthNumber = CStr(monthz + 1)
+                        If Len(Trim(monthNumber)) < 2 Then
+                            monthNumber = " " & monthNumber
                         End If
                         jstr = CStr(jj + 1)
                         If Len(Trim(jstr)) < 2 Then
@@ -241,7 +241,7 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
                             kstr = " " & kstr
                         End If
 
-                        qua = yearx & qualstr & jstr & kstr
+                        dateStamp = yearx & monthNumber & jstr & kstr
 
                         ' shf picks the same radiation series as the monthly summary. Keep both
                         ' files on the same choice so the two outputs match.
@@ -260,7 +260,7 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
                         dhstr = LnTrm(dhstr, 4)
                         radqualstr = ghstr & bnstr & dhstr
 
-                        PrintLine(x, TAB(4), Trim(deli), TAB(6), lstr, TAB(56), radqualstr, TAB(70), qua)
+                        PrintLine(x, TAB(4), Trim(deli), TAB(6), lstr, TAB(56), radqualstr, TAB(70), dateStamp)
                     Next l
                 Next jj
             Next monthz
@@ -278,15 +278,15 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
 
     Sub DOEMonthFile(ByVal HourSaveName As String, ByVal sname As String, ByVal styp As Short, ByVal sindex As Long)
         Dim x As Short
-        Dim monthstr As String
+        Dim stationName As String
         Dim fstr As Short
         Dim hstr As Short
         Dim i As Short
         Dim j As Short
         Static CachedUnits(5) As String
-        Dim tastr As String
+        Dim latstr As String
         Dim rstr As Short
-        Dim thstr As String
+        Dim lonstr As String
         Dim alt(11) As Single
         Dim dahstr As Integer
         Dim vstr As String
@@ -316,14 +316,14 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
                 deli = "99"
             End If
 
-            monthstr = sname
+            stationName = sname
             ' The name is cut to 17 characters so the year at TAB(18) stays on the same line.
-            If Len(monthstr) > 17 Then
-                monthstr = Microsoft.VisualBasic.Left(monthstr, 17)
+            If Len(stationName) > 17 Then
+                stationName = Microsoft.VisualBasic.Left(stationName, 17)
             End If
 
             PrintLine(x, TAB(0), "PACK")
-            PrintLine(x, TAB(0), monthstr, TAB(18), yearx)
+            PrintLine(x, TAB(0), stationName, TAB(18), yearx)
 
             ' Time zone, latitude and longitude are each right-aligned in a 6-character field
             ' using the CachedUnits padding strings. The time zone and longitude are written with
@@ -339,24 +339,24 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
             ' This keeps the 18-character block ahead of TAB(37).
             If rstr < 0 Then
                 rstr = 0
-                tastr = KoTrm(latitude, 2)
+                latstr = KoTrm(latitude, 2)
                 ' KoTrm output may use a comma as the decimal mark. The first comma is replaced by
                 ' a period so the file always uses ".". alt(1) is only scratch here and is
                 ' overwritten by the temperature loop below.
-                alt(1) = InStr(tastr, ",")
-                If alt(1) > 0 Then tastr = Microsoft.VisualBasic.Left(tastr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(tastr, Len(tastr) - alt(1))
-                thstr = KoTrm(-longitude, 1)
-                alt(1) = InStr(thstr, ",")
-                If alt(1) > 0 Then thstr = Microsoft.VisualBasic.Left(thstr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(thstr, Len(thstr) - alt(1))
-                lgstr = CachedUnits(fstr) & CStr(Math.Round(-IZZone)) & CachedUnits(hstr) & tastr & CachedUnits(rstr) & thstr
+                alt(1) = InStr(latstr, ",")
+                If alt(1) > 0 Then latstr = Microsoft.VisualBasic.Left(latstr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(latstr, Len(latstr) - alt(1))
+                lonstr = KoTrm(-longitude, 1)
+                alt(1) = InStr(lonstr, ",")
+                If alt(1) > 0 Then lonstr = Microsoft.VisualBasic.Left(lonstr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(lonstr, Len(lonstr) - alt(1))
+                lgstr = CachedUnits(fstr) & CStr(Math.Round(-IZZone)) & CachedUnits(hstr) & latstr & CachedUnits(rstr) & lonstr
             Else
-                tastr = KoTrm(latitude, 2)
-                alt(1) = InStr(tastr, ",")
-                If alt(1) > 0 Then tastr = Microsoft.VisualBasic.Left(tastr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(tastr, Len(tastr) - alt(1))
-                thstr = KoTrm(-longitude, 2)
-                alt(1) = InStr(thstr, ",")
-                If alt(1) > 0 Then thstr = Microsoft.VisualBasic.Left(thstr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(thstr, Len(thstr) - alt(1))
-                lgstr = CachedUnits(fstr) & CStr(Math.Round(-IZZone)) & CachedUnits(hstr) & tastr & CachedUnits(rstr) & thstr
+                latstr = KoTrm(latitude, 2)
+                alt(1) = InStr(latstr, ",")
+                If alt(1) > 0 Then latstr = Microsoft.VisualBasic.Left(latstr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(latstr, Len(latstr) - alt(1))
+                lonstr = KoTrm(-longitude, 2)
+                alt(1) = InStr(lonstr, ",")
+                If alt(1) > 0 Then lonstr = Microsoft.VisualBasic.Left(lonstr, alt(1) - 1) & "." & Microsoft.VisualBasic.Right(lonstr, Len(lonstr) - alt(1))
+                lgstr = CachedUnits(fstr) & CStr(Math.Round(-IZZone)) & CachedUnits(hstr) & latstr & CachedUnits(rstr) & lonstr
             End If
             PrintLine(x, TAB(0), "TRY", TAB(11), Trim(deli), TAB(15), "-999", TAB(19), lgstr, TAB(37), "30-BITSOLAR", TAB(54), "4", TAB(57), "10.0")
 
