@@ -116,8 +116,8 @@ Partial Module OutPut3
                       ByVal useranz As Short, ByVal paramx As ParameterSet, ByVal strahlindex As Short)
         Dim h As String
         Dim i As Short
-        Dim d As String = vbTab
-        Dim hs As String
+        Dim sep As String = vbTab
+        Dim datePrefix As String
         Dim fs As New FileStream(hoursavename, FileMode.Create, FileAccess.Write, FileShare.Write)
         Dim s As New StreamWriter(fs)
         Dim n As Short
@@ -127,7 +127,7 @@ Partial Module OutPut3
                     dofy = Tag + tnr(i + 1, sy(i + 1))
 
                     ' Month and day are written 1-based, ahead of the hour fields.
-                    hs = i + 1 & d & Tag + 1 & d
+                    datePrefix = i + 1 & sep & Tag + 1 & sep
                     For h1 As Integer = 0 To 23
                         ' n is never reset, so it numbers the hours of the whole year from 1
                         ' across month and day boundaries. A year has fewer than 8800 hours, so a
@@ -138,20 +138,20 @@ Partial Module OutPut3
                         ' radiation column comes from Gkh, otherwise from Gh; every other column
                         ' is identical in both branches.
                         If shf Or (Not shf And flneigdeg > 0) Then
-                            h = hs & h1 + 1 & d & n & d & Format(Gkh(dofy, h1), "0") & d &
-                                     KoTrm(ta(dofy, h1), 1) & d &
-                                     KoTrm(td(dofy, h1), 1) & d & Format(rh(dofy, h1), "0") & d &
-                                     KoTrm(tatf(dofy, h1), 1) & d &
-                                     KoTrm(mx(dofy, h1), 1) & d &
-                                     KoTrm(prs(dofy, h1), 1) & d & KoTrm(epy(dofy, h1), 1) & d & KoTrm(ppt(dofy, h1), 1)
+                            h = datePrefix & h1 + 1 & sep & n & sep & Format(Gkh(dofy, h1), "0") & sep &
+                                     KoTrm(ta(dofy, h1), 1) & sep &
+                                     KoTrm(td(dofy, h1), 1) & sep & Format(rh(dofy, h1), "0") & sep &
+                                     KoTrm(tatf(dofy, h1), 1) & sep &
+                                     KoTrm(mx(dofy, h1), 1) & sep &
+                                     KoTrm(prs(dofy, h1), 1) & sep & KoTrm(epy(dofy, h1), 1) & sep & KoTrm(ppt(dofy, h1), 1)
                         Else
 
-                            h = hs & h1 + 1 & d & n & d & Format(Gh(dofy, h1), "0") & d &
-                                     KoTrm(ta(dofy, h1), 1) & d &
-                                     KoTrm(td(dofy, h1), 1) & d & Format(rh(dofy, h1), "0") & d &
-                                     KoTrm(tatf(dofy, h1), 1) & d &
-                                     KoTrm(mx(dofy, h1), 1) & d &
-                                     KoTrm(prs(dofy, h1), 1) & d & KoTrm(epy(dofy, h1), 1) & d & KoTrm(ppt(dofy, h1), 1)
+                            h = datePrefix & h1 + 1 & sep & n & sep & Format(Gh(dofy, h1), "0") & sep &
+                                     KoTrm(ta(dofy, h1), 1) & sep &
+                                     KoTrm(td(dofy, h1), 1) & sep & Format(rh(dofy, h1), "0") & sep &
+                                     KoTrm(tatf(dofy, h1), 1) & sep &
+                                     KoTrm(mx(dofy, h1), 1) & sep &
+                                     KoTrm(prs(dofy, h1), 1) & sep & KoTrm(epy(dofy, h1), 1) & sep & KoTrm(ppt(dofy, h1), 1)
                         End If
                         s.WriteLine(h)
 
@@ -250,14 +250,14 @@ Partial Module OutPut3
             ehStr = translateX("chk_EH")
 
             Dim rhStr, windgStr, westStr, TPSiStr, TTiStr, mxStr, ppStr, bnStr As String
-            Dim ffStr As String
+            Dim rrStr As String
             rhStr = translateX("chk_RH")
             windgStr = translateX("chk_Windg")
             westStr = translateX("Westen")
             TPSiStr = translateX("chk_TaupTemp")
             TTiStr = translateX("chk_FeuchtTemp")
             mxStr = translateX("chk_Mx")
-            ffStr = translateX("param_RR")
+            rrStr = translateX("param_RR")
             ppStr = translateX("chk_LuftDr")
             bnStr = translateX("chk_BEW")
             PrintLine(Stationsdatei, "Ta:", ";", gtaeStr)
@@ -265,7 +265,7 @@ Partial Module OutPut3
             PrintLine(Stationsdatei, "Tf:", ";", TTiStr)
             PrintLine(Stationsdatei, "mx:", ";", mxStr)
             PrintLine(Stationsdatei, "RH:", ";", rhStr)
-            PrintLine(Stationsdatei, "RR:", ";", ffStr)
+            PrintLine(Stationsdatei, "RR:", ";", rrStr)
             PrintLine(Stationsdatei, "FF:", ";", windgStr)
             PrintLine(Stationsdatei, "DD:", ";", windgStr)
             PrintLine(Stationsdatei, "PP:", ";", ppStr)

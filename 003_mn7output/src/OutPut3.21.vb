@@ -203,12 +203,12 @@ Partial Module OutPut3
     '================================================================================
 
     Dim jj As Short
-    Dim ff As Short
+    Dim hr As Short
     Dim i As Integer
     Dim sumlines As Short
     Dim line As String
     Dim outzyk As Short
-    Dim twora As Single
+    Dim trueSolarTime As Single
 
     Try
       '---- wird für die Ausgabe benötigt -----
@@ -228,16 +228,16 @@ Partial Module OutPut3
         For i = 0 To DaysPM(outzyk) - 1
           ' tnr and sy are indexed by month number 1 to 12, hence outzyk + 1.
           dofy = i + tnr(outzyk + 1, (sy(outzyk + 1)))
-          For ff = 0 To 23
+          For hr = 0 To 23
             sumlines = sumlines + 1
             ' Sun position is computed only when one of these parameters is selected. Otherwise
-            ' twora stays 0 and hs keeps its last value.
+            ' trueSolarTime stays 0 and hs keeps its last value.
             If paramx.fd(7) > 0 Or paramx.fd(6) > 0 Or paramx.fd(27) > 0 Or paramx.fd(18) > 0 Then
-              hs = Sonne.hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, ff, True)
-              twora = Sonne.ts(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, ff, True)
+              hs = Sonne.hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, hr, True)
+              trueSolarTime = Sonne.ts(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, hr, True)
             End If
-            ' hs and twora must be updated before this call for the current day and hour.
-            line = ComposeLine(outzyk, useranz, paramx, flneigdeg, strahlindex, druckindex, tempindex, windindex, shf, twora, ff, i, dofy)
+            ' hs and trueSolarTime must be updated before this call for the current day and hour.
+            line = ComposeLine(outzyk, useranz, paramx, flneigdeg, strahlindex, druckindex, tempindex, windindex, shf, trueSolarTime, hr, i, dofy)
             PrintLine(jj, line)
           Next
         Next i

@@ -78,7 +78,7 @@ Partial Module OutPut3
     ''' </summary>
     Public Sub TRYOutput(ByVal HourSaveName As String, ByVal shf As Boolean, ByVal sname As String)
         Dim fn As Int16
-        Dim stastr, nrstr, lanstr, lonstr, ystr As String
+        Dim stastr, nrstr, lonstr, latstr, ystr As String
         Dim uheader, Stationsname As String
         Dim d, h As Integer
         Dim m As Short
@@ -102,25 +102,23 @@ Partial Module OutPut3
             End If
             ' Capped at 20 characters so the header lines keep a bounded width.
             If Len(Stationsname) > 20 Then Stationsname = Left(Stationsname, 20)
-            ' lonstr holds the latitude text for the "B." field, and lanstr holds the longitude
-            ' for the "L." field.
-            lonstr = KoTrm(Math.Abs(latitude), 2)
+            latstr = KoTrm(Math.Abs(latitude), 2)
             ' Pads to width 5. A latitude of exactly 0 is labelled S.
-            If Len(lonstr) < 5 Then lonstr = " " & lonstr
+            If Len(latstr) < 5 Then latstr = " " & latstr
             If latitude > 0 Then
-                lonstr = lonstr & " GRAD N"
+                latstr = latstr & " GRAD N"
             Else
-                lonstr = lonstr & " GRAD S"
+                latstr = latstr & " GRAD S"
             End If
-            lanstr = KoTrm(Math.Abs(longitude), 2)
+            lonstr = KoTrm(Math.Abs(longitude), 2)
             ' Together with the next line, this pads to width 6: length 4 gets two blanks and
             ' length 5 gets one. A longitude of exactly 0 is labelled W.
-            If Len(lanstr) < 5 Then lanstr = "  " & lanstr
-            If Len(lanstr) < 6 Then lanstr = " " & lanstr
+            If Len(lonstr) < 5 Then lonstr = "  " & lonstr
+            If Len(lonstr) < 6 Then lonstr = " " & lonstr
             If longitude > 0 Then
-                lanstr = lanstr & " GRAD O"
+                lonstr = lonstr & " GRAD O"
             Else
-                lanstr = lanstr & " GRAD W"
+                lonstr = lonstr & " GRAD W"
             End If
             ystr = Format(altitude, "0") & " METER UEBER NN"
 
@@ -128,7 +126,7 @@ Partial Module OutPut3
             PrintLine(fn, uheader)
             uheader = "STATION " & Stationsname
             PrintLine(fn, uheader)
-            uheader = "LAGE " & lonstr & ". <- B. " & lanstr & ". <- L. " & ystr
+            uheader = "LAGE " & latstr & ". <- B. " & lonstr & ". <- L. " & ystr
             PrintLine(fn, uheader)
             uheader = "DATUM DER ERSTELLUNG: MAI 2003   AENDERUNGSNUMMERN: 0-0"
             PrintLine(fn, uheader)
@@ -172,7 +170,7 @@ Partial Module OutPut3
             PrintLine(fn, "")
 
             For m = 0 To 11
-                Dim windrstr, windgstr, vekwindstr, nieder, tempstr, luftdr, bsonnestr, dsonnestr, helligstr, gegenstr, uirstr, tagstr, bstr, zeitstr, stundstr As String
+                Dim windrstr, windgstr, vekwindstr, nieder, tempstr, luftdr, bsonnestr, dsonnestr, helligstr, ausstrstr, gegenstr, tagstr, bstr, zeitstr, stundstr As String
                 For d = 0 To DaysPM(m) - 1
                     ' dofy indexes the hourly arrays. It is the day within the month plus a
                     ' per-month offset from tnr.
@@ -247,15 +245,15 @@ Partial Module OutPut3
 
                         ' iru is negated before it is written, so -350 becomes 350. It goes in the
                         ' column listed as longwave emission, and ird goes in the last column.
-                        gegenstr = Format(-iru(dofy, h), "0")
+                        ausstrstr = Format(-iru(dofy, h), "0")
+                        If Len(ausstrstr) < 2 Then ausstrstr = "   " & ausstrstr
+                        If Len(ausstrstr) < 3 Then ausstrstr = "  " & ausstrstr
+                        If Len(ausstrstr) < 4 Then ausstrstr = " " & ausstrstr
+
+                        gegenstr = Format(ird(dofy, h), "0")
                         If Len(gegenstr) < 2 Then gegenstr = "   " & gegenstr
                         If Len(gegenstr) < 3 Then gegenstr = "  " & gegenstr
                         If Len(gegenstr) < 4 Then gegenstr = " " & gegenstr
-
-                        uirstr = Format(ird(dofy, h), "0")
-                        If Len(uirstr) < 2 Then uirstr = "   " & uirstr
-                        If Len(uirstr) < 3 Then uirstr = "  " & uirstr
-                        If Len(uirstr) < 4 Then uirstr = " " & uirstr
 
                         ' These TAB positions fix each field's start column. Any change in width
                         ' or order must also be reflected in the FORMAT lines of the header. Cloud
@@ -264,7 +262,7 @@ Partial Module OutPut3
                         PrintLine(fn, TAB(0), zeitstr, TAB(9), KoTrm(bew(dofy, h) / 8, 2), TAB(14), windrstr, TAB(18), _
                         windgstr, TAB(23), vekwindstr, TAB(31), nieder, TAB(36), luftdr, TAB(43), tempstr, _
                         TAB(49), KoTrm(rh(dofy, h) / 100, 2), TAB(54), bsonnestr, TAB(59), dsonnestr, _
-                        TAB(64), helligstr, TAB(72), gegenstr, TAB(77), uirstr)
+                        TAB(64), helligstr, TAB(72), ausstrstr, TAB(77), gegenstr)
                     Next h 'h
                 Next d 'd
 

@@ -375,12 +375,12 @@ Partial Module OutPut3
     Function name_dist_nearest_site(ByVal NearestStation As String) As String
 
         Dim sqlQuery As String
-        Dim distdegn, neigb As Single
-        Dim sin_neigb, cos_neigb, sin_lamdag, cos_lamdag As Single
+        Dim distdegn, lon1 As Single
+        Dim sinl1, cosl1, sin_lamdag, cos_lamdag As Single
         Dim sin_pg, cos_pg, sin_p, cos_p As Single
         Dim cosc As Single
         Dim distkm As Single
-        Dim ghorizreadl As Single
+        Dim lat1 As Single
         Dim mout As String = ""
 
         Try
@@ -392,28 +392,28 @@ Partial Module OutPut3
             Dim readerP As SQLiteDataReader = cmdStations.ExecuteReader()
             ' -999 marks "no row found", because a real latitude never reaches it. If several rows
             ' match, the last one read wins.
-            ghorizreadl = -999
+            lat1 = -999
             While readerP.Read()
                 mout = CStr(readerP("snamedb"))
-                ghorizreadl = CSng(readerP("lat"))
-                neigb = CSng(readerP("lon"))
+                lat1 = CSng(readerP("lat"))
+                lon1 = CSng(readerP("lon"))
             End While
             conn_stations_regular.Close()
-            If ghorizreadl > -999 Then
-                sin_neigb = Math.Sin(neigb * 0.01745329)        ' grad zu bogen und dann sin
-                cos_neigb = Math.Cos(neigb * 0.01745329)
+            If lat1 > -999 Then
+                sinl1 = Math.Sin(lon1 * 0.01745329)        ' grad zu bogen und dann sin
+                cosl1 = Math.Cos(lon1 * 0.01745329)
 
                 sin_lamdag = Math.Sin(lonrad)
                 cos_lamdag = Math.Cos(lonrad)
-                sin_pg = Math.Sin(ghorizreadl * 0.01745329)
-                cos_pg = Math.Cos(ghorizreadl * 0.01745329)
+                sin_pg = Math.Sin(lat1 * 0.01745329)
+                cos_pg = Math.Cos(lat1 * 0.01745329)
                 sin_p = Math.Sin(latrad)
                 cos_p = Math.Cos(latrad)
 
                 ' Chord length on the unit sphere between the station and the site, from the x, y,
                 ' z differences of the two points. Station lat and lon are in degrees and
                 ' converted here, while latrad and lonrad must already be radians.
-                cosc = Math.Sqrt((cos_pg * sin_neigb - cos_p * sin_lamdag) ^ 2 + (cos_pg * cos_neigb - cos_p * cos_lamdag) ^ 2 + (sin_pg - sin_p) ^ 2)
+                cosc = Math.Sqrt((cos_pg * sinl1 - cos_p * sin_lamdag) ^ 2 + (cos_pg * cosl1 - cos_p * cos_lamdag) ^ 2 + (sin_pg - sin_p) ^ 2)
 
                 ' Turns the chord into a central angle in radians. Example: two points 1° apart on
                 ' the equator give a chord of about 0.01745, an angle of about 0.01745 rad, and
@@ -435,25 +435,25 @@ Partial Module OutPut3
                 Dim cmdUser As New SQLiteCommand(sqlQuery, conn_stations_User)
                 cmdUser.Parameters.AddWithValue("@guid", NearestStation)
                 Dim readerU As SQLiteDataReader = cmdUser.ExecuteReader()
-                ghorizreadl = -999
+                lat1 = -999
                 While readerU.Read()
                     mout = CStr(readerU("SNamedb"))
-                    ghorizreadl = CSng(readerU("lat"))
-                    neigb = CSng(readerU("lon"))
+                    lat1 = CSng(readerU("lat"))
+                    lon1 = CSng(readerU("lon"))
                 End While
                 conn_stations_User.Close()
-                If ghorizreadl > -999 Then
-                    sin_neigb = Math.Sin(neigb * 0.01745329)        ' grad zu bogen und dann sin
-                    cos_neigb = Math.Cos(neigb * 0.01745329)
+                If lat1 > -999 Then
+                    sinl1 = Math.Sin(lon1 * 0.01745329)        ' grad zu bogen und dann sin
+                    cosl1 = Math.Cos(lon1 * 0.01745329)
 
                     sin_lamdag = Math.Sin(lonrad)
                     cos_lamdag = Math.Cos(lonrad)
-                    sin_pg = Math.Sin(ghorizreadl * 0.01745329)
-                    cos_pg = Math.Cos(ghorizreadl * 0.01745329)
+                    sin_pg = Math.Sin(lat1 * 0.01745329)
+                    cos_pg = Math.Cos(lat1 * 0.01745329)
                     sin_p = Math.Sin(latrad)
                     cos_p = Math.Cos(latrad)
 
-                    cosc = Math.Sqrt((cos_pg * sin_neigb - cos_p * sin_lamdag) ^ 2 + (cos_pg * cos_neigb - cos_p * cos_lamdag) ^ 2 + (sin_pg - sin_p) ^ 2)
+                    cosc = Math.Sqrt((cos_pg * sinl1 - cos_p * sin_lamdag) ^ 2 + (cos_pg * cosl1 - cos_p * cos_lamdag) ^ 2 + (sin_pg - sin_p) ^ 2)
 
                     distdegn = 2 * Math.Asin(cosc / 2)
 

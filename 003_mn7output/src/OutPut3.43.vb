@@ -88,8 +88,8 @@ Partial Module OutPut3
         Const iFw As String = "E" ' FLAG-Wert; Wolken-Index
         Dim sGh, sBn, sL, sN, sTdp, sRH, sPs, sDD, sFF, sRR, saod As String, srho As String
         Dim sD, sBm, sdh, sGhlum, sDhlum, sLz, sDli, sLi, sTm, sHr, sT, sTs, sDw, sSDz, sSDs, sR, sLp, sT2 As String
-        Dim std As Short
-        Dim bom As String
+        Dim monat As Short
+        Dim stationCode As String
 
         Const t As String = ","
         ' iFw and iFBd are the source and uncertainty flags of all meteorological fields.
@@ -98,16 +98,16 @@ Partial Module OutPut3
         ' listed types write "999", and every other type writes up to eight digits of sindex.
         If styp = 1 Or styp = 4 Or styp = 5 Or styp = 6 Or styp = 7 Then
             If styp = 1 And sindex > 270 Then
-                bom = Microsoft.VisualBasic.Left(SKuerzel, 6)
+                stationCode = Microsoft.VisualBasic.Left(SKuerzel, 6)
             Else
-                bom = "999"
+                stationCode = "999"
             End If
         Else
-            bom = Microsoft.VisualBasic.Left(CStr(sindex), 8)
+            stationCode = Microsoft.VisualBasic.Left(CStr(sindex), 8)
         End If
         Dim str As String
         Dim dsin As Single
-        Dim dtt As Single
+        Dim precip As Single
         ' FileMode.Create overwrites an existing file.
         Dim fst As New FileStream(hoursavename, FileMode.Create, FileAccess.Write, FileShare.Write)
         Dim srm As New StreamWriter(fst)
@@ -143,25 +143,25 @@ Partial Module OutPut3
 
             Dim szone As String
             szone = Format(IZZone, "0")
-            str = bom & t & sname & t & stname & t & szone & t & KoTrm(latitude, 3) & t & KoTrm(longitude, 3) & t & salt
+            str = stationCode & t & sname & t & stname & t & szone & t & KoTrm(latitude, 3) & t & KoTrm(longitude, 3) & t & salt
 
             srm.WriteLine(str)
             str = "Date (MM/DD/YYYY),Time (HH:MM),ETR (W/m^2),ETRN (W/m^2),GHI (W/m^2),GHI source,GHI uncert (%),DNI (W/m^2),DNI source,DNI uncert (%),DHI (W/m^2),DHI source,DHI uncert (%),GH illum (lx),GH illum source,Global illum uncert (%),DN illum (lx),DN illum source,DN illum uncert (%),DH illum (lx),DH illum source,DH illum uncert (%),Zenith lum (cd/m^2),Zenith lum source,Zenith lum uncert (%),TotCld (tenths),TotCld source,TotCld uncert (code),OpqCld (tenths),OpqCld source,OpqCld uncert (code),Dry-bulb (C),Dry-bulb source,Dry-bulb uncert (code),Dew-point (C),Dew-point source,Dew-point uncert (code),RHum (%),RHum source,RHum uncert (code),Pressure (mbar),Pressure source,Pressure uncert (code),Wdir (degrees),Wdir source,Wdir uncert (code),Wspd (m/s),Wspd source,Wspd uncert (code),Hvis (m),Hvis source,Hvis uncert (code),CeilHgt (m),CeilHgt source,CeilHgt uncert (code),Pwat (cm),Pwat source,Pwat uncert (code),AOD (unitless),AOD source,AOD uncert (code),Alb (unitless),Alb source,Alb uncert (code),Lprecip depth (mm),Lprecip quantity (hr),Lprecip source,Lprecip uncert (code)"
             srm.WriteLine(str)
             Dim einheitstext As String = "-"
 
-            For std = 0 To 11
-                aot_scs(datadir, std, latitude, longitude, altitude)
-                TLxx_scs(datadir, std, latitude, longitude, altitude)
+            For monat = 0 To 11
+                aot_scs(datadir, monat, latitude, longitude, altitude)
+                TLxx_scs(datadir, monat, latitude, longitude, altitude)
 
-                For dofm As Integer = 0 To DaysPM(std) - 1
-                    dofy = dofm + tnr(std + 1, sy(std + 1))
+                For dofm As Integer = 0 To DaysPM(monat) - 1
+                    dofy = dofm + tnr(monat + 1, sy(monat + 1))
 
                     For stunde As Integer = 0 To 23
                         hs = get_hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, stunde, True)
                         sinhs = Math.Sin(hs)
                         'DateTime im Format MM/DD/YYYY HH:MM
-                        sT2 = LnTrm0(CStr(std + 1), 2) & "/" & LnTrm0(CStr(dofm + 1), 2) & "/" & Format(yearx, "0") & t & LnTrm0(CStr(stunde + 1), 2) & ":00" & t
+                        sT2 = LnTrm0(CStr(monat + 1), 2) & "/" & LnTrm0(CStr(dofm + 1), 2) & "/" & Format(yearx, "0") & t & LnTrm0(CStr(stunde + 1), 2) & ":00" & t
                         If hs > 0 Then
                             'ETR, ETRN connected with Gh
                             sGh = "20" ' Quellenkennung nach Erbs DG. (ETR)
@@ -250,15 +250,15 @@ Partial Module OutPut3
                         'aod, albedo
                         saod = Format(aot_daily(dofy), "0.000") & t & iFw & t & iFBd & t
                         srho = KoTrm(albedo(dofy, stunde), 2) & t & iFw & t & iFBd & t
-                        dtt = ppt(dofy, stunde)
+                        precip = ppt(dofy, stunde)
                         ' The Lprecip depth is set to 0 when the air temperature is at or below 0
                         ' C.
                         If ta(dofy, stunde) <= 0 Then
-                            dtt = 0
+                            precip = 0
                         End If
                         ' After the depth come Lprecip quantity -9990 and source and uncertainty
                         ' 0; the field count must match the header line.
-                        sLp = saod & srho & KoTrm(dtt, 0) & t & "-9990" & t & "0" & t & "0"
+                        sLp = saod & srho & KoTrm(precip, 0) & t & "-9990" & t & "0" & t & "0"
 
                         str = sT2 & sL & sDli & sLi & sHr & sTs & sDw & sR & sLp
                         srm.WriteLine(str)

@@ -46,7 +46,7 @@ Partial Module OutPut3
             End If
 
 
-            Dim monCharLoc As Short = 0
+            Dim hourOfYear As Short = 0
             ' FileMode.Create replaces an existing file of the same name.
             monfs = New FileStream(savename, FileMode.Create, FileAccess.Write, FileShare.Write)
             monstr = New StreamWriter(monfs)
@@ -108,13 +108,13 @@ Partial Module OutPut3
                     For i = 0 To 23
                         ' Counts from 1 across the whole year and becomes the HoY column; it is
                         ' never reset between days or months.
-                        monCharLoc = monCharLoc + 1
+                        hourOfYear = hourOfYear + 1
                         ' shf writes Gkh into the SR column instead of Gh. Temperature goes
                         ' through KoTrm, and the other values are rounded to whole numbers.
                         If shf = True Then
-                            strh = CType(monCharLoc, String) & TB & idd & CType(i + 1, String) & TB & KoTrm(ta(dofy, i), 1) & TB & Format(rh(dofy, i), "0") & TB & Format(ff(dofy, i), "0") & TB & Format(Gkh(dofy, i), "0") & TB & Format(dd(dofy, i), "0")
+                            strh = CType(hourOfYear, String) & TB & idd & CType(i + 1, String) & TB & KoTrm(ta(dofy, i), 1) & TB & Format(rh(dofy, i), "0") & TB & Format(ff(dofy, i), "0") & TB & Format(Gkh(dofy, i), "0") & TB & Format(dd(dofy, i), "0")
                         Else
-                            strh = CType(monCharLoc, String) & TB & idd & CType(i + 1, String) & TB & KoTrm(ta(dofy, i), 1) & TB & Format(rh(dofy, i), "0") & TB & Format(ff(dofy, i), "0") & TB & Format(Gh(dofy, i), "0") & TB & Format(dd(dofy, i), "0")
+                            strh = CType(hourOfYear, String) & TB & idd & CType(i + 1, String) & TB & KoTrm(ta(dofy, i), 1) & TB & Format(rh(dofy, i), "0") & TB & Format(ff(dofy, i), "0") & TB & Format(Gh(dofy, i), "0") & TB & Format(dd(dofy, i), "0")
                         End If
                         monstr.WriteLine(strh)
                     Next

@@ -18,7 +18,7 @@ Partial Module OutPut3
 
         Dim jj, ss, sw As String
         Dim scname, height, us, zone As String
-        Dim sunsettime As String
+        Dim stationName As String
         Dim stnnr As String
         Dim sr, st As String
         Dim ss8, ss9, ss10, ss11, ss12, ss13, ss14, ss15, ss16, ss17 As String
@@ -76,9 +76,9 @@ Partial Module OutPut3
             ' "Denver" and suffix "CO".
             If Left(sw, 1) = " " Then
                 sw = Right(sw, 2)
-                sunsettime = Left(sname, Len(sname) - 3)
+                stationName = Left(sname, Len(sname) - 3)
             Else
-                sunsettime = sname
+                stationName = sname
                 sw = ""
             End If
 
@@ -89,7 +89,7 @@ Partial Module OutPut3
                 sw = ""
             End If
 
-            scname = MathHelpers.clear_specialsigns(sunsettime)
+            scname = MathHelpers.clear_specialsigns(stationName)
 
             ' Commas are removed so the name cannot split into extra CSV fields.
             scname = MathHelpers.clear_commas(scname)

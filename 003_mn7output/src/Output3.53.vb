@@ -46,7 +46,7 @@ Partial Module OutPut3
             If Len(laengeg) < 6 Then laengeg = " " & laengeg
             ' A longitude of exactly zero is labelled W.
             If longitude > 0 Then laengeg = laengeg & " O" Else laengeg = laengeg & " W"
-            Dim hoehe As String
+            Dim headerLine As String
             Dim hoeheNN As String
             hoeheNN = Format(altitude, "0") & " Meter über NN"
             Dim zeilen As String
@@ -62,155 +62,155 @@ Partial Module OutPut3
             ' and fixed WMO number. Any other code keeps tryr at 0, so the RG column prints 0.
             Select Case SKuerzel
                 Case "101290N", "101290Ns", "101290Nw"
-                    hoehe = "TRY01   Nordseeküste                                                       (Klimaregion  1)"
+                    headerLine = "TRY01   Nordseeküste                                                       (Klimaregion  1)"
                     tryr = 1
                     wmocode = "101290"
                 Case "101700N", "101700Ns", "101700Nw"
-                    hoehe = "TRY02   Ostseeküste                                                        (Klimaregion  2)"
+                    headerLine = "TRY02   Ostseeküste                                                        (Klimaregion  2)"
                     tryr = 2
                     wmocode = "101700"
                 Case "101470N", "101470Ns", "101470Nw"
-                    hoehe = "TRY03   Nordwestdeutsches Tiefland                                         (Klimaregion  3)"
+                    headerLine = "TRY03   Nordwestdeutsches Tiefland                                         (Klimaregion  3)"
                     tryr = 3
                     wmocode = "101470"
                 Case "103790N", "103790Ns", "103790Nw"
-                    hoehe = "TRY04   Nordostdeutsches Tiefland                                          (Klimaregion  4)"
+                    headerLine = "TRY04   Nordostdeutsches Tiefland                                          (Klimaregion  4)"
                     tryr = 4
                     wmocode = "103790"
                 Case "104100N", "104100Ns", "104100Nw"
-                    hoehe = "TRY05   Niederrheinisch-westfälische Bucht und Emsland                     (Klimaregion  5)"
+                    headerLine = "TRY05   Niederrheinisch-westfälische Bucht und Emsland                     (Klimaregion  5)"
                     tryr = 5
                     wmocode = "104100"
                 Case "105260N", "105260Ns", "105260Nw"
-                    hoehe = "TRY06   Nördliche und westliche Mittelgebirge, Randgebiete                 (Klimaregion  6)"
+                    headerLine = "TRY06   Nördliche und westliche Mittelgebirge, Randgebiete                 (Klimaregion  6)"
                     tryr = 6
                     wmocode = "105260"
                 Case "104380N", "104380Ns", "104380Nw"
-                    hoehe = "TRY07   Nördliche und westliche Mittelgebirge, zentrale Bereiche           (Klimaregion  7)"
+                    headerLine = "TRY07   Nördliche und westliche Mittelgebirge, zentrale Bereiche           (Klimaregion  7)"
                     tryr = 7
                     wmocode = "104380"
                 Case "104520N", "104520Ns", "104520Nw"
-                    hoehe = "TRY08   Oberharz und Schwarzwald (mittlere Lagen)                          (Klimaregion  8)"
+                    headerLine = "TRY08   Oberharz und Schwarzwald (mittlere Lagen)                          (Klimaregion  8)"
                     tryr = 8
                     wmocode = "104520"
                 Case "105770N", "105770Ns", "105770Nw"
-                    hoehe = "TRY09   Thüringer Becken und Sächsisches Hügelland                         (Klimaregion  9)"
+                    headerLine = "TRY09   Thüringer Becken und Sächsisches Hügelland                         (Klimaregion  9)"
                     tryr = 9
                     wmocode = "105770"
                 Case "106850N", "106850Ns", "106850Nw"
-                    hoehe = "TRY10   Südöstliche Mittelgebirge bis 1000 m                               (Klimaregion 10)"
+                    headerLine = "TRY10   Südöstliche Mittelgebirge bis 1000 m                               (Klimaregion 10)"
                     tryr = 10
                     wmocode = "106850"
                 Case "105780N", "105780Ns", "105780Nw"
-                    hoehe = "TRY11   Erzgebirge, Böhmer- und Schwarzwald oberhalb 1000 m                (Klimaregion 11)"
+                    headerLine = "TRY11   Erzgebirge, Böhmer- und Schwarzwald oberhalb 1000 m                (Klimaregion 11)"
                     tryr = 11
                     wmocode = "105780"
                 Case "107290N", "107290Ns", "107290Nw"
-                    hoehe = "TRY12   Oberrheingraben und unteres Neckartal                              (Klimaregion 12)"
+                    headerLine = "TRY12   Oberrheingraben und unteres Neckartal                              (Klimaregion 12)"
                     tryr = 12
                     wmocode = "107290"
                 Case "108750N", "108750Ns", "108750Nw"
-                    hoehe = "TRY13   Schwäbisch-fränkisches Stufenland und Alpenvorland                 (Klimaregion 13)"
+                    headerLine = "TRY13   Schwäbisch-fränkisches Stufenland und Alpenvorland                 (Klimaregion 13)"
                     tryr = 13
                     wmocode = "108750"
                 Case "108360N", "108360Ns", "108360Nw"
-                    hoehe = "TRY14   Schwäbische Alb und Baar                                           (Klimaregion 14)"
+                    headerLine = "TRY14   Schwäbische Alb und Baar                                           (Klimaregion 14)"
                     tryr = 14
                     wmocode = "108360"
                 Case "109630N", "109630Ns", "109630Nw"
-                    hoehe = "TRY15   Alpenrand und -täler                                               (Klimaregion 15)"
+                    headerLine = "TRY15   Alpenrand und -täler                                               (Klimaregion 15)"
                     tryr = 15
                     wmocode = "109630"
                 Case Else
-                    hoehe = "Try " + usname + " 1900 " + "DWDTRY-FORMAT V1.2"
+                    headerLine = "Try " + usname + " 1900 " + "DWDTRY-FORMAT V1.2"
             End Select
-            PrintLine(FileNr, hoehe)
-            hoehe = "Station: " & usname
+            PrintLine(FileNr, headerLine)
+            headerLine = "Station: " & usname
             ' TAB(40) puts the WMO number at column 40 whatever the name length.
-            PrintLine(FileNr, hoehe, TAB(40), "WMO-Nummer: " + wmocode)
-            hoehe = "Lage: " & breiteg & ". <- B. " & laengeg & ". <- L. " & hoeheNN
-            PrintLine(FileNr, hoehe)
-            hoehe = "Zeitpunkt der Erstellung: November 2010"
-            PrintLine(FileNr, hoehe)
+            PrintLine(FileNr, headerLine, TAB(40), "WMO-Nummer: " + wmocode)
+            headerLine = "Lage: " & breiteg & ". <- B. " & laengeg & ". <- L. " & hoeheNN
+            PrintLine(FileNr, headerLine)
+            headerLine = "Zeitpunkt der Erstellung: November 2010"
+            PrintLine(FileNr, headerLine)
             PrintLine(FileNr, "")
             ' The TRY type comes from the last character of SKuerzel: N gives mean year, s extreme
             ' summer, w extreme winter.
-            hoehe = "Art des TRY    : "
-            If Right(SKuerzel, 1) = "N" Then hoehe = "Art des TRY    : mittleres Jahr"
-            If Right(SKuerzel, 1) = "s" Then hoehe = "Art des TRY    : extremer Sommer"
-            If Right(SKuerzel, 1) = "w" Then hoehe = "Art des TRY    : extremer Winter"
-            PrintLine(FileNr, hoehe)
+            headerLine = "Art des TRY    : "
+            If Right(SKuerzel, 1) = "N" Then headerLine = "Art des TRY    : mittleres Jahr"
+            If Right(SKuerzel, 1) = "s" Then headerLine = "Art des TRY    : extremer Sommer"
+            If Right(SKuerzel, 1) = "w" Then headerLine = "Art des TRY    : extremer Winter"
+            PrintLine(FileNr, headerLine)
             ' Stations of type 1 print their own measurement period. All others print a fixed
             ' period chosen by Period_Adaption: 0 gives 1961-1990, any other value 1991-2010.
             If STyp = 1 Then
-                hoehe = "Bezugszeitraum: " & MeasurementPeriodTemperature
+                headerLine = "Bezugszeitraum: " & MeasurementPeriodTemperature
             ElseIf Period_Adaption = 0 Then
-                hoehe = "Bezugszeitraum : " & "1961-1990"
+                headerLine = "Bezugszeitraum : " & "1961-1990"
             Else
-                hoehe = "Bezugszeitraum : " & "1991-2010"
+                headerLine = "Bezugszeitraum : " & "1991-2010"
 
             End If
-            PrintLine(FileNr, hoehe)
-            hoehe = "Stadteffekt: -----"
-            PrintLine(FileNr, hoehe)
-            hoehe = "Höhenkorrektur: -----"
-            PrintLine(FileNr, hoehe)
+            PrintLine(FileNr, headerLine)
+            headerLine = "Stadteffekt: -----"
+            PrintLine(FileNr, headerLine)
+            headerLine = "Höhenkorrektur: -----"
+            PrintLine(FileNr, headerLine)
             PrintLine(FileNr, "")
             If STyp = 1 Then
-                hoehe = "Datenbasis: Beobachtungsdaten Zeitraum " & MeasurementPeriodTemperature
+                headerLine = "Datenbasis: Beobachtungsdaten Zeitraum " & MeasurementPeriodTemperature
             ElseIf Period_Adaption = 0 Then
-                hoehe = "Datenbasis: Beobachtungsdaten Zeitraum " & "1961-1990"
+                headerLine = "Datenbasis: Beobachtungsdaten Zeitraum " & "1961-1990"
             Else
-                hoehe = "Datenbasis: Beobachtungsdaten Zeitraum " & "1991-2010"
+                headerLine = "Datenbasis: Beobachtungsdaten Zeitraum " & "1991-2010"
             End If
-            PrintLine(FileNr, hoehe)
+            PrintLine(FileNr, headerLine)
             PrintLine(FileNr, "")
-            hoehe = "Format: " & "(i2,2x,i4,2x,i2,2x,i2,2x,i2,2x,i1,2x,i3,2x,f6.1,2x,f6.1,2x,f7.1,2x,f6.1,2x,i3,2x,i2,2x,i4,2x,i4,1x,i1,2x,i4,2x,i5,2x,i1)"
-            PrintLine(FileNr, hoehe)
+            headerLine = "Format: " & "(i2,2x,i4,2x,i2,2x,i2,2x,i2,2x,i1,2x,i3,2x,f6.1,2x,f6.1,2x,f7.1,2x,f6.1,2x,i3,2x,i2,2x,i4,2x,i4,1x,i1,2x,i4,2x,i5,2x,i1)"
+            PrintLine(FileNr, headerLine)
             PrintLine(FileNr, "")
-            hoehe = "Reihenfolge der Parameter:"
-            PrintLine(FileNr, hoehe)
-            hoehe = "RG TRY-Region                                                           {1..15}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "MM Monat                                                                {1..12}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "DD Tag                                                                  {1..28,30,31}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "HH Stunde (MEZ)                                                         {1..24}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "N  Bedeckungsgrad                                              [Achtel] {0..8;9}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "WR Windrichtung in 10 m Höhe über Grund                        [°]      {0;10..360;999}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "WG Windgeschwindigkeit in 10 m Höhe über Grund                 [m/s]"
-            PrintLine(FileNr, hoehe)
-            hoehe = "t  Lufttemperatur in 2m Höhe über Grund                        [°C]"
-            PrintLine(FileNr, hoehe)
-            hoehe = "p  Luftdruck in Stationshöhe                                   [hPa]"
-            PrintLine(FileNr, hoehe)
-            hoehe = "x  Wasserdampfgehalt, Mischungsverhältnis                      [g/kg]"
-            PrintLine(FileNr, hoehe)
-            hoehe = "RF Relative Feuchte in 2 m Höhe über Grund                     [%]      {1..100}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "W  Wetterereignis der aktuellen Stunde                                  {0..99}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "B  Direkte Sonnenbestrahlungsstärke (horiz. Ebene)             [W/m²]   abwärts gerichtet: positiv"
-            PrintLine(FileNr, hoehe)
-            hoehe = "D  Difuse Sonnenbetrahlungsstärke (horiz. Ebene)               [W/m²]   abwärts gerichtet: positiv"
-            PrintLine(FileNr, hoehe)
-            hoehe = "IK Information, ob B und oder D Messwert/Rechenwert                     {1;2;3;4;9}"
-            PrintLine(FileNr, hoehe)
-            hoehe = "A  Bestrahlungsstärke d. atm. Wärmestrahlung (horiz. Ebene)    [W/m²]   abwärts gerichtet: positiv"
-            PrintLine(FileNr, hoehe)
-            hoehe = "E  Bestrahlungsstärke d. terr. Wärmestrahlung                  [W/m²]   aufwärts gerichtet: negativ"
-            PrintLine(FileNr, hoehe)
-            hoehe = "IL Qualitätsbit für die langwelligen Strahlungsgrößen                   {1;2;3;4;5;6;7;8;9}"
-            PrintLine(FileNr, hoehe)
+            headerLine = "Reihenfolge der Parameter:"
+            PrintLine(FileNr, headerLine)
+            headerLine = "RG TRY-Region                                                           {1..15}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "MM Monat                                                                {1..12}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "DD Tag                                                                  {1..28,30,31}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "HH Stunde (MEZ)                                                         {1..24}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "N  Bedeckungsgrad                                              [Achtel] {0..8;9}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "WR Windrichtung in 10 m Höhe über Grund                        [°]      {0;10..360;999}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "WG Windgeschwindigkeit in 10 m Höhe über Grund                 [m/s]"
+            PrintLine(FileNr, headerLine)
+            headerLine = "t  Lufttemperatur in 2m Höhe über Grund                        [°C]"
+            PrintLine(FileNr, headerLine)
+            headerLine = "p  Luftdruck in Stationshöhe                                   [hPa]"
+            PrintLine(FileNr, headerLine)
+            headerLine = "x  Wasserdampfgehalt, Mischungsverhältnis                      [g/kg]"
+            PrintLine(FileNr, headerLine)
+            headerLine = "RF Relative Feuchte in 2 m Höhe über Grund                     [%]      {1..100}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "W  Wetterereignis der aktuellen Stunde                                  {0..99}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "B  Direkte Sonnenbestrahlungsstärke (horiz. Ebene)             [W/m²]   abwärts gerichtet: positiv"
+            PrintLine(FileNr, headerLine)
+            headerLine = "D  Difuse Sonnenbetrahlungsstärke (horiz. Ebene)               [W/m²]   abwärts gerichtet: positiv"
+            PrintLine(FileNr, headerLine)
+            headerLine = "IK Information, ob B und oder D Messwert/Rechenwert                     {1;2;3;4;9}"
+            PrintLine(FileNr, headerLine)
+            headerLine = "A  Bestrahlungsstärke d. atm. Wärmestrahlung (horiz. Ebene)    [W/m²]   abwärts gerichtet: positiv"
+            PrintLine(FileNr, headerLine)
+            headerLine = "E  Bestrahlungsstärke d. terr. Wärmestrahlung                  [W/m²]   aufwärts gerichtet: negativ"
+            PrintLine(FileNr, headerLine)
+            headerLine = "IL Qualitätsbit für die langwelligen Strahlungsgrößen                   {1;2;3;4;5;6;7;8;9}"
+            PrintLine(FileNr, headerLine)
             PrintLine(FileNr, "")
-            hoehe = "RG    IS  MM  DD  HH  N   WR      WG       t       p        x   RF   W     B     D IK    A      E IL"
-            PrintLine(FileNr, hoehe)
-            hoehe = "***"
-            PrintLine(FileNr, hoehe)
+            headerLine = "RG    IS  MM  DD  HH  N   WR      WG       t       p        x   RF   W     B     D IK    A      E IL"
+            PrintLine(FileNr, headerLine)
+            headerLine = "***"
+            PrintLine(FileNr, headerLine)
             For cntr = 0 To 11
                 ' One line per hour: 24 times the sum of DaysPM, so a 365-day table gives 8760
                 ' lines.

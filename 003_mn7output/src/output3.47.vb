@@ -26,8 +26,8 @@ Partial Module OutPut3
         pf2 = Left(HourSaveName, pfx + 1)
         ' AssemblyName.FullName has the form "Name, Version=..., Culture=...", so element 1 is "
         ' Version=..." with its leading space. It is appended to the notes text below.
-        Dim datadir_city As String = system.reflection.assembly.GetEntryAssembly.FullName.Split(",")(1)
-        Dim pos7 As String
+        Dim versionText As String = system.reflection.assembly.GetEntryAssembly.FullName.Split(",")(1)
+        Dim cityName As String
 
         Try
             If styp = 6 Or styp = 7 Or styp = 17 Then
@@ -113,7 +113,7 @@ Partial Module OutPut3
                 wxc.Value = "-"
             End If
             '
-            pos7 = sname
+            cityName = sname
             ' This strips a two-character suffix after the first space, e.g. "Bern BE" (length 7,
             ' space at 5 = 7 - 2) gives "Bern". "New York NY" has its first space at 4, not 9, so
             ' it stays whole.
@@ -121,11 +121,11 @@ Partial Module OutPut3
             Dim xin As Int16 = InStr(sname, " ")
             If xin > 0 Then
                 If xin = (xlv - 2) Then
-                    pos7 = Left(sname, xin - 1)
+                    cityName = Left(sname, xin - 1)
                 End If
             End If
             Dim wxcity As XElement = xml.Descendants("City").First
-            wxcity.Value = pos7
+            wxcity.Value = cityName
             '
             Dim tmz As XElement = xml.Descendants("Timezone").First
             ' A tzone of exactly 0 takes the Else branch and gets a "-" sign.
@@ -286,9 +286,9 @@ Partial Module OutPut3
             '
             Dim nts As XElement = xml.Descendants("Notes").First()
             If tempvariante = 0 Then
-                nts.Value = "Temperature Model: Standard, Meteonorm" & datadir_city
+                nts.Value = "Temperature Model: Standard, Meteonorm" & versionText
             Else
-                nts.Value = "Temperature Model: 10 year extreme, Meteonorm" & datadir_city
+                nts.Value = "Temperature Model: 10 year extreme, Meteonorm" & versionText
             End If
             Dim n0 As Int16 = 0
             Dim dummy2 As String
@@ -300,9 +300,9 @@ Partial Module OutPut3
                 Select Case n0
                     Case 0
                     Case 1, 4, 5, 6, 7, 8, 9
-                        ntx.Value = "Meteonorm " & datadir_city
+                        ntx.Value = "Meteonorm " & versionText
                     Case Else
-                        ntx.Value = "Radiation model: " & dummy2 & "; " & "Meteonorm " & datadir_city
+                        ntx.Value = "Radiation model: " & dummy2 & "; " & "Meteonorm " & versionText
                 End Select
                 n0 += 1
             Next ntx
