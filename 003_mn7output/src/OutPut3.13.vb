@@ -206,7 +206,7 @@ Partial Module OutPut3
             PrintLine(handle, TAB(0), "SD astr.:", TAB(10), sonnensc + ", " + astro, TAB(44), "DD:", TAB(54), windric)
 
             Dim gh As String = Sprache_output.translateX("Leg_H_Gh")
-            PrintLine(handle, TAB(0), "H_Gh:", TAB(10), gh) '22.07.2020
+            PrintLine(handle, TAB(0), "H_Gh:", TAB(10), gh)
             PrintLine(handle)
 
 

@@ -325,7 +325,7 @@ Partial Module OutPut3
     ''' </param>
     ''' <returns>number of Monthly Files</returns>
     Public Function CountParam(ByVal useranz As Short, ByVal StraMonIndex As Short, ByVal paramx As ParameterSet) As Object
-        Dim d As Object, i, f, Cnt As Short, st As String
+        Dim i, f, Cnt As Short, st As String
         Dim monparam(39) As String '40
         Cnt = -1
 
@@ -437,8 +437,7 @@ Partial Module OutPut3
         HeadLine(1) &= Trim(monparam(Cnt))
 
         'return number of Monthly Files
-        d = Cnt + 1
-        Return d
+        Return Cnt + 1
     End Function
 
 End Module

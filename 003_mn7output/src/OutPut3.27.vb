@@ -373,9 +373,8 @@ Partial Module OutPut3
             PrintLine(FileNummer, "")
 
             '28.10.2011
-            Dim taminsiastr As String = "Ta Min" & KoTrm(taminsia, 1)
             ' "Ta Min" is joined to the value without a separator.
-            PrintLine(FileNummer, taminsiastr)
+            PrintLine(FileNummer, "Ta Min" & KoTrm(taminsia, 1))
 
             FileClose(FileNummer)
         Catch ex As Exception

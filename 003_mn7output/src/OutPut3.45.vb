@@ -100,7 +100,7 @@ Partial Module OutPut3
 
                             ' Elevation is taken at the start of the minute, with the time passed
                             ' as decimal hours h + g / 60.
-                            hs = Sonne.get_hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, CDbl(h + g / 60), False)
+                            hs = Sonne.get_hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, h + g / 60, False)
                             ' Below the horizon sinhs is 0, so the extraterrestrial and beam terms
                             ' are zero at night. gdn still adds the negative elevation.
                             If hs < 0 Then
@@ -320,7 +320,7 @@ Partial Module OutPut3
                             vPV = minudat.fd(5, (dofy * 24 + h) * 60 + g)
                             vTa = minudat.fd(6, (dofy * 24 + h) * 60 + g)
 
-                            hs = Sonne.get_hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, CDbl(h + g / 60), False)
+                            hs = Sonne.get_hs(latitude, longitude, altitude, IZZone, IZRM, yearx, dofy, h + g / 60, False)
                             If hs < 0 Then
                                 sinhs = 0
                             Else

@@ -157,7 +157,6 @@ Partial Module OutPut3
         Dim bog As Single
         Dim myStationname As String
         Dim dist As Single
-        Dim current_point_dist As Single
         Dim myConn As SQLiteConnection = Nothing
 
         Try
@@ -189,11 +188,9 @@ Partial Module OutPut3
             If bog > Math.PI / 2 Then bog = bog - Math.PI / 2
             dist = Math.Sqrt((bog * 6378) ^ 2)
 
-            current_point_dist = dist
-
             myConn.Close()
 
-            Return current_point_dist
+            Return dist
 
         Catch ex As Exception
 

@@ -379,7 +379,7 @@ ByVal taimp As Short, ByVal sindex As String, ByVal bn_quality As Single, ByVal 
                     ' The value is entry 12 plus 0.6 times half the spread between entries 7 and
                     ' 1. With 10, 20 and 0 the amplitude is 6, giving 16 at i = 8 and 4 at i = 2,
                     ' before UnitF.
-                    alt(i) = AirTemperature(12) + (AirTemperature(7) - AirTemperature(1)) / 2 * 0.6 * Math.Sin(Math.PI * CShort(j) / 6)
+                    alt(i) = AirTemperature(12) + (AirTemperature(7) - AirTemperature(1)) / 2 * 0.6 * Math.Sin(Math.PI * j / 6)
                     dahstr = 6 - Len(KoTrm(UnitF(alt(i)), 1))
 
                     If dahstr < 0 Then dahstr = 0
