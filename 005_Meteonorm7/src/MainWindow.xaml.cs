@@ -1512,8 +1512,7 @@ namespace Meteonorm7
 
         private void ClearCurrentlySelectedLocationsClick(object sender, RoutedEventArgs e)
         {
-            var myApp = (App)Application.Current;
-            myApp.State.SelectedLocations.Clear();
+            _myApp.State.SelectedLocations.Clear();
         }
     }
 }

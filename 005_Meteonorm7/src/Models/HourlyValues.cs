@@ -56,18 +56,18 @@ namespace Meteonorm7.Models
             return hourlyValue;
         }
 
-        public static HourlyValuesFile StoreHourlyValuesFile(Location _location, string result)
+        public static HourlyValuesFile StoreHourlyValuesFile(Location location, string result)
         {
             var fileObject = new HourlyValuesFile();
-            var wmo = _location.uniqueID;
+            var locationFolder = location.uniqueID;
 
-            var pathToData = Path.Combine(Directories.HourlyValuesDirectory, wmo);
+            var pathToData = Path.Combine(Directories.HourlyValuesDirectory, locationFolder);
             if (!Directory.Exists(pathToData))
             {
                 Directory.CreateDirectory(pathToData);
             }
-            string locationName = string.Format("_{0}.info", _location.SaneName);
-            var pathToInfoFile = Path.Combine(pathToData, locationName);
+            string infoFileName = string.Format("_{0}.info", location.SaneName);
+            var pathToInfoFile = Path.Combine(pathToData, infoFileName);
             if (!File.Exists(pathToInfoFile))
             {
                 try

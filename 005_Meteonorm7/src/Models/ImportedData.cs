@@ -116,11 +116,11 @@ namespace Meteonorm7.Models
         
         public List<MonthlyValuesHolder> ConvertToHolderList()
         {
-            var cachebevormonthlyvalueholder = new List<MonthlyValuesHolder>();
+            var holders = new List<MonthlyValuesHolder>();
             for (int month = 1; month <= 12; month++)
             {
 
-                MonthlyValuesHolder a = new MonthlyValuesHolder()
+                holders.Add(new MonthlyValuesHolder()
                 {
                     Gh = GetValue(ImportedDataHeaders.gh, month),
                     Dh = GetValue(ImportedDataHeaders.dh, month),
@@ -134,10 +134,9 @@ namespace Meteonorm7.Models
                     Tamin = GetValue(ImportedDataHeaders.thmin, month),
                     Tamax = GetValue(ImportedDataHeaders.thmax, month),
                     Year = GetValue(ImportedDataHeaders.y, month)
-                };
-                cachebevormonthlyvalueholder.Add(a);
+                });
             }
-            return cachebevormonthlyvalueholder;
+            return holders;
         }
 
         public MonthlyImportedData ConvertToMonthlyImportedData()

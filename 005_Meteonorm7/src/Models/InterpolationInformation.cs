@@ -63,8 +63,7 @@ namespace Meteonorm7.Models
 
             if (NearestStationInterpolationPeriod != null)
             {
-                var str = list[0].Replace("(", $"({NearestStationInterpolationPeriod}, ");
-                list[0] = str;
+                list[0] = list[0].Replace("(", $"({NearestStationInterpolationPeriod}, ");
             }
 
             return string.Join(", ", list);

@@ -24,16 +24,16 @@ namespace Meteonorm7.Views {
                 new LinearGradientBrush(Colors.Yellow, Colors.Gold, 90)
             };
 
-            var ghDouble = new float[12];
-            var dhDouble = new float[12];
+            var ghKWh = new float[12];
+            var dhKWh = new float[12];
 
             // Do the conversion of the units
             var ghFloat = result.GhMonthly;
             var dhFloat = result.DhMonthly;
             for (var i = 0; i < 12; i++) {
-                ghDouble[i] = Helpers.Climatology.Radiation.ConvertWtoKWhperM(
+                ghKWh[i] = Helpers.Climatology.Radiation.ConvertWtoKWhperM(
                     ghFloat[i], i);
-                dhDouble[i] = Helpers.Climatology.Radiation.ConvertWtoKWhperM(
+                dhKWh[i] = Helpers.Climatology.Radiation.ConvertWtoKWhperM(
                     dhFloat[i], i);
             }
 
@@ -42,11 +42,11 @@ namespace Meteonorm7.Views {
             radiationChart.View.AxisX.Min = -.5;
             radiationChart.View.AxisX.Max = 11.5f;
 
-            var values = ghDouble.Zip(dhDouble, (g, d) => g - d);
+            var values = ghKWh.Zip(dhKWh, (g, d) => g - d);
 
             var diffuse = new DataSeries {
                 Label = "Diffuse radiation [kWh/m²]".Translate(),
-                ValuesSource = dhDouble
+                ValuesSource = dhKWh
             };
             var global = new DataSeries {
                 Label  = "Global radiation [kWh/m²]".Translate(),

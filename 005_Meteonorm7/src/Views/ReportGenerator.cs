@@ -23,7 +23,7 @@ namespace Meteonorm7.Views
     {
         public static C1PrintDocument GenerateDefaultReport(
             Location location,
-            string montempFile,
+            string montempText,
             PreviewViewer previewWindow,
             bool demoMode,
             ResultInformationHolder resultInformations,
@@ -73,7 +73,7 @@ namespace Meteonorm7.Views
             List<string[]> yearlyMonthlyLines = new List<string[]>();
             List<string[]> yearlyValuelines = new List<string[]>();
             string[] headerLineRadiation, headerLinesTemperature, yearLineRadiation;
-            using (TextFieldParser montemp = new TextFieldParser(new StringReader(montempFile)))
+            using (TextFieldParser montemp = new TextFieldParser(new StringReader(montempText)))
             {
                 montemp.TextFieldType = FieldType.Delimited;
                 montemp.Delimiters = new[] { ";" };
@@ -361,9 +361,7 @@ namespace Meteonorm7.Views
             {
                 doc.Body.Children.Add(new RenderEmpty(BreakEnum.Page));
                 doc.Body.Children.Add(new RenderText("Horizon".Translate(), koordinatenFont));
-                var horizonImage = GetHorizonImage(hori);
-
-                doc.Body.Children.Add(horizonImage);
+                doc.Body.Children.Add(GetHorizonImage(hori));
 
                 RenderTable horizonLegend = new RenderTable(2, 6) { Width = "80%", ColumnSizingMode = TableSizingModeEnum.Auto };
                 horizonLegend.Style.Spacing.Top = "3mm";
@@ -459,8 +457,7 @@ namespace Meteonorm7.Views
             var memoryStream = new MemoryStream();
             enc.Save(memoryStream);
             memoryStream.Seek(0, SeekOrigin.Begin);
-            var img = new RenderImage(Image.FromStream(memoryStream));
-            return img;
+            return new RenderImage(Image.FromStream(memoryStream));
         }
 
         private static RenderImage GetHorizonImage(Horicatcher horicatcher)
@@ -470,8 +467,7 @@ namespace Meteonorm7.Views
                 return null;
             }
 
-            var img = new RenderImage(Image.FromStream(horicatcher.HorizonEditor.GetHorizonImage()));
-            return img;
+            return new RenderImage(Image.FromStream(horicatcher.HorizonEditor.GetHorizonImage()));
         }
 
         private static double CalculateLeftOffset(Visual chart, Visual legend)

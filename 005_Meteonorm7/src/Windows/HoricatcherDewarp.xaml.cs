@@ -137,8 +137,7 @@ namespace Meteonorm7.Windows
 
       void ResetZoom()
       {
-         var mt = new MatrixTransform();
-         cnvMirrorImage.RenderTransform = mt;
+         cnvMirrorImage.RenderTransform = new MatrixTransform();
          _zoomLevel = 0;
       }
 

@@ -404,8 +404,7 @@ namespace Meteonorm7.Windows
 
         private void Window_Loaded(object sender, RoutedEventArgs e)
         {
-            var enabled = _originalLocation.Data.IsCalculated;
-            SunsetButton.IsEnabled = enabled;
+            SunsetButton.IsEnabled = _originalLocation.Data.IsCalculated;
         }
     }
 

@@ -105,7 +105,7 @@ namespace Meteonorm7.Helpers.Horicatcher
             re = 0.1125f;
 
             long pixelCount = 0;
-            rowStep = (int)((cxl - cxr) / 20);
+            rowStep = (cxl - cxr) / 20;
             workingCounter = 60;
 
             for (int imgX = cxl; imgX < cxr; imgX++)
@@ -283,7 +283,7 @@ namespace Meteonorm7.Helpers.Horicatcher
             int x1 = 0;
             int x2 = 360 * resolution;
 
-            rowStep = (int)((y1 - y2) / 20);
+            rowStep = (y1 - y2) / 20;
             workingCounter = 80;
             for (int deltaY = y1; deltaY < y2; deltaY++)
             {

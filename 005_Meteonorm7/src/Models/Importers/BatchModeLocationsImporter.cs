@@ -64,11 +64,10 @@ namespace Meteonorm7.Models.Importers
                     case @"form":
                         try
                         {
-                            var formatString = line.Split('='); //e.g. format=1
-                            if (formatString.Length == 2)
+                            var keyAndValue = line.Split('='); //e.g. format=1
+                            if (keyAndValue.Length == 2)
                             {
-                                var format = int.Parse(formatString[1]);
-                                formatType = format;
+                                formatType = int.Parse(keyAndValue[1]);
                             }
                         }
                         catch (Exception ex)
@@ -259,9 +258,7 @@ namespace Meteonorm7.Models.Importers
                 if (!hasTimeZone)
                     lbm.timezone = DllHelper.GetTimezone(lbm);
 
-                var alt = lbm.Coordinates.Altitude;
-
-                if (!alt.HasValue)
+                if (!lbm.Coordinates.Altitude.HasValue)
                 {
                     lbm.Coordinates.Altitude = DllHelper.GetAltitude(lbm);
                 }
@@ -305,9 +302,9 @@ namespace Meteonorm7.Models.Importers
 
                 foreach (XElement element in elements)
                 {
-                    var _name = element.Element("name");
-                    if (_name == null) continue;
-                    var name = _name.Value;
+                    var nameElement = element.Element("name");
+                    if (nameElement == null) continue;
+                    var name = nameElement.Value;
                     var latitudeElement = element.Element("latitude");
                     if (latitudeElement == null) continue;
                     if (!double.TryParse(latitudeElement.Value, NumberStyles.Float, CultureInfo.InvariantCulture, out var latitude)) continue;
@@ -396,13 +393,13 @@ namespace Meteonorm7.Models.Importers
 
        static ImportedData FetchMonthlyData(LocationBatchMode location, string startDate)
         {
-            var _startdate = startDate.Split('-');
+            var startDateParts = startDate.Split('-');
             int year;
             int month;
-            switch (_startdate.Length)
+            switch (startDateParts.Length)
             {
                 case 1:
-                    year = int.Parse(_startdate[0]);
+                    year = int.Parse(startDateParts[0]);
                     month = 1;
                     break;
                 case 0:
@@ -410,8 +407,8 @@ namespace Meteonorm7.Models.Importers
                     return null;
 
                 default:
-                    year = int.Parse(_startdate[0]);
-                    month = int.Parse(_startdate[1]);
+                    year = int.Parse(startDateParts[0]);
+                    month = int.Parse(startDateParts[1]);
                    break;
             }
 

@@ -232,12 +232,12 @@ namespace Meteonorm7.Models.Importers
 
                 foreach (var l in locs)
                 {
-                    var name = l.Element("name");
-                    if (name == null)
+                    var nameElement = l.Element("name");
+                    if (nameElement == null)
                     {
                         continue;
                     }
-                    var loc_name = name.Value;
+                    var name = nameElement.Value;
 
                     var latitudeElement = l.Element("latitude");
                     if (latitudeElement == null)
@@ -310,7 +310,7 @@ namespace Meteonorm7.Models.Importers
                     returnValue.Add(new LocationUserDefined
                                         {
                                             id = id,
-                                            name = loc_name,
+                                            name = name,
                                             Coordinates = coordinates,
                                             situation = situation,
                                             timezone = timezone,
