@@ -896,9 +896,9 @@ namespace Meteonorm7
                 return;
             }
 
-            if (!sdd.Filename.Contains("LOCATIONNAME"))
+            if (!sdd.Filename.Contains(SaveDataDialog.LocationNameToken))
             {
-                sdd.Filename = $"LOCATIONNAME-{Path.GetFileName(sdd.Filename)}";
+                sdd.Filename = $"{SaveDataDialog.LocationNameToken}-{Path.GetFileName(sdd.Filename)}";
             }
 
             if (!_myApp.LicenseManager.IsAllowedToSaveOutputData())
@@ -917,9 +917,9 @@ namespace Meteonorm7
                 Location myLocation = loc;
                 if (myLocation.Data.IsCalculated)
                 {
-                    string myFilename = sdd.Filename.Replace("LOCATIONNAME", loc.SaneName);
-                    myFilename = myFilename.Replace("AZIMUTH", loc.CalculationResult.CalculationSettings.Azimuth.ToString());
-                    myFilename = myFilename.Replace("INCLINATION", loc.CalculationResult.CalculationSettings.Inclination.ToString());
+                    string myFilename = sdd.Filename.Replace(SaveDataDialog.LocationNameToken, loc.SaneName);
+                    myFilename = myFilename.Replace(SaveDataDialog.AzimuthToken, loc.CalculationResult.CalculationSettings.Azimuth.ToString());
+                    myFilename = myFilename.Replace(SaveDataDialog.InclinationToken, loc.CalculationResult.CalculationSettings.Inclination.ToString());
                     switch (_myApp.State.DataSettings.radiationModel)
                     {
                         case RadiationModels.Standard:

@@ -1,5 +1,6 @@
 using System;
 using Meteonorm7.Helpers.Climatology;
+using meteonorm7DllAccess;
 
 namespace Meteonorm7.Models
 {
@@ -9,7 +10,7 @@ namespace Meteonorm7.Models
 
         public static float? ToCelcius(this float? fahrenheit)
         {
-            if (fahrenheit + 999f < Epsilon)
+            if (fahrenheit - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Temperature.FahrenheitToCelcius(fahrenheit);
@@ -17,7 +18,7 @@ namespace Meteonorm7.Models
 
         public static float? ToFahrenheit(this float? celcius)
         {
-            if (celcius + 999f < Epsilon)
+            if (celcius - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Temperature.CelciusToFahrenheit(celcius);
@@ -48,7 +49,7 @@ namespace Meteonorm7.Models
 
         public static float? FromMJm2(this float? MJm2, int month)
         {
-            if (MJm2 == null || MJm2 + 999f < Epsilon)
+            if (MJm2 == null || MJm2 - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Radiation.ConvertMJperMtoW(MJm2.Value, month);
@@ -56,7 +57,7 @@ namespace Meteonorm7.Models
 
         public static float? FromkWhm2Daily(this float? kwhm2Daily)
         {
-            if (kwhm2Daily == null || kwhm2Daily + 999f < Epsilon)
+            if (kwhm2Daily == null || kwhm2Daily - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Radiation.ConvertKWhperDToW(kwhm2Daily.Value);
@@ -64,7 +65,7 @@ namespace Meteonorm7.Models
 
         public static float? FromkWhm2Monthly(this float? kwhm2Monthly, int month)
         {
-            if (kwhm2Monthly == null || kwhm2Monthly + 999f < Epsilon)
+            if (kwhm2Monthly == null || kwhm2Monthly - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Radiation.ConvertKWhperMToW(kwhm2Monthly.Value, month);
@@ -72,7 +73,7 @@ namespace Meteonorm7.Models
 
         public static float? ToMJm2(this float? wm2, int month)
         {
-            if (wm2 == null || wm2 + 999f < Epsilon)
+            if (wm2 == null || wm2 - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Radiation.ConvertWtoMjperM(wm2.Value, month);
@@ -80,7 +81,7 @@ namespace Meteonorm7.Models
 
         public static float? TokWhm2Daily(this float? wm2)
         {
-            if (wm2 == null || wm2 + 999f < Epsilon)
+            if (wm2 == null || wm2 - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Radiation.ConvertWtoKWhperD(wm2.Value);
@@ -88,7 +89,7 @@ namespace Meteonorm7.Models
 
         public static float? TokWhm2Monthly(this float? wm2, int month)
         {
-            if (wm2 == null || wm2 + 999f < Epsilon)
+            if (wm2 == null || wm2 - LegacyValueExtensions.NullValue < Epsilon)
                 return null;
 
             return Radiation.ConvertWtoKWhperM(wm2.Value, month);

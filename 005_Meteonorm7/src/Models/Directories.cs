@@ -18,7 +18,7 @@ namespace Meteonorm7.Models
         /// </summary>
         static readonly string[] UserFiles = new[]
                                                   {
-                                                      "stnuser2013.sqlite"
+                                                      MonthlyValuesDatabaseFilename
                                                   };
 
         /// <summary>

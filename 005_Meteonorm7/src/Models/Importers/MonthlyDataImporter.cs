@@ -270,7 +270,7 @@ namespace Meteonorm7.Models.Importers
 
             try
             {
-                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, "stnuser2013.sqlite"))
+                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, Directories.MonthlyValuesDatabaseFilename))
                 {
                     userConn.Open();
                     var command = new SQLiteCommand("SELECT id FROM KS_USER WHERE guid=@guid", userConn);
@@ -293,7 +293,7 @@ namespace Meteonorm7.Models.Importers
 
             try
             {
-                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, "stnuser2013.sqlite"))
+                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, Directories.MonthlyValuesDatabaseFilename))
                 {
                     userConn.Open();
                     var rows = new SQLiteCommand("SELECT guid FROM KS_USER", userConn).ExecuteReader();
@@ -322,7 +322,7 @@ namespace Meteonorm7.Models.Importers
 
             try
             {
-                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, "stnuser2013.sqlite"))
+                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, Directories.MonthlyValuesDatabaseFilename))
                 {
                     userConn.Open();
 
@@ -368,7 +368,7 @@ namespace Meteonorm7.Models.Importers
         {
             try
             {
-                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, "stnuser2013.sqlite"))
+                using (var userConn = SQLiteMNConnectionFactory.GenericConnection(Directories.UserDirectory, Directories.MonthlyValuesDatabaseFilename))
                 {
                     userConn.Open();
 
