@@ -390,7 +390,7 @@ Partial Module OutPut3
                         Else
                             ' At the year's edges the missing neighbour is replaced by the current
                             ' hour. The curve is then flat over that half hour.
-                            If dofy < tnr(12, sy(12)) + DaysPM(11) - 1 Then
+                            If monat < 11 Or tage < dpm - 1 Then
                                 td2 = td(dofy + 1, 0)
                                 ff2 = ff(dofy + 1, 0)
                             Else

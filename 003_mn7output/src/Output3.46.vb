@@ -92,7 +92,7 @@ Partial Module OutPut3
                         Else
                             ' On the last day there is no following day, so the hour's own value
                             ' is reused. The slope toward the end of the year is then flat.
-                            If Not (mon = 11 And day = dpm - 1) Then
+                            If mon < 11 Or day < dpm - 1 Then
                                 TD_N = TD(dofy + 1, 0)
                                 FF_N = FF(dofy + 1, 0)
                             Else
