@@ -370,7 +370,6 @@ Partial Module OutPut
                             TabGk_phpp_sum(0) = dr(0)("gkhk") : TabGk_phpp_sum(5) = dr(0)("gkht")
                         End If ' nr_cold_days
                     End If ' dr
-                    connection.Close()
                 Catch ex As Exception
                     Array.Copy(savedTi, tti, savedTi.Length)
                     Array.Copy(savedGhi, ghi, savedGhi.Length)

@@ -872,7 +872,6 @@ FinishOutput:
 
                         End If
                     End If
-                    conn.Close()
 
                 Catch ex As Exception
                     Array.Copy(savedTi, tti, savedTi.Length)

@@ -303,7 +303,6 @@ Partial Module OutPut3
                         ' written at the end of this method.
                         taminsia = datarowP(0)("ttmink")
                     End If
-                    MNConn.Close()
                 Catch ex As Exception
                     Array.Copy(savedTa, AirTemperature, savedTa.Length)
                     Array.Copy(savedGh, GlobalHorizontal, savedGh.Length)

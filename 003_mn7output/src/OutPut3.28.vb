@@ -135,7 +135,6 @@ Partial Module OutPut3
 						' line and never the caller's variable.
 						taminsia = foundRows(0).Item("ttmink")
 					End If
-					dataConnection.Close()
 					End Using
 					End Using
 				Catch ex As Exception

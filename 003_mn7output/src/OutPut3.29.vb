@@ -183,7 +183,6 @@ Partial Module OutPut3
                         taminsia = CSng(row(0)("ttmink"))
                     End If
 
-                    sqlconnect.Close()
                 Catch ex As Exception
                     Array.Copy(savedTa, AirTemperature, savedTa.Length)
                     Array.Copy(savedGh, GlobalHorizontal, savedGh.Length)

@@ -91,7 +91,6 @@ Partial Module OutPut3
                         taminsia = rows(0)("ttmink")
 
                     End If
-                    conn.Close()
                     End Using
 
 
@@ -151,7 +150,6 @@ Partial Module OutPut3
                         taminsia = rows(0)("ttmink")
 
                     End If
-                    conn.Close()
                     End Using
 
 
