@@ -63,6 +63,10 @@ Partial Public Module Chain_algorithms
 
                 yrind = 0
                 Do While (yrind < 3)
+                    ' Each year's annual values are summed from zero.
+                    For Each annual In {ffi, tti, tdi, rhi, ppi, ghi, bgi, irumon, irdmon}
+                        annual(12) = 0
+                    Next
                     mth = 0
                     Do While (mth < 12)
                         ffi(mth) = 0
@@ -101,6 +105,7 @@ Partial Public Module Chain_algorithms
                                 bew(dofy, hi) = meteoss_de.fd(0, counter)
                                 dd(dofy, hi) = meteoss_de.fd(1, counter)
                                 ff(dofy, hi) = meteoss_de.fd(2, counter)
+                                td(dofy, hi) = meteoss_de.fd(3, counter)
                                 ppt(dofy, hi) = meteoss_de.fd(5, counter)
                                 prs(dofy, hi) = meteoss_de.fd(6, counter)
                                 ta(dofy, hi) = meteoss_de.fd(7, counter)
@@ -121,10 +126,11 @@ Partial Public Module Chain_algorithms
                                 tti(mth) += ta(dofy, hi)
                                 tdi(mth) += td(dofy, hi)
                                 rhi(mth) += rh(dofy, hi)
+                                ppi(mth) += prs(dofy, hi)
                                 ghi(mth) += Gh(dofy, hi)
                                 bgi(mth) += bew(dofy, hi)
                                 irumon(mth) += iru(dofy, hi)
-
+                                irdmon(mth) += ird(dofy, hi)
                                 taday(dofy) += ta(dofy, hi)
                                 ghdm(dofy) += Gh(dofy, hi)
 
@@ -155,6 +161,7 @@ Partial Public Module Chain_algorithms
                         tti(mth) /= dpm * 24
                         tdi(mth) /= dpm * 24
                         rhi(mth) /= dpm * 24
+                        ppi(mth) /= dpm * 24
                         ghi(mth) /= dpm * 24
                         bgi(mth) /= dpm * 24
                         irumon(mth) = irumon(mth) / (dpm * 24)
@@ -250,6 +257,10 @@ Partial Public Module Chain_algorithms
 
                 yrind = 0
                 Do While yrind < 3
+                    ' Each year's annual values are summed from zero, not from the hourly part's.
+                    For Each annual In {ffi, tti, tdi, rhi, ppi, ghi, bgi, irumon, irdmon}
+                        annual(12) = 0
+                    Next
                     mth = 0
                     Do While mth < 12
 
@@ -317,8 +328,8 @@ Partial Public Module Chain_algorithms
                                               Ta_year, Gh_year, RandomSeed)
                 counter1 = meteoss_1y.fd.GetLength(1)
 
-                ' This branch reads the SHF flag from column 38 of row 14.
-                If meteoss_1y.fd(14, 3 * 12 + 2) = -1 Then
+                ' As in the three-year mode, the last column (8761) of row 14 is the SHF flag.
+                If meteoss_1y.fd(14, 8761) = -1 Then
                     SHF = True
                 Else
                     SHF = False
@@ -352,7 +363,7 @@ Partial Public Module Chain_algorithms
                             bew(dofy, hi) = meteoss_1y.fd(0, counter)
                             dd(dofy, hi) = meteoss_1y.fd(1, counter)
                             ff(dofy, hi) = meteoss_1y.fd(2, counter)
-                            ff(dofy, hi) = meteoss_1y.fd(3, counter)
+                            td(dofy, hi) = meteoss_1y.fd(3, counter)
                             ppt(dofy, hi) = meteoss_1y.fd(5, counter)
                             prs(dofy, hi) = meteoss_1y.fd(6, counter)
                             ta(dofy, hi) = meteoss_1y.fd(7, counter)

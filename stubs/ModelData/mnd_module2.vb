@@ -242,9 +242,9 @@ Public Module mnd_module2
         fd(row, col + 7) = If(globaldefinitions.SHF, -1, 0)
     End Sub
 
-    ''' <summary>Test reference year rows: N, DD, FF, FF, -, RR, p, Ta, RH, beam horizontal, Dh, illuminance, longwave up, down, snow.</summary>
+    ''' <summary>Test reference year rows: N, DD, FF, Td, -, RR, p, Ta, RH, beam horizontal, Dh, illuminance, longwave up, down, snow.</summary>
     Private Sub ReferenceRows(fd(,) As Single, offset As Integer)
-        Dim rows = {globaldefinitions.bew, globaldefinitions.dd, globaldefinitions.ff, globaldefinitions.ff, Nothing, globaldefinitions.ppt, globaldefinitions.prs, globaldefinitions.ta,
+        Dim rows = {globaldefinitions.bew, globaldefinitions.dd, globaldefinitions.ff, globaldefinitions.td, Nothing, globaldefinitions.ppt, globaldefinitions.prs, globaldefinitions.ta,
             globaldefinitions.rh, globaldefinitions.bkz, globaldefinitions.dh, globaldefinitions.ghlum, globaldefinitions.iru, globaldefinitions.ird, globaldefinitions.snta}
         For k = 0 To rows.Length - 1
             If rows(k) Is Nothing Then Continue For

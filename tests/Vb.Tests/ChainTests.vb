@@ -79,4 +79,38 @@ Public Class ChainTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ReferenceYearKeepsTheWindSpeedAndTakesTheDewPointFromItsOwnRow()
+        Using New Site(95)
+            Chain_algorithms.load_result_sub()
+
+            Dim wind, dewPoint As Double
+            For d = 0 To 30
+                For h = 0 To 23
+                    Assert.True(globaldefinitions.ff(d, h) >= 0)
+                    wind += globaldefinitions.ff(d, h)
+                    dewPoint += globaldefinitions.td(d, h)
+                Next
+            Next
+            Assert.Equal(wind / 744, globaldefinitions.ffi(0), 3)
+            Assert.Equal(dewPoint / 744, globaldefinitions.tdi(0), 3)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ThreeYearReferenceRunGivesTheAnnualMeansOfItsLastYear()
+        Using New Site(95)
+            globaldefinitions.gen_variante = 8
+            Chain_algorithms.load_result_sub()
+
+            Dim gh, ta As Double
+            For m = 0 To 11
+                gh += globaldefinitions.ghi(m)
+                ta += globaldefinitions.tti(m)
+            Next
+            Assert.Equal(gh / 12, globaldefinitions.ghi(12), 2)
+            Assert.Equal(ta / 12, globaldefinitions.tti(12), 3)
+        End Using
+    End Sub
+
 End Class
