@@ -59,8 +59,8 @@ Partial Public Module Chain_algorithms
 
             Next hi
             For hi = 0 To 5
-                ModelData.globaldefinitions.NearestStationGh(hi) = meteoX.fd(167, 900)
-                ModelData.globaldefinitions.NearestStationTa(hi) = meteoX.fd(167, 906)
+                ModelData.globaldefinitions.NearestStationGh(hi) = meteoX.fd(167, 900 + hi)
+                ModelData.globaldefinitions.NearestStationTa(hi) = meteoX.fd(167, 906 + hi)
             Next hi
 
             ModelData.globaldefinitions.NStatGhFlag = meteoX.fd(167, 912)

@@ -154,8 +154,10 @@ Friend Module MinuteModel
                 fd(1 + 13 * b + j, 1231) = blocks(b)(j)
             Next
         Next
-        fd(167, 900) = CSng(Val(globaldefinitions.NearestStationGh(0)))
-        fd(167, 906) = CSng(Val(globaldefinitions.NearestStationTa(0)))
+        For j = 0 To 5
+            fd(167, 900 + j) = CSng(Val(globaldefinitions.NearestStationGh(j)))
+            fd(167, 906 + j) = CSng(Val(globaldefinitions.NearestStationTa(j)))
+        Next
         fd(167, 912) = globaldefinitions.NStatGhFlag
         fd(167, 913) = globaldefinitions.NStatTaFlag
         fd(167, 914) = globaldefinitions.snowdaysMorning
