@@ -205,15 +205,14 @@ Partial Module OutPut3
             Next index
             PrintLine(index1, "")
 
-            ' The yearly row depends on styp alone, with no drynr test. With shf and styp 1 it
-            ' takes sdi rather than sdich, so it does not follow the rule used for the monthly
-            ' rows.
+            ' The yearly row depends on styp alone, with no drynr test. With shf it takes sdich,
+            ' as the monthly rows do.
             index = 12
             If styp = 1 Then
                 If shf Then
                     tmk = globaldefinitions.monname(index) + tB + _
                     Format(globaldefinitions.ghhmonth(index), "0") + tB + _
-                    Format(globaldefinitions.sdi(index), "0") + tB + _
+                    Format(globaldefinitions.sdich(index), "0") + tB + _
                     KoTrm(globaldefinitions.WindSpeed(index), 1) + tB + KoTrm(globaldefinitions.tdi(index), 1) + tB + _
                     KoTrm(globaldefinitions.tpsi(index), 1) + tB + Format(globaldefinitions.BeamIrradiance(index), "0")
                     PrintLine(index1, tmk)
