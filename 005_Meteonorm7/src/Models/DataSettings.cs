@@ -114,7 +114,7 @@ namespace Meteonorm7.Models
             get { return _customOutputformat; }
             set
             {
-                if (_customOutputformat.Equals(value))
+                if (Equals(_customOutputformat, value))
                 {
                     return;
                 }
