@@ -190,11 +190,11 @@ namespace Meteonorm7
                 UrbanHeatRadio85.IsEnabled = false;
                 if (UrbanHeatRadio45.IsChecked == true)
                 {
-                    _myApp.State.DataSettings.futureScenario = FutureScenarios.ClimateFitCityRCP45;
+                    _myApp.State.DataSettings.futureScenario = FutureScenarios.None;
                 }
                 if (UrbanHeatRadio85.IsChecked == true)
                 {
-                    _myApp.State.DataSettings.futureScenario = FutureScenarios.ClimateFitCityRCP85;
+                    _myApp.State.DataSettings.futureScenario = FutureScenarios.None;
                 }
             }
         }
