@@ -188,11 +188,7 @@ namespace Meteonorm7
             {
                 UrbanHeatRadio45.IsEnabled = false;
                 UrbanHeatRadio85.IsEnabled = false;
-                if (UrbanHeatRadio45.IsChecked == true)
-                {
-                    _myApp.State.DataSettings.futureScenario = FutureScenarios.None;
-                }
-                if (UrbanHeatRadio85.IsChecked == true)
+                if (UrbanHeatRadio45.IsChecked == true || UrbanHeatRadio85.IsChecked == true)
                 {
                     _myApp.State.DataSettings.futureScenario = FutureScenarios.None;
                 }
